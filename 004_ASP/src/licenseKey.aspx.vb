@@ -1,0 +1,5 @@
+Imports ObnorelPhone
+
+Partial Class editor_licensing_licenseKey
+    Inherits CMSEditors
+End Class

@@ -1,0 +1,14 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class editor_phone_params_paramsEditorGroup
+
+    '''<summary>
+    '''ph_params control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from the designer file to the code-behind file.
+    '''</remarks>
+    Protected WithEvents ph_params As Global.System.Web.UI.WebControls.PlaceHolder
+End Class
