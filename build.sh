@@ -7,8 +7,11 @@ NUGET=${NUGET_PACKAGES:-$HOME/.nuget/packages}
 export MONO_ENV_OPTIONS=${MONO_ENV_OPTIONS:-}
 
 build() {
+  # one build at a time on this machine (parallel sessions share obj/ folders)
+  exec 9>/tmp/autoprov-build.lock; flock 9
   dotnet build Autoprov.slnx -nologo -v q -clp:ErrorsOnly
   site
+  flock -u 9
 }
 
 # Assembles the site folder (git-ignored) that the host serves.

@@ -98,7 +98,7 @@ Public Class [Global]
             '################################################################################################
             'Server is a Master Server so the Database Connection is defined in the Config.ini
             '################################################################################################
-            If GetDbType() = DbType.Undefined Then RedirectToWizard("../../editor/wizard/wizard.aspx")
+            If GetDbType() = dbTypes.NotSet Then RedirectToWizard("../../editor/wizard/wizard.aspx")
         ElseIf appLic.serverType = XLicense.Enums.ServerType.Slave Then
             '################################################################################################
             'Server is a Slave Server so check if the database connections must be updated because the number
@@ -142,6 +142,14 @@ Public Class [Global]
 #End Region
 
 #Region "Handle Web Request"
+    ''' <summary>
+    ''' Loads the tools helper, the licence and the database connections once, before the first
+    ''' request's BeginRequest.
+    ''' </summary>
+    Protected Sub Application_Start(ByVal sender As Object, ByVal e As System.EventArgs)
+        HelpersAutoprov.Application.InitApplication()
+    End Sub
+
     ''' <summary>
     ''' Stops all caching of page and xml responses. The comparison is case-sensitive, and paths
     ''' with no extension give "" and are not matched. Any error here is ignored.

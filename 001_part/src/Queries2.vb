@@ -17,7 +17,7 @@ Public Class Queries2
 
         Friend Shared Sub SetDbLog(ByVal callerFunction As String)
             SQL2.WriteDbLogs = Consts.ConfigManager.WRITE_DB_LOGS
-            SQL2.DbLogsTableName = DB.GetTableName(AutoprovConsts.dbTables.db_logs)
+            SQL2.DbLogsTableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_db_logs)
             SQL2.CallerFunction = callerFunction
         End Sub
 
@@ -54,7 +54,7 @@ Public Class Queries2
             arr.Add(New SQL2.FieldValue(field, value))
 
             'Bei isSuperAdmin = 1, alle Rechte entziehen
-            If (dbTable = AutoprovConsts.dbTables.contacts_agents) AndAlso field.ToLower = "issuperadmin" AndAlso value = 1 Then
+            If (dbTable = AutoprovConsts.dbTables.ninja_agents) AndAlso field.ToLower = "issuperadmin" AndAlso value = 1 Then
                 arr.Add(New SQL2.FieldValue("Rights", ""))
             End If
 
@@ -210,8 +210,8 @@ Public Class Queries2
                                 End If
 
                                 'check for existing phoneIDs, then replace field value
-                                If tableName = DB.GetTableName(AutoprovConsts.dbTables.contacts_schemes) And fieldName.ToLower = "phoneid" Then
-                                    If Common.ExistingValue("", AutoprovConsts.dbTables.contacts_schemes, fieldName, fieldValue, GetType(String)) Then
+                                If tableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes) And fieldName.ToLower = "phoneid" Then
+                                    If Common.ExistingValue("", AutoprovConsts.dbTables.ninja_schemes, fieldName, fieldValue, GetType(String)) Then
                                         fieldValue = HelpersBrileVia.Common.NewGUID(32)
                                     End If
                                 End If
@@ -232,9 +232,9 @@ Public Class Queries2
                                 cntTables += 1
                                 cntRows += tableRows
 
-                                If tableName = DB.GetTableName(AutoprovConsts.dbTables.contacts_agents) Then
+                                If tableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_agents) Then
                                     agentsImported = True
-                                ElseIf tableName = DB.GetTableName(AutoprovConsts.dbTables.contacts_schemes) Then
+                                ElseIf tableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes) Then
                                     schemesImported = True
                                 End If
                             End If
@@ -260,11 +260,11 @@ Public Class Queries2
 
         Public Shared Function ExportData(ByVal doExportAgents As Boolean, ByVal doExportSchemes As Boolean, ByVal doExportParamsError As Boolean, ByVal doExportMessages As Boolean) As Byte()
             Dim DS As New DataSet
-            ExportDT(DS, AutoprovConsts.dbTables.config_configuration, "Deleted=0")
-            ExportDT(DS, AutoprovConsts.dbTables.config_settings, "")
-            If doExportAgents Then ExportDT(DS, AutoprovConsts.dbTables.contacts_agents, "Deleted=0")
-            If doExportMessages Then ExportDT(DS, AutoprovConsts.dbTables.contacts_messages, "Deleted=0")
-            If doExportParamsError Then ExportDT(DS, AutoprovConsts.dbTables.contacts_params, String.Format("Deleted=0 AND paramsType={0}", 1))
+            ExportDT(DS, AutoprovConsts.dbTables.ninja_configuration, "Deleted=0")
+            ExportDT(DS, AutoprovConsts.dbTables.ninja_app_settings, "")
+            If doExportAgents Then ExportDT(DS, AutoprovConsts.dbTables.ninja_agents, "Deleted=0")
+            If doExportMessages Then ExportDT(DS, AutoprovConsts.dbTables.ninja_messages, "Deleted=0")
+            If doExportParamsError Then ExportDT(DS, AutoprovConsts.dbTables.ninja_params, String.Format("Deleted=0 AND paramsType={0}", 1))
             If doExportSchemes Then
                 ExportSchemes(DS, "")
                 DS.DataSetName = System.Enum.GetName(GetType(Consts.ImportExport.ExportType), Consts.ImportExport.ExportType.WholeDatabase)
@@ -277,7 +277,7 @@ Public Class Queries2
         Public Shared Sub ExportSchemes(ByRef DS As DataSet, ByVal schemeGUID As String)
             If DS Is Nothing Then DS = New DataSet
 
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_schemes)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
             Dim condition As String = "Deleted=0" & IIf(schemeGUID = "", "", String.Format(" AND GUID='{0}'", Common.SqlEscape(schemeGUID)))
             Dim DTSchemes As DataTable = SQL2.SELECT_FROM_TABLE(tableName, condition, 0)
             DS.Tables.Add(DTSchemes)
@@ -292,7 +292,7 @@ Public Class Queries2
                 condition = String.Format("Deleted=0 AND schemeGUID IN ({0})", HelpersBrileVia.Common.ArrayToString(schemeGUIDs, ",", "'", "'"))
 
                 'params
-                tableName = DB.GetTableName(AutoprovConsts.dbTables.contacts_params)
+                tableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_params)
                 Dim DTParams As DataTable = SQL2.SELECT_FROM_TABLE(tableName, condition, 0)
                 If DS.Tables.Contains(tableName) Then
                     DS.Tables(tableName).Merge(DTParams)
@@ -301,18 +301,18 @@ Public Class Queries2
                     DS.Tables(DS.Tables.Count - 1).TableName = tableName
                 End If
 
-                ExportDT(DS, AutoprovConsts.dbTables.contacts_schememediafiles, Replace(condition, "Deleted=0 AND ", ""))
-                ExportDT(DS, AutoprovConsts.dbTables.contacts_groups, condition)
-                ExportDT(DS, AutoprovConsts.dbTables.contacts_accounts, condition)
+                ExportDT(DS, AutoprovConsts.dbTables.ninja_files, Replace(condition, "Deleted=0 AND ", ""))
+                ExportDT(DS, AutoprovConsts.dbTables.ninja_groups, condition)
+                ExportDT(DS, AutoprovConsts.dbTables.ninja_accounts, condition)
 
                 'credentials of the exported accounts
                 Dim accountGUIDs As New ArrayList
-                For Each DRAccount As DataRow In DS.Tables(DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts)).Rows
+                For Each DRAccount As DataRow In DS.Tables(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)).Rows
                     accountGUIDs.Add(DRAccount("GUID"))
                 Next
                 If accountGUIDs.Count > 0 Then
                     condition = String.Format("AccountGUID IN ({0})", HelpersBrileVia.Common.ArrayToString(accountGUIDs, ",", "'", "'"))
-                    ExportDT(DS, AutoprovConsts.dbTables.contacts_credentials, condition)
+                    ExportDT(DS, AutoprovConsts.dbTables.ninja_account_credentials, condition)
                 End If
             End If
         End Sub
@@ -324,11 +324,11 @@ Public Class Queries2
             arr.Add(New SQL2.FieldValue("CntRows", cntRows))
             arr.Add(New SQL2.FieldValue("CntErrors", cntErrors))
 
-            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.log_autobackups), arr, "GUID", "", True)
+            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.ninja_autobackup), arr, "GUID", "", True)
         End Function
 
         Public Shared Function GetLastAutoBackup() As Date
-            Dim sqlStmt As String = String.Format("SELECT CreatedDate FROM `{0}` WHERE CntTables>0 OR CntRows>0 ORDER BY CreatedDate DESC LIMIT 1", DB.GetTableName(AutoprovConsts.dbTables.log_autobackups))
+            Dim sqlStmt As String = String.Format("SELECT CreatedDate FROM `{0}` WHERE CntTables>0 OR CntRows>0 ORDER BY CreatedDate DESC LIMIT 1", DB.GetTableName(AutoprovConsts.dbTables.ninja_autobackup))
             Dim result As Date = CDate(HelpersBrileVia.Common.NotNullValue(SQL2.GetScalar(sqlStmt), GetType(Date)))
             Return result
         End Function
@@ -510,7 +510,7 @@ Public Class Queries2
             Dim tablename As String
             Dim condition As String
             Dim DR As DataRow
-            tablename = db.GetTableName(AutoprovConsts.dbTables.config_configuration)
+            tablename = db.GetTableName(AutoprovConsts.dbTables.ninja_configuration)
             condition = "active=1" & _
                 " AND Deleted=0"
 
@@ -531,7 +531,7 @@ Public Class Queries2
             arr.Add(New SQL2.FieldValue("DownloadFileName", DownloadFileName))
             arr.Add(New SQL2.FieldValue("UseCryptedParams", UseCryptedParams))
 
-            Return SQL2.SaveRow(db.GetTableName(AutoprovConsts.dbTables.config_configuration), arr, "GUID", configGUID, False)
+            Return SQL2.SaveRow(db.GetTableName(AutoprovConsts.dbTables.ninja_configuration), arr, "GUID", configGUID, False)
         End Function
 
     End Class
@@ -542,7 +542,7 @@ Public Class Queries2
 
     Public Class Agents
 
-        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_agents)
+        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_agents)
 
         Public Shared Function GetAgents(ByVal getDeleted As Boolean, ByVal alphaIndex As String) As DataTable
             Dim condition As New Text.StringBuilder
@@ -575,7 +575,7 @@ Public Class Queries2
 
         Public Shared Function GetAgent(ByVal agentGUID As String) As DataRow
             Dim DR As DataRow
-            DR = Common.GetDataRow(AutoprovConsts.dbTables.contacts_agents, agentGUID)
+            DR = Common.GetDataRow(AutoprovConsts.dbTables.ninja_agents, agentGUID)
             Return DR
         End Function
         Public Shared Function GetAgent(ByVal loginName As String, ByVal loginPsw As String) As DataRow
@@ -653,7 +653,7 @@ Public Class Queries2
 
     Public Class Schemes
 
-        Private Shared dbTable As String = db.GetTableName(AutoprovConsts.dbTables.contacts_schemes)
+        Private Shared dbTable As String = db.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
 
         Public Shared Function getSchemes(ByVal agentIsSuperAdmin As Boolean, _
                 ByVal allowedSchemes As ArrayList, ByVal onlyThisAgentGUID As String, ByVal isBrand As Boolean, _
@@ -697,7 +697,7 @@ Public Class Queries2
                 strSelect.AppendFormat(" AND GUID IN ({0})", strAllowedSchemes)
             ElseIf (onlyThisAgentGUID > "") Then
                 Dim DRAgent As DataRow
-                DRAgent = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.contacts_agents), onlyThisAgentGUID, "GUID", "")
+                DRAgent = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.ninja_agents), onlyThisAgentGUID, "GUID", "")
                 If (DRAgent IsNot Nothing) Then
                     Dim strSchemes As New Text.StringBuilder
                     allowedSchemes = HelpersBrileVia.Common.StringToArrayList(DRAgent("Schemes"), ";", GetType(String))
@@ -834,7 +834,7 @@ Public Class Queries2
             'duplicates the the scheme to a new temporary scheme with the same value but some speciality (Description)
             'so it can be changed to the desired strings without 'destroying' the exisiting scheme
 
-            Dim DR_Schemes As DataRow = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.contacts_schemes), schemeGUID, "GUID", "")
+            Dim DR_Schemes As DataRow = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes), schemeGUID, "GUID", "")
             If (DR_Schemes IsNot Nothing) Then
                 Dim newDesc As String
                 Dim newPhoneId As String
@@ -856,7 +856,7 @@ Public Class Queries2
                     arrFileParams.Add(New SQL2.FieldValue("CreatedDate", Date.Now))
                     arrFiles.Add(arrFileParams)
                 Next
-                tablename = db.GetTableName(AutoprovConsts.dbTables.contacts_schememediafiles)
+                tablename = db.GetTableName(AutoprovConsts.dbTables.ninja_files)
                 SQL2.SaveMultiRow(tablename, arrFiles, "GUID", GetType(String), 0)
 
 
@@ -873,12 +873,12 @@ Public Class Queries2
                     arrFileParams.Add(New SQL2.FieldValue("messageType", DR_Param("messageType")))
                     arrFiles.Add(arrFileParams)
                 Next
-                tablename = db.GetTableName(AutoprovConsts.dbTables.contacts_params)
+                tablename = db.GetTableName(AutoprovConsts.dbTables.ninja_params)
                 SQL2.SaveMultiRow(tablename, arrFiles, "GUID", GetType(String), 0)
 
                 If (duplicateGroups) Then
-                    Dim tableGroup As String = String.Format(db.GetTableName(AutoprovConsts.dbTables.contacts_groups))
-                    Dim tableAccount As String = String.Format(db.GetTableName(AutoprovConsts.dbTables.contacts_accounts))
+                    Dim tableGroup As String = String.Format(db.GetTableName(AutoprovConsts.dbTables.ninja_groups))
+                    Dim tableAccount As String = String.Format(db.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
                     Dim strWhere As String = String.Format("SchemeGUID='{0}' AND Deleted=0", Common.SqlEscape(schemeGUID))
 
                     'insert new groups with new groupGUID and keep track for later insert of account with new groupGUID
@@ -936,11 +936,11 @@ Public Class Queries2
         End Function
 
         Public Shared Function RemoveScheme(ByVal schemeGUID As String) As Boolean
-            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.contacts_schemes, schemeGUID)
-            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.contacts_schememediafiles, schemeGUID, "SchemeGUID")
-            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.contacts_groups, schemeGUID, "SchemeGUID")
+            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.ninja_schemes, schemeGUID)
+            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.ninja_files, schemeGUID, "SchemeGUID")
+            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.ninja_groups, schemeGUID, "SchemeGUID")
             Accounts.RemoveAccounts_FromScheme(schemeGUID)
-            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.contacts_params, schemeGUID, "SchemeGUID")
+            Common.DELETE_FROM_TABLE("Queries.Schemes.RemoveScheme()", AutoprovConsts.dbTables.ninja_params, schemeGUID, "SchemeGUID")
             Return True
         End Function
 
@@ -1001,12 +1001,12 @@ Public Class Queries2
             sqlArr.Add(New SQL2.FieldValue("params", params))
             If (saveDeleted) Then sqlArr.Add(New SQL2.FieldValue("Deleted", deleted))
 
-            Save = SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.contacts_groups), sqlArr, "GUID", groupGUID, False)
+            Save = SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), sqlArr, "GUID", groupGUID, False)
         End Function
 
         Public Shared Function getGroups(ByVal schemeGUID As String, ByVal addEmptyRow As Boolean) As DataTable
             Dim strSelect As New Text.StringBuilder
-            strSelect.AppendFormat("SELECT * FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.contacts_groups))
+            strSelect.AppendFormat("SELECT * FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.ninja_groups))
             strSelect.AppendFormat(" WHERE SchemeGUID='{0}'", Common.SqlEscape(schemeGUID))
             strSelect.Append(" AND Deleted=0")
             Dim DT As DataTable = SQL2.GetDataTable(strSelect.ToString)
@@ -1023,7 +1023,7 @@ Public Class Queries2
         Public Shared Function getGroups(ByVal schemeGUID As String, ByVal deletedGroups As Boolean, ByVal deletedAccounts As Boolean, ByVal alphaIndex As String, ByVal filter As Consts.Filter.Accounts) As DataSet
             Dim strSelect As String = ""
             Dim DS As New DataSet
-            strSelect = "SELECT * FROM " & DB.GetTableName(AutoprovConsts.dbTables.contacts_groups)
+            strSelect = "SELECT * FROM " & DB.GetTableName(AutoprovConsts.dbTables.ninja_groups)
             strSelect = strSelect & " WHERE SchemeGUID='" & Common.SqlEscape(schemeGUID) & "'"
             If (deletedGroups) Then strSelect = strSelect & " AND Deleted=0"
             Dim DT_Groups As DataTable = SQL2.GetDataTable(strSelect)
@@ -1048,9 +1048,9 @@ Public Class Queries2
         End Function
 
         Public Shared Function duplicateGroup(ByVal groupGUID As String) As Boolean
-            Dim DR_Group As DataRow = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.contacts_groups), groupGUID, "GUID", "")
+            Dim DR_Group As DataRow = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), groupGUID, "GUID", "")
             If (DR_Group IsNot Nothing) Then
-                Dim tableAccount As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts))
+                Dim tableAccount As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
                 Dim strWhere As String = String.Format("GroupGUID='{0}' AND Deleted=0", Common.SqlEscape(groupGUID))
 
                 Dim newGroupGUID As String = HelpersBrileVia.Common.NewGUID(32)
@@ -1090,7 +1090,7 @@ Public Class Queries2
         End Function
 
         Public Shared Function RemoveGroup(ByVal groupGUID As String) As Boolean
-            Common.DELETE_FROM_TABLE("Queries.Groups.RemoveGroup()", AutoprovConsts.dbTables.contacts_groups, groupGUID)
+            Common.DELETE_FROM_TABLE("Queries.Groups.RemoveGroup()", AutoprovConsts.dbTables.ninja_groups, groupGUID)
             Accounts.RemoveAccounts_FromGroup(groupGUID)
             Return True
         End Function
@@ -1103,9 +1103,9 @@ Public Class Queries2
 
     Public Class Accounts
 
-        Private Shared tableNameGroups As String = db.GetTableName(AutoprovConsts.dbTables.contacts_groups)
-        Private Shared tableNameAccounts As String = db.GetTableName(AutoprovConsts.dbTables.contacts_accounts)
-        Private Shared tableNameCredentials As String = db.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+        Private Shared tableNameGroups As String = db.GetTableName(AutoprovConsts.dbTables.ninja_groups)
+        Private Shared tableNameAccounts As String = db.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
+        Private Shared tableNameCredentials As String = db.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
 
         Public Shared Function Save(ByVal accountGUID As String, ByVal schemeGUID As String, ByVal groupGUID As String, ByVal active As Integer, _
                 ByVal description As String, _
@@ -1125,12 +1125,12 @@ Public Class Queries2
             sqlArr.Add(New SQL2.FieldValue("CostUnit", costUnit))
             If saveDeleted Then sqlArr.Add(New SQL2.FieldValue("deleted", deleted))
 
-            Save = SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts), sqlArr, "GUID", accountGUID, False)
+            Save = SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), sqlArr, "GUID", accountGUID, False)
         End Function
 
         Public Shared Function getAccounts(ByVal schemeGUID As String, ByVal groupGUID As String) As DataTable
             Dim strSelect As New Text.StringBuilder
-            strSelect.AppendFormat("SELECT * FROM {0} WHERE SchemeGUID='{1}' AND GroupGUID='{2}'", DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts), Common.SqlEscape(schemeGUID), Common.SqlEscape(groupGUID))
+            strSelect.AppendFormat("SELECT * FROM {0} WHERE SchemeGUID='{1}' AND GroupGUID='{2}'", DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), Common.SqlEscape(schemeGUID), Common.SqlEscape(groupGUID))
             Dim DT As DataTable = SQL2.GetDataTable(strSelect.ToString)
             Return DT
         End Function
@@ -1139,7 +1139,7 @@ Public Class Queries2
             Dim DS As New DataSet
 
             Dim strSelect As New Text.StringBuilder
-            strSelect.AppendFormat("SELECT * FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts))
+            strSelect.AppendFormat("SELECT * FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
             strSelect.AppendFormat(" WHERE SchemeGUID='{0}'", Common.SqlEscape(schemeGUID))
             If (withGroupGUID) Then strSelect.AppendFormat(" AND GroupGUID='{0}'", Common.SqlEscape(groupGUID))
 
@@ -1148,7 +1148,7 @@ Public Class Queries2
                 Select Case filter.field
                     Case Consts.Filter.Accounts.fieldType.DisplayName, Consts.Filter.Accounts.fieldType.Username
                         Dim querySelect As New Text.StringBuilder
-                        querySelect.AppendFormat("SELECT AccountGUID FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.contacts_credentials))
+                        querySelect.AppendFormat("SELECT AccountGUID FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials))
                         querySelect.AppendFormat(" WHERE {0} LIKE '%{1}%'", filter.field, Common.SqlEscape(filter.value))
                         Dim arr As ArrayList = SQL2.GetArrayList(querySelect)
                         If arr.Count = 0 Then arr.Add("")
@@ -1190,8 +1190,8 @@ Public Class Queries2
         End Function
 
         Public Shared Function getAcounts(ByVal groupGUID As String) As DataSet
-            Dim tableNameAccounts As String = db.GetTableName(AutoprovConsts.dbTables.contacts_accounts)
-            Dim tableNameCredentials As String = db.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+            Dim tableNameAccounts As String = db.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
+            Dim tableNameCredentials As String = db.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
             Dim where As String = String.Format("Deleted=0 AND GroupGUID='{0}'", Common.SqlEscape(groupGUID))
             Dim DTAccounts As DataTable = SQL2.SELECT_FROM_TABLE(tableNameAccounts, "*", "Description", SQL2.OrderBY.ASC, where, 0)
 
@@ -1211,7 +1211,7 @@ Public Class Queries2
 
         Public Shared Function getAccountGUIDs(ByVal schemeGUID As String, ByVal groupGUID As String) As ArrayList
             Dim querySelect As New Text.StringBuilder
-            querySelect.AppendFormat("SELECT GUID FROM `{0}`", DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts))
+            querySelect.AppendFormat("SELECT GUID FROM `{0}`", DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
             querySelect.Append(" WHERE Deleted=0")
             If (schemeGUID > "") Then querySelect.AppendFormat(" AND SchemeGUID='{0}'", Common.SqlEscape(schemeGUID))
             If (groupGUID > "") Then querySelect.AppendFormat(" AND GroupGUID='{0}'", Common.SqlEscape(groupGUID))
@@ -1220,16 +1220,16 @@ Public Class Queries2
         End Function
 
         Public Shared Function unlinkAccount(ByVal accountGUID As String) As Boolean
-            Dim SQLstatement As String = String.Format("UPDATE {0} SET GroupGUID='' WHERE GUID='{1}'", DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts), Common.SqlEscape(accountGUID))
+            Dim SQLstatement As String = String.Format("UPDATE {0} SET GroupGUID='' WHERE GUID='{1}'", DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), Common.SqlEscape(accountGUID))
             Return SQL2.ExecuteCommand(SQLstatement)
         End Function
         Public Shared Function reassignAccount(ByVal accountGUID As String, ByVal newGroupGUID As String) As Boolean
-            Dim SQLstatement As String = String.Format("UPDATE {0} SET GroupGUID='{1}' WHERE GUID='{2}'", DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts), Common.SqlEscape(newGroupGUID), Common.SqlEscape(accountGUID))
+            Dim SQLstatement As String = String.Format("UPDATE {0} SET GroupGUID='{1}' WHERE GUID='{2}'", DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), Common.SqlEscape(newGroupGUID), Common.SqlEscape(accountGUID))
             Return SQL2.ExecuteCommand(SQLstatement)
         End Function
 
         Public Shared Function duplicateAccount(ByVal accountGUID As String) As Boolean
-            Dim DR_Account As DataRow = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts), accountGUID, "GUID", "")
+            Dim DR_Account As DataRow = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), accountGUID, "GUID", "")
             If (DR_Account IsNot Nothing) Then
                 Dim schemeGUID As String = DR_Account("SchemeGUID")
                 Dim groupGUID As String = DR_Account("GroupGUID")
@@ -1249,18 +1249,18 @@ Public Class Queries2
         End Function
 
         Public Shared Function RemoveAccount(ByVal accountGUID As String) As Boolean
-            Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccount()", AutoprovConsts.dbTables.contacts_accounts, accountGUID)
-            Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccount()", AutoprovConsts.dbTables.contacts_credentials, accountGUID, "AccountGUID")
+            Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccount()", AutoprovConsts.dbTables.ninja_accounts, accountGUID)
+            Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccount()", AutoprovConsts.dbTables.ninja_account_credentials, accountGUID, "AccountGUID")
             Return True
         End Function
 
         Public Shared Function RemoveAccounts_FromScheme(ByVal schemeGUID As String) As Boolean
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
             Dim querySelect As String = String.Format("SELECT GUID FROM `{0}` WHERE SchemeGUID='{1}'", tableName, Common.SqlEscape(schemeGUID))
             Dim accountGUIDs As ArrayList = SQL2.GetArrayList(querySelect)
-            If Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccounts_FromScheme()", AutoprovConsts.dbTables.contacts_accounts, schemeGUID, "SchemeGUID") Then
+            If Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccounts_FromScheme()", AutoprovConsts.dbTables.ninja_accounts, schemeGUID, "SchemeGUID") Then
                 If accountGUIDs.Count > 0 Then
-                    tableName = DB.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+                    tableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
                     Dim accountGUIDstring As String = HelpersBrileVia.Common.ArrayToString(accountGUIDs, ",", "'", "'")
                     Dim queryDelete As String = String.Format("DELETE FROM `{0}` WHERE AccountGUID IN ({1})", tableName, accountGUIDstring)
                     SQL2.ExecuteCommand(queryDelete)
@@ -1271,12 +1271,12 @@ Public Class Queries2
         End Function
 
         Public Shared Function RemoveAccounts_FromGroup(ByVal groupGUID As String) As Boolean
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_accounts)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
             Dim querySelect As String = String.Format("SELECT GUID FROM `{0}` WHERE GroupGUID='{1}'", tableName, Common.SqlEscape(groupGUID))
             Dim accountGUIDs As ArrayList = SQL2.GetArrayList(querySelect)
-            If Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccounts_FromGroup()", AutoprovConsts.dbTables.contacts_accounts, groupGUID, "GroupGUID") Then
+            If Common.DELETE_FROM_TABLE("Queries.Accounts.RemoveAccounts_FromGroup()", AutoprovConsts.dbTables.ninja_accounts, groupGUID, "GroupGUID") Then
                 If accountGUIDs.Count > 0 Then
-                    tableName = DB.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+                    tableName = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
                     Dim accountGUIDstring As String = HelpersBrileVia.Common.ArrayToString(accountGUIDs, ",", "'", "'")
                     Dim queryDelete As String = String.Format("DELETE FROM `{0}` WHERE AccountGUID IN ({1})", tableName, accountGUIDstring)
                     SQL2.ExecuteCommand(queryDelete)
@@ -1308,7 +1308,7 @@ Public Class Queries2
         End Function
 
         Public Shared Function getCredentials(ByVal accountGUID As String, ByVal maxProxies As Integer) As DataTable
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
             Dim condition As String = String.Format("AccountGUID='{0}'", Common.SqlEscape(accountGUID))
 
             Dim DTCredentials As DataTable = SQL2.SELECT_FROM_TABLE(tableName, "*", "CredentialsIndex", SQL2.OrderBY.ASC, condition, 0)
@@ -1338,7 +1338,7 @@ Public Class Queries2
         End Function
 
         Public Shared Function SaveCredentials(ByVal theGUID As String, ByVal accountGUID As String, ByVal credentialsIndex As Integer, ByVal displayName As String, ByVal username As String, ByVal authUsername As String, ByVal password As String) As Boolean
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
 
             Dim arr As New ArrayList
             arr.Add(New SQL2.FieldValue("GUID", theGUID))
@@ -1355,7 +1355,7 @@ Public Class Queries2
         Public Shared Function DuplicateCredentials(ByVal accountGUIDs As ArrayList, ByVal newAccountGUIDs As ArrayList) As Boolean
             If (accountGUIDs Is Nothing Or newAccountGUIDs Is Nothing) Then Return False
             If accountGUIDs.Count = 0 Or (Not accountGUIDs.Count = newAccountGUIDs.Count) Then Return False
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_credentials)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
             Dim strWhere As String = String.Format("AccountGUID IN ({0})", HelpersBrileVia.Common.ArrayToString(accountGUIDs, ",", "'", "'"))
             Dim arrNewCredentials As New ArrayList
             For Each DR As DataRow In SQL2.SELECT_FROM_TABLE(tableName, strWhere, False).Rows
@@ -1384,7 +1384,7 @@ Public Class Queries2
     Public Class Contacts
 
         Public Shared Function GetGroups(ByVal schemeGUID As String) As DataTable
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_externgroups)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_contact_groups)
             Dim where As String = String.Format("SchemeGUID='{0}'", Common.SqlEscape(schemeGUID))
             Dim DT As DataTable = SQL2.SELECT_FROM_TABLE(tableName, "*", "ExternGUID", SQL2.OrderBY.ASC, where, 0)
 
@@ -1435,8 +1435,8 @@ Public Class Queries2
         End Function
 
         Public Shared Function GetContacts(ByVal schemeGUID As String, ByVal dmContacts As String, ByVal dmGroups As String, ByVal dmProxies As String, ByVal filter As Consts.Filter.Contacts) As DataSet
-            Dim tableNameGroups As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_externgroups)
-            Dim tableNameContacts As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_contacts)
+            Dim tableNameGroups As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_contact_groups)
+            Dim tableNameContacts As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_contacts)
             Dim whereGroups As String = String.Format("SchemeGUID='{0}'", Common.SqlEscape(schemeGUID))
 
             Dim where As New Text.StringBuilder
@@ -1476,14 +1476,14 @@ Public Class Queries2
         End Function
 
         Public Shared Function GetContact(ByVal contactGUID As String) As DataRow
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_contacts)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_contacts)
             Return SQL2.SELECT_ROW_FROM_TABLE(tableName, contactGUID, "GUID", "")
         End Function
 
         Public Shared Function SaveGroup(ByVal groupGUID As String, ByVal externGUID As String, ByVal schemeGUID As String, _
                 ByVal persistent As Integer, ByVal [readOnly] As Integer, _
                 ByVal expanded As Integer, ByVal designation As String) As Boolean
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_externgroups)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_contact_groups)
 
             Dim arr As New ArrayList
             If externGUID = "" Then externGUID = HelpersBrileVia.Common.NewGUID_Registry()
@@ -1498,7 +1498,7 @@ Public Class Queries2
         End Function
 
         Public Shared Function SaveContact(ByVal contactGUID As String, ByVal externGUID As String, ByVal schemeGUID As String, ByVal groupGUID As String, ByVal persistent As Integer, ByVal [readOnly] As Integer, ByVal firstname As String, ByVal lastname As String, ByVal company As String, ByVal position As String, ByVal SDI As Integer, ByVal street As String, ByVal zip As String, ByVal city As String, ByVal country As String, ByVal phone1 As String, ByVal phone2 As String, ByVal phone3 As String, ByVal phone4 As String, ByVal entity As String, ByVal accountSlot As String, ByVal isPresenceRelevant As String, ByVal remark As String) As Boolean
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_contacts)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_contacts)
 
             Dim arr As New ArrayList
             If externGUID = "" Then externGUID = HelpersBrileVia.Common.NewGUID_Registry()
@@ -1536,10 +1536,10 @@ Public Class Queries2
 
     Public Class Polling
 
-        Private Shared _dbTable_pollCounter As String = DB.GetTableName(AutoprovConsts.dbTables.lic_licensePollCounter)
+        Private Shared _dbTable_pollCounter As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_counter)
 
         Public Shared Function SetReloadPoll(ByVal schemeGUID As String, ByVal groupGUID As String, ByVal accountGUID As String, ByVal pollTimer As Integer) As Boolean
-            Dim tblPollActions As String = DB.GetTableName(AutoprovConsts.dbTables.log_accountdidreloadpoll)
+            Dim tblPollActions As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_reload)
             DeleteOldReloadPolls()
 
             'schemeGUID für die Abfrage bereitstellen
@@ -1580,7 +1580,7 @@ Public Class Queries2
             End If
         End Function
         Private Shared Function DeleteOldReloadPolls() As Boolean
-            Dim tblPollActions As String = DB.GetTableName(AutoprovConsts.dbTables.log_accountdidreloadpoll)
+            Dim tblPollActions As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_reload)
             Dim sqlStmt As New Text.StringBuilder
             sqlStmt.AppendFormat("DELETE FROM `{0}` WHERE", tblPollActions)
             Select Case SQL2.GetDbType()
@@ -1596,7 +1596,7 @@ Public Class Queries2
         Private Shared Function DeleteReloadPolls(ByVal accountGUIDs As ArrayList) As Boolean
             If (accountGUIDs Is Nothing) OrElse (accountGUIDs.Count = 0) Then Return False
 
-            Dim tblPollActions As String = DB.GetTableName(AutoprovConsts.dbTables.log_accountdidreloadpoll)
+            Dim tblPollActions As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_reload)
             Dim accountGUIDString As String = HelpersBrileVia.Common.ArrayToString(accountGUIDs, ",", "'", "'")
 
             Dim sqlStmt As String = String.Format("DELETE FROM `{0}` WHERE AccountGUID IN ({1})", tblPollActions, accountGUIDString)
@@ -1605,7 +1605,7 @@ Public Class Queries2
 
         Public Shared Function GetActivePollsCounts(ByVal licPollTimer As Integer) As DataTable
             Dim dbTypeOfThisSystem As SQL2.dbTypes = SQL2.GetDbType
-            Dim dbTableSchemes As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_schemes)
+            Dim dbTableSchemes As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
 
             'an array with all pollTimers
             Dim fieldNames As String = "GUID, pollTimer"
@@ -1668,7 +1668,7 @@ Public Class Queries2
         Public Shared Function SendMessage(ByVal schemeGUID As String, ByVal groupGUID As String, ByVal accountGUID As String, ByVal messageLevel As AutoprovConsts.Intern.MessageLevel, ByVal MessageDateLimit As Date, ByVal Message As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Modal As Integer, ByVal FadeInMS As Integer, ByVal FormBorder As Integer, ByVal Position As AutoprovConsts.Intern.MessagePosition, ByVal TopMost As Integer) As Boolean
             Dim result As Boolean = False
 
-            Dim tablename As String = db.GetTableName(AutoprovConsts.dbTables.log_controlmessages)
+            Dim tablename As String = db.GetTableName(AutoprovConsts.dbTables.ninja_poll_messages)
             Dim strWhere As String = ""
             Select Case messageLevel
                 Case AutoprovConsts.Intern.MessageLevel.tSchemeLevel
@@ -1714,7 +1714,7 @@ Public Class Queries2
             arr.Add(New SQL2.FieldValue("FormBorder", FormBorder))
             arr.Add(New SQL2.FieldValue("Position", CInt(Position)))
             arr.Add(New SQL2.FieldValue("TopMost", TopMost))
-            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.log_messageeditors), arr, "GUID", MessageEditorGUID, False)
+            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.ninja_message_editor), arr, "GUID", MessageEditorGUID, False)
 
         End Function
 
@@ -1728,12 +1728,12 @@ Public Class Queries2
                 strWhere.AppendFormat("AccountGUID='{0}'", Common.SqlEscape(accountGUID))
             End If
             strWhere.Append(" ORDER BY CreatedDate DESC")
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.log_controlmessages)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_messages)
 
             Dim messageEditorGUID As String = SQL2.SELECT_SCALAR_FROM_TABLE(tableName, "MessageEditorGUID", strWhere.ToString, GetType(String))
             Dim DR_ControlMessage As DataRow = Nothing
             If Not messageEditorGUID = "" Then
-                DR_ControlMessage = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.log_messageeditors), messageEditorGUID, "GUID", "")
+                DR_ControlMessage = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(AutoprovConsts.dbTables.ninja_message_editor), messageEditorGUID, "GUID", "")
             End If
 
             Return DR_ControlMessage
@@ -1748,14 +1748,14 @@ Public Class Queries2
 
     Public Class Params
 
-        Private Shared tableNameParams As String = DB.GetTableName(AutoprovConsts.dbTables.contacts_params)
+        Private Shared tableNameParams As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_params)
 
         Public Shared Function Save(ByVal paramsGUID As String, ByVal schemeGUID As String, ByVal active As Integer, ByVal paramsType As AutoprovConsts.ParamsTypes, ByVal lcid As String, ByVal params As String, ByVal messageType As Integer, ByVal deleted As Integer, ByVal saveDeleted As Boolean) As Boolean
 
             Dim SQLstatement As String = ""
             If (paramsType = AutoprovConsts.ParamsTypes.tParams And active = 1) Then
                 SQLstatement = String.Format("UPDATE {0} SET active=0 WHERE SchemeGUID='{1}' AND ParamsType={2}",
-                   DB.GetTableName(AutoprovConsts.dbTables.contacts_params), Common.SqlEscape(schemeGUID), CInt(paramsType))
+                   DB.GetTableName(AutoprovConsts.dbTables.ninja_params), Common.SqlEscape(schemeGUID), CInt(paramsType))
                 SQL2.ExecuteCommand(SQLstatement)
             End If
 
@@ -1769,12 +1769,12 @@ Public Class Queries2
             sqlArr.Add(New SQL2.FieldValue("messageType", messageType))
             If (saveDeleted) Then sqlArr.Add(New SQL2.FieldValue("Deleted", deleted))
 
-            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.contacts_params), sqlArr, "GUID", paramsGUID, False)
+            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.ninja_params), sqlArr, "GUID", paramsGUID, False)
         End Function
 
         Public Shared Function getParams_DT(ByVal schemeGUID As String, ByVal paramsType As AutoprovConsts.ParamsTypes, ByVal deletedParams As Boolean) As DataTable
             Dim SQLstatement As String = ""
-            SQLstatement = "SELECT * FROM " + DB.GetTableName(AutoprovConsts.dbTables.contacts_params)
+            SQLstatement = "SELECT * FROM " + DB.GetTableName(AutoprovConsts.dbTables.ninja_params)
             SQLstatement = SQLstatement & " WHERE paramsType=" & CInt(paramsType)
             If (schemeGUID > "") Then SQLstatement = SQLstatement & " AND SchemeGUID='" & Common.SqlEscape(schemeGUID) & "'"
             If (deletedParams) Then SQLstatement = SQLstatement & " AND Deleted=0"
@@ -1867,7 +1867,7 @@ Public Class Queries2
 
     Public Class Messages
 
-        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_messages)
+        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_messages)
 
         Public Shared Function Save(ByVal messageGUID As String, ByVal active As Integer, ByVal messageType As Integer, ByVal LCID As String, ByVal messageId As Integer, ByVal messageXML As String, _
                 ByVal deleted As Integer, ByVal saveDeleted As Boolean) As Boolean
@@ -1961,7 +1961,7 @@ Public Class Queries2
 
     Public Class Forms
 
-        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_forms)
+        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_forms)
 
         Public Shared Function Save(ByVal formGUID As String, ByVal isActive As Integer, ByVal formType As AutoprovConsts.FormType, ByVal description As String, ByVal content As String, ByVal width As Integer, ByVal height As Integer, ByVal positioning As Integer) As Boolean
             Dim sqlArr As New ArrayList
@@ -1990,7 +1990,7 @@ Public Class Queries2
 
     Public Class Logs
 
-        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.log_loginrequest)
+        Private Shared tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_logs)
 
         Public Shared Function getLogs(ByVal schemeGUID As String, ByVal accountGUID As String, ByVal agentIsSuperAdmin As Boolean, ByVal agentSchemes As ArrayList) As DataTable
             Dim fieldNames As String = "schemeGUID, accountGUID, reqLIC, reqLCID, LicenseKey, VersionID, WindowsUser, LocalIP, reqDisplayName, reqUsername, reqAuthUsername, reqPassword, reqIntUsername, reqIntPassword, errorIndex, CreatedDate"
@@ -2004,7 +2004,7 @@ Public Class Queries2
             DT.Columns.Add(New DataColumn("Scheme", GetType(String)))
             DT.Columns.Add(New DataColumn("foundAccount", GetType(Boolean)))
 
-            Dim DT_Schemes As DataTable = SQL2.GetDataTable("SELECT GUID, Description FROM " & DB.GetTableName(AutoprovConsts.dbTables.contacts_schemes))
+            Dim DT_Schemes As DataTable = SQL2.GetDataTable("SELECT GUID, Description FROM " & DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes))
             For Each DR As DataRow In DT.Rows
                 If (schemeGUID = "" AndAlso DR("schemeGUID") > "") Then
                     Dim DRS As DataRow() = DT_Schemes.Select("GUID='" & DR("schemeGUID") & "'")
@@ -2038,7 +2038,7 @@ Public Class Queries2
 
             'select logs for last 60 minutes
             Dim sqlSelect As New Text.StringBuilder
-            sqlSelect.AppendFormat("SELECT PollDate, LICID, SchemeGUID FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.polling_pollrequests))
+            sqlSelect.AppendFormat("SELECT PollDate, LICID, SchemeGUID FROM {0}", DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_requests))
             If dbTypeOfThisSystem = SQL2.dbTypes.MySql Then
                 sqlSelect.AppendFormat(" WHERE PollDate>'{0}'", HelpersBrileVia.Common.MySqlDate(Date.Now.AddMinutes(-60), True))
             ElseIf dbTypeOfThisSystem = SQL2.dbTypes.OleDb Then
@@ -2075,7 +2075,7 @@ Public Class Queries2
     Public Class Files
 
         Public Shared Function GetFiles(ByVal schemeGUID As String, ByVal getFileBytes As Boolean) As DataTable
-            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_schememediafiles)
+            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_files)
             Dim fieldNames As String = "GUID, FileName, FileSize"
             If getFileBytes Then fieldNames = fieldNames & ", FileBytes"
             Dim where As String = String.Format("SchemeGUID='{0}'", Common.SqlEscape(schemeGUID))
@@ -2083,20 +2083,20 @@ Public Class Queries2
         End Function
 
         Public Shared Function GetFile(ByVal fileGUID As String) As DataRow
-            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_schememediafiles)
+            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_files)
             Return SQL2.SELECT_ROW_FROM_TABLE(tableName, fileGUID, "GUID", "")
 
         End Function
 
         Public Shared Function FileExists(ByVal schemeGUID As String, ByVal fileName As String) As Boolean
-            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_schememediafiles)
+            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_files)
             Dim strWhere As String = String.Format("SchemeGUID='{0}' AND FileName='{1}'", Common.SqlEscape(schemeGUID), Common.SqlEscape(fileName))
             Dim cntFiles As Integer = SQL2.SELECT_COUNT_FROM_TABLE(tableName, strWhere)
             Return (cntFiles > 0)
         End Function
 
         Public Shared Function SaveFile(ByVal schemeGUID As String, ByVal fileName As String, ByVal fileSize As Double, ByVal fileBytes As Byte()) As Boolean
-            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.contacts_schememediafiles)
+            Dim tableName As String = db.GetTableName(AutoprovConsts.dbTables.ninja_files)
 
             Dim arr As New ArrayList
             arr.Add(New SQL2.FieldValue("SchemeGUID", schemeGUID))
@@ -2116,24 +2116,24 @@ Public Class Queries2
 
     Public Class Settings
 
-        Public Shared Function SaveSetting(ByVal settingType As AutoprovConsts.Intern.SettingType, ByVal settingValue As String, ByVal settingData As Byte()) As Boolean
+        Public Shared Function SaveSetting(ByVal settingType As AutoprovConsts.Intern.SettingType, ByVal settingValue As String, Optional ByVal settingData As Byte() = Nothing) As Boolean
             Dim arr As New ArrayList
             arr.Add(New SQL2.FieldValue("settingType", CInt(settingType)))
             arr.Add(New SQL2.FieldValue("settingName", [Enum].GetName(GetType(AutoprovConsts.Intern.SettingType), settingType)))
             arr.Add(New SQL2.FieldValue("settingValue", settingValue))
             If (Not settingData Is Nothing) Then arr.Add(New SQL2.FieldValue("settingData", settingData))
 
-            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.config_settings), arr, "settingType", CInt(settingType), False)
+            Return SQL2.SaveRow(DB.GetTableName(AutoprovConsts.dbTables.ninja_app_settings), arr, "settingType", CInt(settingType), False)
         End Function
 
         Public Shared Function GetSettingValue(ByVal settingType As AutoprovConsts.Intern.SettingType) As String
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.config_settings)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_app_settings)
             Dim where As String = String.Format("SettingType={0}", CInt(settingType))
             GetSettingValue = SQL2.SELECT_SCALAR_FROM_TABLE(tableName, "settingValue", where, GetType(String))
         End Function
 
         Public Shared Function GetSettingData(ByVal settingType As AutoprovConsts.Intern.SettingType) As Byte()
-            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.config_settings)
+            Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_app_settings)
             Dim where As String = String.Format("SettingType={0}", CInt(settingType))
             GetSettingData = SQL2.SELECT_SCALAR_FROM_TABLE(tableName, "settingData", where, GetType(Byte()))
         End Function
@@ -2146,7 +2146,7 @@ Public Class Queries2
 
     Public Class PollStats
 
-        Private Shared _tableName As String = DB.GetTableName(AutoprovConsts.dbTables.lic_licensePollCounter)
+        Private Shared _tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_counter)
 
         Public Shared Function GetPollStats(ByVal schemeGUID As String, ByVal periodStart As Date) As DataTable
             Dim dbTypeOfThisSystem As SQL2.dbTypes = SQL2.GetDbType
@@ -2255,10 +2255,10 @@ Public Class Queries2
 
     Public Class Licensing
 
-        Private Shared _dbTable_keysLicenseCodes As String = DB.GetTableName(AutoprovConsts.dbTables.keys_licensecodes)
-        Private Shared _dbTable_keysLicenseCodesPhoneIDs As String = DB.GetTableName(AutoprovConsts.dbTables.keys_licensecodes_phoneids)
-        Private Shared _dbTable_keysLicenseCodesParams As String = DB.GetTableName(AutoprovConsts.dbTables.keys_licensecodes_params)
-        Private Shared _dbTable_keysLicenseCodesLogs As String = DB.GetTableName(AutoprovConsts.dbTables.keys_licensecodes_logs)
+        Private Shared _dbTable_keysLicenseCodes As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
+        Private Shared _dbTable_keysLicenseCodesPhoneIDs As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids)
+        Private Shared _dbTable_keysLicenseCodesParams As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_params)
+        Private Shared _dbTable_keysLicenseCodesLogs As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_logs)
 
         Public Shared Function GetLicenseKeys(ByRef Count As Integer, ByVal dmLicenseKeys As String, ByVal dmPhoneIDs As String, ByVal dmLogs As String, ByVal dmSchemes As String, ByVal filter As Structures.Licensing.Filter) As DataSet
             Dim DS As New DataSet

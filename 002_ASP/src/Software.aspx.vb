@@ -48,8 +48,8 @@ Partial Class editor_system_software
         vars = CType(Session("SessionVariables"), SessionVars)
         If vars Is Nothing OrElse vars.agent.GUID = "" Then Response.Redirect("../../editor/builder/error.aspx")
         'agent rights
-        _rightShow = HasRight(vars.agent, PredefinedRights.SYSTEM_software_show)
-        _rightEdit = HasRight(vars.agent, PredefinedRights.SYSTEM_software_edit)
+        _rightShow = HasRight(vars.agent, Consts.Rights.Software_Show)
+        _rightEdit = HasRight(vars.agent, Consts.Rights.Software_Edit)
         HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
         'license
         _license = CType(Application("Application_License"), HelpersAutoprov.XLicense.Lic)
@@ -75,43 +75,42 @@ Partial Class editor_system_software
 #Region " *** PAGE METHODS *** "
     Private Sub LoadLabels()
         Dim _s As String, _sGroup As String = ""
-        With HelpersBrileVia.Resources.GetResourceManager(vars.Language)
-            _sGroup = "editor_builder_system_software"
-            Dim _sSubGroup As String = ""
-            _s = .GetString(_sGroup, _sSubGroup, 1, False)
-            'grid labels
-            .SetGridStrings(_s, _t_addNew, _t_edit, "", "", _t_delete, _a_delete, _t_restore, _t_remove, _a_remove,
-                            _t_setActivated, _t_setDesactivated, _a_dataSaved, _t_noRecords)
-            'general labels
-            _t_dialogOK = .GetGeneralString(HelpersBrileVia.Resources.GeneralStrings.OK, "", True)
-            _t_dialogCancel = .GetGeneralString(HelpersBrileVia.Resources.GeneralStrings.Cancel, "", True)
-            'page labels
-            _t_pageTitle = .GetString(_sGroup, _sSubGroup, 2, True)
-            .GetControlString(_sGroup, _sSubGroup, True, lbl_brand0_info)
-            .GetControlString(_sGroup, _sSubGroup, True, lbl_brand1_info)
-            .GetControlString(_sGroup, _sSubGroup, True, lbl_brand0_scheme)
-            .GetControlString(_sGroup, _sSubGroup, True, lbl_brand1_scheme)
-            _t_downloadInfoEnabled = .GetString(_sGroup, _sSubGroup, 4, True)
-            _t_downloadInfoDisabled = .GetString(_sGroup, _sSubGroup, 5, True)
-            _t_downloadInfoDisabledLicence = .GetString(_sGroup, _sSubGroup, 6, True)
-            _a_updateSoftware = .GetString(_sGroup, _sSubGroup, 7)
-            _a_noSchemeFound = .GetString(_sGroup, _sSubGroup, 8, True)
-            _t_updateSuccessful = .GetString(_sGroup, _sSubGroup, 9, True)
-            _a_noSoftwareFound = .GetString(_sGroup, _sSubGroup, 10, True)
-            _a_selectScheme = .GetString(_sGroup, _sSubGroup, 11, True)
-            _a_softwareGeneratedFormat = .GetString(_sGroup, _sSubGroup, 14, True)
-            'section: LoadGrid
-            _t_select = .GetString(_sGroup, _sSubGroup, 15, True)
-            _t_setup = .GetString(_sGroup, _sSubGroup, 16)
-            'rest
-            _t_formatEmptyDownloadFrom = .GetString(_sGroup, _sSubGroup, 21)
-            _t_formatCouldNotSaveFileOn = .GetString(_sGroup, _sSubGroup, 22)
-            _t_downloadTemplateNotEnabledDueToLicenseDate = .GetString(_sGroup, _sSubGroup, 31)
-            _t_downloadTemplateNotEnabledDueToLicenseDate2 = .GetString(_sGroup, _sSubGroup, 32)
-            _t_formatFileInfoLocal = .GetString(_sGroup, _sSubGroup, 36)
-            _t_formatFileInfoOnline = .GetString(_sGroup, _sSubGroup, 37)
-            _t_formatFileInfoActualSoftware = .GetString(_sGroup, _sSubGroup, 38)
-        End With
+        Dim rm As System.Resources.ResourceManager = HelpersBrileVia.Resources.GetResourceManager(vars.Language)
+        _sGroup = "editor_builder_system_software"
+        Dim _sSubGroup As String = ""
+        _s = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 1, False)
+        'grid labels
+        HelpersBrileVia.Resources.SetGridStrings(rm, _s, _t_addNew, _t_edit, "", "", _t_delete, _a_delete, _t_restore, _t_remove, _a_remove,
+                        _t_setActivated, _t_setDesactivated, _a_dataSaved, _t_noRecords)
+        'general labels
+        _t_dialogOK = HelpersBrileVia.Resources.GetGeneralString(rm, HelpersBrileVia.Resources.GeneralStrings.OK, "", True)
+        _t_dialogCancel = HelpersBrileVia.Resources.GetGeneralString(rm, HelpersBrileVia.Resources.GeneralStrings.Cancel, "", True)
+        'page labels
+        _t_pageTitle = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 2, True)
+        HelpersBrileVia.Resources.GetControlString(rm, _sGroup, _sSubGroup, True, lbl_brand0_info)
+        HelpersBrileVia.Resources.GetControlString(rm, _sGroup, _sSubGroup, True, lbl_brand1_info)
+        HelpersBrileVia.Resources.GetControlString(rm, _sGroup, _sSubGroup, True, lbl_brand0_scheme)
+        HelpersBrileVia.Resources.GetControlString(rm, _sGroup, _sSubGroup, True, lbl_brand1_scheme)
+        _t_downloadInfoEnabled = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 4, True)
+        _t_downloadInfoDisabled = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 5, True)
+        _t_downloadInfoDisabledLicence = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 6, True)
+        _a_updateSoftware = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 7, False)
+        _a_noSchemeFound = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 8, True)
+        _t_updateSuccessful = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 9, True)
+        _a_noSoftwareFound = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 10, True)
+        _a_selectScheme = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 11, True)
+        _a_softwareGeneratedFormat = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 14, True)
+        'section: LoadGrid
+        _t_select = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 15, True)
+        _t_setup = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 16, False)
+        'rest
+        _t_formatEmptyDownloadFrom = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 21, False)
+        _t_formatCouldNotSaveFileOn = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 22, False)
+        _t_downloadTemplateNotEnabledDueToLicenseDate = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 31, False)
+        _t_downloadTemplateNotEnabledDueToLicenseDate2 = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 32, False)
+        _t_formatFileInfoLocal = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 36, False)
+        _t_formatFileInfoOnline = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 37, False)
+        _t_formatFileInfoActualSoftware = HelpersBrileVia.Resources.GetString(rm, _sGroup, _sSubGroup, 38, False)
     End Sub
 
     Private Sub LoadAjax()
@@ -330,7 +329,7 @@ Partial Class editor_system_software
             InfoBox.ShowInfobox(_a_selectScheme, InfoBox.InfoBoxType.Warning)
             _isOK = False
         Else
-            schemeRow = Queries2.Common.GetDataRow(AutoprovConsts.dbTables.Schemes, schemeGUID, "GUID")
+            schemeRow = Queries2.Common.GetDataRow(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, "GUID")
             If schemeRow Is Nothing Then
                 InfoBox.ShowInfobox(_a_noSchemeFound, InfoBox.InfoBoxType.Warning)
                 _isOK = False

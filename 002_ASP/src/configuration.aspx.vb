@@ -290,7 +290,7 @@ Partial Class editor_system_configuration
     Dim fsFullPath As String = fsBasePath & fsPath & "LogoBig.jpg"
     Dim fsFile As New System.IO.FileInfo(fsFullPath)
     'delete setting from db
-    Queries2.Common.DELETE_FROM_TABLE("page_configuration.img_RemoveLogoBig_Click()", AutoprovConsts.dbTables.settings, AutoprovConsts.Intern.SettingType.layoutLogoBig, "SettingType")
+    Queries2.Common.DELETE_FROM_TABLE("page_configuration.img_RemoveLogoBig_Click()", AutoprovConsts.dbTables.ninja_app_settings, AutoprovConsts.Intern.SettingType.layoutLogoBig, "SettingType")
     If fsFile.Exists Then
       fsFile.Delete()
       'file could not exist because of session timeout or manicured backend workings

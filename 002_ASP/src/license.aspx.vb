@@ -68,7 +68,7 @@ Partial Class editor_system_license
                               ByVal e As System.EventArgs _
                               ) Handles Me.Unload
 
-        If vars IsNot Nothing Then Session("Variables") = vars
+        If vars IsNot Nothing Then Session("SessionVariables") = vars
     End Sub
 
     Private Sub LoadJS()

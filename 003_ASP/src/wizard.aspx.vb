@@ -100,7 +100,7 @@ Partial Class editor_wizard_wizard
 			Application.Lock()
 			' The lock keeps other requests from touching application state while the list is
 			' swapped in.
-			Application.Set("AppDbConnections", oDbConnections)
+			Application.Set("AppDbConnections", oDbConnections.Cast(Of DB_Connection).ToList)
 			Application.UnLock()
 
 			' Redirect to the user/password login

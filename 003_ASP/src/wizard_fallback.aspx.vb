@@ -196,7 +196,7 @@ Partial Class editor_wizard_wizard_fallback
 			Application.Lock()
 			' The lock keeps concurrent requests from reading or writing application state while
 			' the list is replaced.
-			Application.Set("AppDbConnections", oDbConnections)
+			Application.Set("AppDbConnections", oDbConnections.Cast(Of DB_Connection).ToList)
 			Application.UnLock()
 
 			' Redirect to the user/password login

@@ -33,12 +33,12 @@ Partial Class editor_licensing_licenseCalculation
     ''' </summary>
     Private Class DBTables
 
-        Friend Shared requestCustomers As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.requestCustomers)
-        Friend Shared requestHistory As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.requestHistory)
-        Friend Shared requestCalculation As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.requestCalculation)
-        Friend Shared requestCalculationHardcopy As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.requestCalculationHardcopy)
-        Friend Shared requestCalculationUpdates As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.requestCalculationUpdates)
-        Friend Shared requestCalculationCancellations As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.requestCalculationCancellations)
+        Friend Shared requestCustomers As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_customers)
+        Friend Shared requestHistory As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_history)
+        Friend Shared requestCalculation As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation)
+        Friend Shared requestCalculationHardcopy As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_hardcopy)
+        Friend Shared requestCalculationUpdates As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_updates)
+        Friend Shared requestCalculationCancellations As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_cancellations)
 
     End Class
 
@@ -64,8 +64,8 @@ Partial Class editor_licensing_licenseCalculation
         With vars.agent
             ' Each right needs both the licensing feature in the application licence and the
             ' agent's page right.
-            _rightShow = _license.Licensing.Enabled And PageRights.HasRight(vars.agent, PageRights.AutoprovPages.licensing_licenseCalculation_show)
-            _rightEdit = _license.Licensing.Enabled And PageRights.HasRight(vars.agent, PageRights.AutoprovPages.licensing_licenseCalculation_edit)
+            _rightShow = _license.Licensing.Enabled And PageRights.HasRight(vars.agent, Consts.Rights.LicenseCalculation_Show)
+            _rightEdit = _license.Licensing.Enabled And PageRights.HasRight(vars.agent, Consts.Rights.LicenseCalculation_Edit)
             PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
 
             _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsMelvaRexSuperAdmin(_license.customerGUID, .AgentType)

@@ -27,10 +27,10 @@ Partial Class editor_phone_params_brandFiles
             End If
 
             ' check rights
-            PageRights.HasPageRights(vars.agent, Rights.SchemeFiles, Rights.SchemeFilesEdit, "You are not allowed to see this page!")
+            PageRights.HasPageRights(vars.agent, Rights.BrandFile_Show, Rights.BrandFile_Edit, "You are not allowed to see this page!")
 
             ' set rights
-            _rightEdit = PageRights.HasRight(vars.agent, Rights.SchemeFilesEdit)
+            _rightEdit = PageRights.HasRight(vars.agent, Rights.BrandFile_Edit)
 
             ' load lng
             LoadLabels()
@@ -252,7 +252,7 @@ Partial Class editor_phone_params_brandFiles
 
             Case _c_Delete
                 If _rightEdit Then
-                    ok = Queries2.Common.DELETE_FROM_TABLE("page_BrandFiles.rGrid_ItemCommand()", dbTables.SchemeFiles, PK, _i_GUID)
+                    ok = Queries2.Common.DELETE_FROM_TABLE("page_BrandFiles.rGrid_ItemCommand()", dbTables.ninja_files, PK, _i_GUID)
                 End If
 
             Case _c_download

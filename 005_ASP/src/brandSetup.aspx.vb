@@ -482,7 +482,7 @@ Public Class editor_phone_params_brandSetup
         Dim schemeGUID As String = hid_SchemeGUID.Value
 
         ' The scheme is looked up by its GUID column. A missing row returns False to the caller.
-        schemeRow = Queries2.Common.GetDataRow(dbTables.Schemes, schemeGUID, "GUID")
+        schemeRow = Queries2.Common.GetDataRow(dbTables.ninja_schemes, schemeGUID, "GUID")
 
         If schemeRow Is Nothing Then
             HelpersBrileVia.Scripts.SetInnerHTML(val_Link.ClientID, "Can not find scheme in the DB!", "alertRed", False, 0)

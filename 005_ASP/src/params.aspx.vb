@@ -55,8 +55,8 @@ Partial Class editor_phone_params_params
             If vars Is Nothing OrElse vars.agent.GUID = "" Then Response.Redirect("../../editor/builder/error.aspx")
 
             With vars.agent
-                _rightShow = PageRights.HasRight(vars.agent, Consts.Rights.View_Enums.Show_GlobalSet__Params)
-                _rightEdit = PageRights.HasRight(vars.agent, Consts.Rights.View_Enums.Edit_GlobalSet__Params)
+                _rightShow = PageRights.HasRight(vars.agent, Consts.Rights.Params_Show)
+                _rightEdit = PageRights.HasRight(vars.agent, Consts.Rights.Params_Edit)
 
                 PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
             End With
@@ -280,7 +280,7 @@ Partial Class editor_phone_params_params
                 End If
 
             Case _c_Delete
-                ok = Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.Params, AccessTypeGUID, _i_GUID)
+                ok = Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.ninja_params, AccessTypeGUID, _i_GUID)
         End Select
         ' The grid is reloaded and confirmed only after success. A failed save or delete shows no
         ' message.

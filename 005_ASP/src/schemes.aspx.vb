@@ -3,13 +3,6 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports Telerik.Web.UI
 
-Imports Consts = Libraries.HelpersBrileVia.Consts
-Imports HelpersBrileVia = Libraries.HelpersBrileVia
-Imports HelpersLanbeVia = Libraries.HelpersLanbeVia
-Imports HelpersAutoprov = Libraries.HelpersAutoprov
-Imports AutoprovConsts = Libraries.AutoprovConsts
-Imports Helpers = Libraries.Helpers
-Imports Queries2 = Libraries.DBqueries.Queries2
 
 Partial Class editor_phone_params_schemes
   Inherits System.Web.UI.Page
@@ -132,8 +125,8 @@ Partial Class editor_phone_params_schemes
       Response.Redirect("../../editor/builder/error.aspx")
     End If
     With vars.agent
-      _rightShow = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Scheme_Show)
-      _rightEdit = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Scheme_Edit)
+      _rightShow = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Scheme_Show)
+      _rightEdit = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Scheme_Edit)
       'test the access variables:
       HelpersBrileVia.PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
       _license = Application("Application_License")
@@ -156,7 +149,7 @@ Partial Class editor_phone_params_schemes
 
   Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
     If Me.vars IsNot Nothing Then
-      Session("Variables") = Me.vars
+      Session("SessionVariables") = Me.vars
     End If
   End Sub
 
@@ -397,13 +390,13 @@ Partial Class editor_phone_params_schemes
     HelpersLanbeVia.RadGrid.ImgURLEdit = "ico16_edit.png"
     HelpersLanbeVia.RadGrid.ImgURLUpdate = "ico16_update.png"
     HelpersLanbeVia.RadGrid.ImgURLCancel = "ico16_cancel.png"
-    Dim rightParams = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Params_Show)
-    Dim rightParamsEditor = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Params_Editor)
-    Dim rightAccounts = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Account_Show)
-    Dim rightLogs = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Logs_Show)
-    Dim showBrandSetup = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Setup_Show)
-    Dim ShowBrandFiles = HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.BrandFile_Show)
-    Dim showContacts As Boolean = _enableContacts And HelpersBrileVia.PageRights.HasRight(vars.agent, AutoprovConsts.PageRights.Contact_Show)
+    Dim rightParams = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Params_Show)
+    Dim rightParamsEditor = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Params_Editor)
+    Dim rightAccounts = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Account_Show)
+    Dim rightLogs = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Logs_Show)
+    Dim showBrandSetup = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Software_Show)
+    Dim ShowBrandFiles = HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.BrandFile_Show)
+    Dim showContacts As Boolean = _enableContacts And HelpersBrileVia.PageRights.HasRight(vars.agent, Consts.Rights.Contact_Show)
     Dim enablePollReload, enableBrands, allowFallbackURL, enableFetchUrlSequence As Boolean
     enablePollReload = _license.activatePollTimer
     allowFallbackURL = _license.allowDisablePolling
@@ -843,9 +836,9 @@ Partial Class editor_phone_params_schemes
       Case _commToggleBrand
         performRebind = Queries2.Schemes.ToggleIsBrand(schemeGUID)
       Case _commDelete
-        performRebind = Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.tScheme, schemeGUID, _i_GUID)
+        performRebind = Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, _i_GUID)
       Case _commRestore
-        performRebind = Queries2.Common.SetAsRestored(AutoprovConsts.dbTables.tScheme, schemeGUID, _i_GUID)
+        performRebind = Queries2.Common.SetAsRestored(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, _i_GUID)
       Case _commRemove
         performRebind = Queries2.Schemes.RemoveScheme(schemeGUID)
     End Select
@@ -917,10 +910,10 @@ Partial Class editor_phone_params_schemes
     Catch
     End Try
     If phoneId = "" Then errors.Add(_e_emptyPhoneID)
-    If Queries2.Common.ExistingValue(schemeGUID, AutoprovConsts.dbTables.tScheme, _i_Description, schemeDesc, GetType(String)) Then
+    If Queries2.Common.ExistingValue(schemeGUID, AutoprovConsts.dbTables.ninja_schemes, _i_Description, schemeDesc, GetType(String)) Then
       errors.Add(_e_existingDescription)
     End If
-    If Queries2.Common.ExistingValue(schemeGUID, AutoprovConsts.dbTables.tScheme, _i_phoneId, phoneId, GetType(String)) Then
+    If Queries2.Common.ExistingValue(schemeGUID, AutoprovConsts.dbTables.ninja_schemes, _i_phoneId, phoneId, GetType(String)) Then
       errors.Add(_e_existingPhoneId)
     End If
     If errors.Count = 0 Then

@@ -10,12 +10,12 @@ Partial Class temp_dev_calculation
     Inherits System.Web.UI.Page
 
     ' QUERIES
-    Private dbt_schemes As String = DB.GetTableName(AutoprovConsts.dbTables.licensing_schemes)
-    Private dbt_requestCustomers As String = DB.GetTableName(AutoprovConsts.dbTables.request_data_customers)
-    Private dbt_requestLicense As String = DB.GetTableName(AutoprovConsts.dbTables.request_data_license)
-    Private dbt_requestHistory As String = DB.GetTableName(AutoprovConsts.dbTables.request_data_history)
-    Private dbt_requestCalculation As String = DB.GetTableName(AutoprovConsts.dbTables.request_data_calculation)
-    Private dbt_requestCalculationHardcopy As String = DB.GetTableName(AutoprovConsts.dbTables.request_calc_hardcopy)
+    Private dbt_schemes As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
+    Private dbt_requestCustomers As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_customers)
+    Private dbt_requestLicense As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license)
+    Private dbt_requestHistory As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_history)
+    Private dbt_requestCalculation As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation)
+    Private dbt_requestCalculationHardcopy As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_hardcopy)
 
     Protected Sub Page_Init(sender As Object, e As EventArgs) Handles Me.Init
         Dim pdfGUID As String = Request.QueryString("pdf")

@@ -23,9 +23,9 @@ Public Class INI
         Public Const app_init As String = "1"
         Public Const app_check_db As String = "1"
 
-        Public Const oledb_file_path As String = "c:\NinjaAutoprovAppData\NinjaAutoprov.mdb"
-        Public Const sqlite_database_path As String = "c:\NinjaAutoprovAppData\NinjaAutoprov.db3"
-        Public Const apr_template_file_path As String = "c:\xwcg\xwcg_template.apr"
+        Public Shared ReadOnly oledb_file_path As String = Path.Combine(AppDataFolder, "NinjaAutoprov.mdb")
+        Public Shared ReadOnly sqlite_database_path As String = Path.Combine(AppDataFolder, "NinjaAutoprov.db3")
+        Public Shared ReadOnly apr_template_file_path As String = Path.Combine(XwcgFolder, "xwcg_template.apr")
         Public Const use_crypted_incoming_params As Integer = 1
 
         Public Const auto_backup As Integer = 0
@@ -39,8 +39,33 @@ Public Class INI
         Public Const poll_counter_timer As Integer = 120
     End Class
 
+    ''' <summary>
+    ''' The data folder (settings, licence, logs, setups), ending with a path separator: the
+    ''' appSettings value "NinjaAutoprovAppData", a relative one taken from the application's base
+    ''' folder, or C:\NinjaAutoprovAppData\ when the setting is absent.
+    ''' </summary>
+    Public Shared ReadOnly Property AppDataFolder As String
+        Get
+            Dim folder As String = System.Configuration.ConfigurationManager.AppSettings("NinjaAutoprovAppData")
+            If folder Is Nothing Then Return "C:\NinjaAutoprovAppData\"
+            folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, folder)
+            Return folder.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The folder of the APR templates: C:\xwcg\, or the sub-folder "xwcg" of AppDataFolder when
+    ''' the data folder is set.
+    ''' </summary>
+    Public Shared ReadOnly Property XwcgFolder As String
+        Get
+            If System.Configuration.ConfigurationManager.AppSettings("NinjaAutoprovAppData") Is Nothing Then Return "c:\xwcg\"
+            Return Path.Combine(AppDataFolder, "xwcg") & Path.DirectorySeparatorChar
+        End Get
+    End Property
+
     Public Shared Function GetIniFilePath() As String
-        Dim strLogFilePath As String = "C:\NinjaAutoprovAppData\config.ini"
+        Dim strLogFilePath As String = Path.Combine(AppDataFolder, "config.ini")
 
         Return strLogFilePath
     End Function
@@ -52,14 +77,14 @@ Public Class INI
     Public Shared Function GetValue(ByVal varType As VarTypes, ByVal defaultValue As String) As String
         Dim result As String = ""
 
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New System.Xml.XmlDocument
         xmlDoc.XmlResolver = Nothing
         Try
             Dim iniPath As String = GetIniFilePath()
             xmlDoc.Load(iniPath)
 
             Dim varName As String = [Enum].GetName(GetType(VarTypes), varType)
-            Dim xNode As Xml.XmlElement = DirectCast(xmlDoc.DocumentElement.SelectSingleNode("/NinjaAutoprov/" & varName), Xml.XmlElement)
+            Dim xNode As System.Xml.XmlElement = DirectCast(xmlDoc.DocumentElement.SelectSingleNode("/NinjaAutoprov/" & varName), System.Xml.XmlElement)
 
             If xNode Is Nothing Then
                 SetValue(varType, defaultValue)
@@ -87,7 +112,7 @@ Public Class INI
     ''' "&lt;" makes this throw. Returns True or throws.
     ''' </summary>
     Public Shared Function SetValue(ByVal varType As VarTypes, ByVal value As String) As Boolean
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New System.Xml.XmlDocument
         xmlDoc.XmlResolver = Nothing
         Dim iniPath As String = GetIniFilePath()
         Try
@@ -102,8 +127,8 @@ Public Class INI
             End Try
             File.Delete(iniPath)
 
-            Dim xmlTW As New Xml.XmlTextWriter(iniPath, System.Text.Encoding.UTF8)
-            xmlTW.Formatting = Xml.Formatting.Indented
+            Dim xmlTW As New System.Xml.XmlTextWriter(iniPath, System.Text.Encoding.UTF8)
+            xmlTW.Formatting = System.Xml.Formatting.Indented
             xmlTW.Indentation = 2
             xmlTW.WriteStartDocument(True)
             xmlTW.WriteStartElement("NinjaAutoprov")
@@ -114,9 +139,9 @@ Public Class INI
             xmlDoc.Load(iniPath)
         End Try
 
-        Dim varElement As Xml.XmlElement
+        Dim varElement As System.Xml.XmlElement
         Dim varName As String = [Enum].GetName(GetType(VarTypes), varType)
-        Dim xNode As Xml.XmlElement = DirectCast(xmlDoc.DocumentElement.SelectSingleNode("/NinjaAutoprov/" & varName), Xml.XmlElement)
+        Dim xNode As System.Xml.XmlElement = DirectCast(xmlDoc.DocumentElement.SelectSingleNode("/NinjaAutoprov/" & varName), System.Xml.XmlElement)
         If xNode Is Nothing Then
             varElement = xmlDoc.CreateElement(varName)
             varElement.InnerXml = value
@@ -141,7 +166,7 @@ Public Class INI
     ''' element is removed and saved here, so later calls do nothing.
     ''' </summary>
     Public Shared Sub TranslateConfigINI()
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New System.Xml.XmlDocument
         xmlDoc.XmlResolver = Nothing
         Dim iniPath As String = GetIniFilePath()
         Try
@@ -151,7 +176,7 @@ Public Class INI
         End Try
 
         Dim varName As String = [Enum].GetName(GetType(VarTypesOLD), VarTypesOLD.APP_INITIALIZED)
-        Dim xNode As Xml.XmlElement = DirectCast(xmlDoc.DocumentElement.SelectSingleNode("/NinjaAutoprov/" & varName), Xml.XmlElement)
+        Dim xNode As System.Xml.XmlElement = DirectCast(xmlDoc.DocumentElement.SelectSingleNode("/NinjaAutoprov/" & varName), System.Xml.XmlElement)
 
         If xNode Is Nothing Then Exit Sub
 
@@ -188,7 +213,7 @@ Public Class INI
             End If
 
             Dim tmp_dbConnections As New ArrayList
-            tmp_dbConnections.Add(New SQL2.DB_Connection(0, Common.NewGUID(32), dbtype, [cstr]))
+            tmp_dbConnections.Add(New SQL2.DB_Connection(0, HelpersBrileVia.Common.NewGUID(32), dbtype, [cstr]))
 
             SQL2.SaveDbConnections(GetIniFilePath, "NinjaAutoprov", tmp_dbConnections)
         End If
@@ -198,12 +223,12 @@ Public Class INI
     ''' Returns the element's InnerXml and removes it from the in-memory document; the caller must
     ''' save. Returns "" when the element is absent or on any error.
     ''' </summary>
-    Private Shared Function GetOldNodeValue(ByVal xmlRoot As Xml.XmlElement, ByVal varType As VarTypesOLD) As String
+    Private Shared Function GetOldNodeValue(ByVal xmlRoot As System.Xml.XmlElement, ByVal varType As VarTypesOLD) As String
         Dim result As String = ""
 
         Try
             Dim varName As String = [Enum].GetName(GetType(VarTypesOLD), varType)
-            Dim xNode As Xml.XmlElement = DirectCast(xmlRoot.SelectSingleNode("/NinjaAutoprov/" & varName), Xml.XmlElement)
+            Dim xNode As System.Xml.XmlElement = DirectCast(xmlRoot.SelectSingleNode("/NinjaAutoprov/" & varName), System.Xml.XmlElement)
 
             If xNode IsNot Nothing Then
                 result = xNode.InnerXml
@@ -231,6 +256,14 @@ Public Class INI
         db_backup_timer = 8
         db_backup_max_count = 9
         poll_counter_timer = 10
+        STARTUP_CONFIGURATION = 11
+        STARTUP_VERIFYDATABASE = 12
+        ConfigurationDone = 13
+        IsSetup = 14
+        Service_State = 15
+        agentAutoBackupActive = 16
+        agentAutoBackupCount = 17
+        agentAutoBackupSync = 18
     End Enum
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Imports AutoprovConsts
+Imports HelpersAutoprov.AutoprovConsts
 Imports System.Text
 Imports System.Web
 Imports HelpersBrileVia
@@ -57,6 +57,8 @@ Public Class Params
     Public Enum paramsListDelimiter
         ParamsSeparator
         LineBreak
+        NewLine = LineBreak
+        tNinjaWebProtocol = LineBreak
     End Enum
 #End Region
 

@@ -1,4 +1,3 @@
-Imports BrileVia.Lists
 
 Partial Public Class Queries
 

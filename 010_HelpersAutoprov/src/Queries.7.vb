@@ -1,8 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
-Imports BrileVia.Lists
 Imports HelpersBrileVia
-Imports Interop.NinjaTools
 
 Partial Public Class Queries
 

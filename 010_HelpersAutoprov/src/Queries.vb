@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports HelpersBrileVia
 Imports System.Web
-Imports XLicense.Enums
+Imports HelpersAutoprov.XLicense.Enums
 
 
 Partial Public Class Queries

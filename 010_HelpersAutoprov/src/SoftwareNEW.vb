@@ -1,11 +1,10 @@
 Imports System.Web
 Imports System.Web.HttpContext
-Imports SydeLix.DAL
+Imports HelpersAutoprov.Params
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Configuration.ConfigurationManager
 Imports System.Security.Cryptography
-Imports OBNOREL.BL
 Imports Chilkat
 
 Public Class SoftwareNEW

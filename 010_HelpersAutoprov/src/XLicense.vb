@@ -2,7 +2,7 @@ Imports HelpersBrileVia.Common
 Imports HelpersBrileVia.InOut
 Imports HelpersBrileVia.XML.XmlBuilder
 Imports HelpersBrileVia.XML
-Imports HelpersNinjaTools
+Imports HelpersAutoprov.HelpersNinjaTools
 Imports System.IO
 Imports System.Xml
 
@@ -12,6 +12,11 @@ Public Class XLicense
         Enum ServerType
             Primary = 0
             Fallback
+            Master = Primary
+            Slave = Fallback
+            JavaFallBackServer = Fallback
+            StreamToPrimary = Fallback
+            redirectOtherServer = Fallback
         End Enum
         Enum LicError
             NotSet = 0
@@ -36,6 +41,10 @@ Public Class XLicense
             NotSet = 0
             Contacts = 1
             ACS_Provisioning = 6
+            ibContacts = Contacts
+            acsActive = ACS_Provisioning
+            ibBlindTransfer = ACS_Provisioning
+            APS = ACS_Provisioning
         End Enum
     End Class
 
@@ -195,7 +204,28 @@ Public Class XLicense
 
         Public Err As Enums.LicError
 
+        ''' <summary>
+        ''' Reads the licence file ("" = licence.lic in the data folder) through ReadLicense;
+        ''' enableUpdateLic rewrites it with this machine as holder. checkCpuId also requires the
+        ''' holder's CPU id among the licence's ones. Any error leaves isValidLicence False and the
+        ''' licence in demo state, with the error in Err.
+        ''' </summary>
+        Public Sub New(enableUpdateLic As Boolean, checkCpuId As Boolean, licenseFilePath As String)
+            If licenseFilePath = "" Then licenseFilePath = Path.Combine(INI.AppDataFolder, "licence.lic")
+            MasterLicenseOnlineCheck = New LicMasterLicenseOnlineCheck
+            Brands = New List(Of LicBrand)
+            PrimaryServers = New List(Of LicPrimaryServer)
+            Params = New List(Of LicParam)
+            Modules = New List(Of LicModule)
+            Licensing = New LicLicensing
+            dalmeTro = New List(Of LicDalmetro)
 
+            ReadLicense(licenseFilePath, enableUpdateLic, forceIsDemo, enableBranding, enableXWCGEchos, licenseDate, customerGUID, cpuID, holderCpuID, saltKey, serverType, serverGUID, enableFallback, seats, allowDisablePolling, activatePollTimer, pollTimer, autoprovURL, fallbackAutoprovURL, AppendIsDemoToPollFetchURL, MasterLicenseOnlineCheck, Brands, PrimaryServers, Params, Modules, Licensing, dalmeTro, Err)
+            If checkCpuId AndAlso Err = Enums.LicError.NotSet AndAlso Not Common.IsValidCpuId(cpuID, holderCpuID) Then Err = Enums.LicError.cpu_id_does_not_match
+
+            isValidLicence = (Err = Enums.LicError.NotSet)
+            isDemoLicense = forceIsDemo Or Not isValidLicence
+        End Sub
     End Class
 
     Public Shared Function ReadLicenseFile(ByRef err As Enums.LicError, licenseFilePath As String) As DataSet
@@ -644,7 +674,7 @@ Public Class XLicense
 
         Dim errmess As String = ""
         Dim filePath As String
-        filePath = "C:\NinjaAutoprovAppData\licence.lic"
+        filePath = Path.Combine(INI.AppDataFolder, "licence.lic")
         WriteTextData(Common.System_GetFilePath(filePath), content, errmess)
 
     End Sub

@@ -3,6 +3,7 @@ Imports System.Web
 Imports HelpersBrileVia.Enums
 
 Public Class Common
+    Inherits HelpersBrileVia.Common
     Public Enum GetAutoprovUrlCaller
         NinjaAutoprov
         NinjaAutoprovEditor
@@ -62,6 +63,10 @@ Public Class Common
     Public Shared Function IsGlobalIPTelSuperAdmin(customerGUID As String, agentType As AgentType) As Boolean
         Dim nextTest As Boolean = (agentType < HelpersBrileVia.Enums.AgentType.megaAdmin)
         Return nextTest And (customerGUID = "www.myprovisioning.de" Or customerGUID = "www.autoprovisioning.com" Or customerGUID = "www.autoprovisioning.de" Or customerGUID = "www.local.devbox.example" Or customerGUID = "7fec1696b10d4e4391bb32060342e503")
+    End Function
+
+    Public Shared Function IsMelvaRexSuperAdmin(customerGUID As String, agentType As AgentType) As Boolean
+        Return IsGlobalIPTelSuperAdmin(customerGUID, agentType)
     End Function
 
 

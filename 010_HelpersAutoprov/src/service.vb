@@ -1,7 +1,6 @@
 Imports HelpersBrileVia
 Imports System.Web.HttpContext
 Imports System.Web
-Imports HelpersBrileVia.Services
 
 Public Class Service
 

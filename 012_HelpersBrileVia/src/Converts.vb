@@ -212,12 +212,12 @@ Public Class Converts
     ''' <param name="addNotSet">Ajouter un index 'NotSet'</param>
     ''' <returns>DataTable</returns>
     ''' <remarks></remarks>
-    Public Shared Function EnumToDataTable(inEnum As Object, addNotSet As Boolean) As Data.DataTable
+    Public Shared Function EnumToDataTable(inEnum As Object, addNotSet As Boolean) As Global.System.Data.DataTable
 
-        Dim outputData As New Data.DataTable
+        Dim outputData As New Global.System.Data.DataTable
 
-        outputData.Columns.Add(New Data.DataColumn("value", GetType(Integer)))
-        outputData.Columns.Add(New Data.DataColumn("name", GetType(String)))
+        outputData.Columns.Add(New Global.System.Data.DataColumn("value", GetType(Integer)))
+        outputData.Columns.Add(New Global.System.Data.DataColumn("name", GetType(String)))
 
         ' inEnum must be an enum Type; it is passed to GetValues and GetName as it is.
         Dim EnumValues As Array = [Enum].GetValues(inEnum)
@@ -234,7 +234,7 @@ Public Class Converts
             ' A member named NotSet, in any case, is dropped unless addNotSet is set. If it is
             ' kept, its name becomes empty, giving a blank choice with the member's value.
             If addNotSet Or EnumName.ToLower <> "notset" Then
-                Dim ItemDT As Data.DataRow = outputData.NewRow()
+                Dim ItemDT As Global.System.Data.DataRow = outputData.NewRow()
 
                 If EnumName.ToLower = "notset" Then
                     EnumName = ""

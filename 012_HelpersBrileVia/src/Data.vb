@@ -208,7 +208,7 @@ Public Class Data
 
 
     Public Shared Function SerializeArrayList(list As ArrayList, typeofListObjects As Type) As String
-        Dim doc As New Xml.XmlDocument
+        Dim doc As New Global.System.Xml.XmlDocument
         Dim types(0) As Type
         types(0) = typeofListObjects
         Dim ser As New XmlSerializer(GetType(ArrayList), types)

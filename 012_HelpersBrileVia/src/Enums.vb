@@ -9,6 +9,9 @@ Public Module Enums
         SuperAdmin = 1
         Agent = 2
         SupportTicketCustomer = 5
+        superAdminGlobal = RealSuperAdmin
+        superAdminLocal = SuperAdmin
+        megaAdmin = SuperAdmin
     End Enum
 
     Public Enum AgentLevel
@@ -31,12 +34,22 @@ Public Module Enums
         email = 7
         phone = 8
         gcmClientST = 9
+        [Integer] = numeric
+        AlphaNumericUpper_Lower = alphaNumeric
+        AlphaNumericLower = lowerAlphaNumeric
+        AlphaNumericUpper = upperAlphaNumeric
+        PhoneNumber = phone
+        AlphaNumericSpecialCharacters_UpperCaseOnly = 10
+        AlphaNumericSpecialCharacters_LowerCaseOnly = 11
+        AlphaNumericSpecialCharacters_01 = 12
+        AlphaNumericSpecialCharacters_Versions = 13
     End Enum
 
     Public Enum GenderType
         NotSet = 0
         Male = 1
         Female = 2
+        MaleFemale = 3
     End Enum
 
     Public Enum Language
@@ -47,12 +60,18 @@ Public Module Enums
         deu = LanguageCodes.German
         eng = LanguageCodes.English
         fra = LanguageCodes.French
+        German = deu
+        English = eng
+        French = fra
     End Enum
 
     Public Enum NameFormatType
         FL  'Firstname, Lastname
         GFL  'Gender, Firstname, Lastname
         _fL
+        firstname_lastname = FL
+        salutation_firstname_lastname = GFL
+        firstname_lastname_short = _fL
     End Enum
 
     Public Enum RamdomType
@@ -63,6 +82,13 @@ Public Module Enums
         Alpha = 4
         UpperAlpha = 5
         LowerAlpha = 6
+        NumbersOnly = Numeric
+        AlphaNumericUpper_Lower = AlphaNumeric
+        AlphaNumericUpper = UpperAlphaNumeric
+        AlphaNumericLower = LowerAlphanumeric
+        Alpha_Upper_Lower = Alpha
+        AlphaUpper = UpperAlpha
+        AlphaMixedCaps = LowerAlpha
     End Enum
 
     Public Enum ScreenPosition

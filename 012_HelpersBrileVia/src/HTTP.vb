@@ -28,6 +28,12 @@ Public Class HTTP
 		Text_Plain
 		Text_Richtext
 		Text_RTF
+		PDF
+		ZIP
+		Compression
+		download
+		attachment
+		Attachement
 	End Enum
 
 	Shared Function GetPhysicalApplicationPath() As String
@@ -51,6 +57,11 @@ Public Class HTTP
 	End Sub
 
 	Private Shared Function GetResponseTypeString(respType As ResponseType, fileName As String) As String
+		Select Case respType
+			Case ResponseType.PDF : respType = ResponseType.Application_PDF
+			Case ResponseType.ZIP, ResponseType.Compression : respType = ResponseType.Application_ZIP
+			Case ResponseType.download, ResponseType.attachment, ResponseType.Attachement : respType = ResponseType.Application_Octet__Stream
+		End Select
 		If respType = ResponseType.Application_Octet__Stream AndAlso fileName > "" AndAlso fileName.IndexOf(".") > -1 Then
 			Dim fileExt = fileName.ToLower.Substring(fileName.LastIndexOf(".") + 1)
 			Select Case fileExt

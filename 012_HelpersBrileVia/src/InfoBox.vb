@@ -7,6 +7,12 @@ Public Class InfoBox
     Public Enum InfoBoxType
         Info
         [Error]
+        information = Info
+        InfoBox_Info = Info
+        CONFIRMATION = Info
+        Warning = [Error]
+        WarningBox = [Error]
+        InfoBox_Error = [Error]
     End Enum
 
     ''' <summary>
@@ -109,7 +115,7 @@ Public Class InfoBox
     ''' <summary>
     ''' Displays infobox (with initial time)
     ''' </summary>
-    Public Shared Sub ShowInfobox(ByVal html As String, ByVal type As InfoBoxType, ByVal timeout As Double)
+    Public Shared Sub ShowInfobox(ByVal html As String, ByVal type As InfoBoxType, Optional ByVal timeout As Double = 0)
         Dim JS As Text.StringBuilder = New Text.StringBuilder()
         JS.Append("$(function(){")
         ' JavaScriptStringEncode escapes quotes and line breaks so html can sit inside the

@@ -393,6 +393,8 @@ Public Class Resources
         BrowserTitle = 1
         OK = 11
         Cancel = 12
+        dialogOK = OK
+        dialogCancel = Cancel
         Yes = 21
         No = 22
         AddNew = 31

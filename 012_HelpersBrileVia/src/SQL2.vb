@@ -11,6 +11,9 @@ Public Class SQL2
         MySQL = 0
         OleDB = 1
         SQLite = 2
+        MySQL_SERVER = MySQL
+        SQL_SERVER_ODBC = OleDB
+        ADODB_Access_Internal = OleDB
     End Enum
 
     Public Const appVars_allowCloseDbConnection As String = "AppAllowCloseDbConnection"
@@ -104,7 +107,7 @@ Public Class SQL2
             'if the file does not exist. it will create it.
             File.Delete(IniConfigFilePath)
             Dim xw As XmlTextWriter = New XmlTextWriter(IniConfigFilePath, System.Text.Encoding.UTF8)
-            xw.Formatting = Formatting.Indented
+            xw.Formatting = Global.System.Xml.Formatting.Indented
             xw.Indentation = 2
             xw.WriteStartDocument(True)
             xw.WriteStartElement(rootNodeName)
@@ -242,6 +245,9 @@ Public Class SQL2
         NotSet = 0
         ASC = 1
         DESC = 2
+        NULL = NotSet
+        None = NotSet
+        ascending = ASC
     End Enum
 
     Public Shared Function SELECT_FROM_TABLE(ByVal tableName As String, Optional ByVal condition As String = "", Optional limit As Integer = 0) As DataTable
@@ -288,7 +294,7 @@ Public Class SQL2
         Return row
     End Function
 
-    Public Shared Function SELECT_COUNT_FROM_TABLE(ByVal tableName As String, ByVal condition As String) As Integer
+    Public Shared Function SELECT_COUNT_FROM_TABLE(ByVal tableName As String, Optional ByVal condition As String = "") As Integer
         Dim query As New StringBuilder
         query.AppendFormat("SELECT COUNT(*) FROM `{0}`", tableName)
         If condition > "" Then query.AppendFormat(" WHERE {0}", condition)
@@ -515,7 +521,7 @@ Public Class SQL2
 
 #Region "SAVE ROW"
 
-    Public Shared Function SaveRow(ByVal tableName As String, ByVal fieldValues As ArrayList, ByVal guidField As String, ByVal guidValue As Object, ByVal forceInsert As Boolean) As Boolean
+    Public Shared Function SaveRow(ByVal tableName As String, ByVal fieldValues As ArrayList, ByVal guidField As String, ByVal guidValue As Object, Optional ByVal forceInsert As Boolean = False) As Boolean
         Dim executed As Boolean = False
         Dim dbtype = GetDbType()
         Select Case dbtype
@@ -530,7 +536,7 @@ Public Class SQL2
     End Function
 
 
-    Public Shared Function SaveRow(ByVal tableName As String, ByVal fieldValues As List(Of FieldValue), ByVal guidField As String, ByVal guidValue As Object, ByVal forceInsert As Boolean) As Boolean
+    Public Shared Function SaveRow(ByVal tableName As String, ByVal fieldValues As List(Of FieldValue), ByVal guidField As String, ByVal guidValue As Object, Optional ByVal forceInsert As Boolean = False) As Boolean
         Dim executed As Boolean = False
         Dim dbtype = GetDbType()
         Select Case dbtype
@@ -779,7 +785,7 @@ Public Class SQL2
         Dim query As New StringBuilder
         query.AppendFormat("SELECT {0} FROM `{1}`", columns, tableName)
         If condition > "" Then query.AppendFormat(" WHERE {0}", condition)
-        If Not orderBy = OrderBY.NotSet And orderByColumn > "" Then query.AppendFormat(" ORDER BY {0} {1}", orderByColumn, [Enum].GetName(GetType(OrderBY), orderBy))
+        If Not orderBy = OrderBY.NotSet And orderByColumn > "" Then query.AppendFormat(" ORDER BY {0} {1}", orderByColumn, IIf(orderBy = OrderBY.DESC, "DESC", "ASC"))
         If limit > "" Then
             Dim limitParts = Split(limit, ",")
             If limitParts.Length = 1 Then
@@ -1051,6 +1057,43 @@ Public Class SQL2
                 blob
                 mediumblob
                 largeblob
+                varchar_64
+                int
+                bigint
+                smallint
+                longtext
+                [decimal]
+                ' the names the CheckDB tables of HelpersAutoprov use
+                Text_64 = varchar_64
+                varchar64 = varchar_64
+                FieldType_Char_Unicode = varchar_64
+                [Char] = varchar_64
+                Text_Mittel = varchar_255
+                varchar255 = varchar_255
+                FieldType_Varchar = varchar_255
+                FieldType_Quote_Unicode = varchar_255
+                VarChar = varchar_255
+                Text_Unlimited = text
+                FieldType_Text_Unicode = text
+                varchar_max = text
+                Boolean_0_1 = tinyint_1_unsigned
+                FieldType_BoolInt = tinyint_1_unsigned
+                [Boolean] = tinyint_1_unsigned
+                Date_Only = date_
+                FieldType_Date = date_time
+                datetime = date_time
+                timestamp = time_stamp
+                FieldType_TimeStamp = time_stamp
+                Number_Integer = int
+                FieldType_Int = int
+                FieldType_Long = int
+                Number = int
+                Number_BigInteger = bigint
+                FieldType_BigInt = bigint
+                FieldType_Double = double_
+                Binary_Large = largeblob
+                FieldType_Longblob = largeblob
+                Currency = [decimal]
             End Enum
 
             Private Shared Function GetFieldType(ByVal fieldType As FieldTypes) As String
@@ -1077,7 +1120,7 @@ Public Class SQL2
                     Case FieldTypes.double_
                         fType = "DOUBLE"
                     Case FieldTypes.time_stamp
-                        If _ServerMajorVersion > 4 And _ServerMinorVersion > 5 Then
+                        If _ServerMajorVersion > 4 Or (_ServerMajorVersion = 4 And _ServerMinorVersion > 5) Then
                             fType = "TIMESTAMP"
                         Else
                             fType = "TIMESTAMP(14)"
@@ -1093,7 +1136,19 @@ Public Class SQL2
                     Case FieldTypes.mediumblob
                         fType = "MEDIUMBLOB"
                     Case FieldTypes.largeblob
-                        fType = "LARGEBLOB"
+                        fType = "LONGBLOB"
+                    Case FieldTypes.varchar_64
+                        fType = "VARCHAR(64)"
+                    Case FieldTypes.int
+                        fType = "INT"
+                    Case FieldTypes.bigint
+                        fType = "BIGINT"
+                    Case FieldTypes.smallint
+                        fType = "SMALLINT"
+                    Case FieldTypes.longtext
+                        fType = "LONGTEXT"
+                    Case FieldTypes.decimal
+                        fType = "DECIMAL(10,2)"
                 End Select
                 Return fType
             End Function
@@ -1109,7 +1164,7 @@ Public Class SQL2
 
                 Public Sub New(ByVal inFieldName As String, _
                                ByVal inFieldType As FieldTypes, _
-                               ByVal inAddAfterField As String, _
+                               Optional ByVal inAddAfterField As String = "", _
                                Optional ByVal inAllowNull As Boolean = False, _
                                Optional ByVal inDefaultValue As String = "", _
                                Optional ByVal inIsPrimaryKey As Boolean = False, _
@@ -1173,7 +1228,7 @@ Public Class SQL2
                                 Case FieldTypes.date_time
                                     Dim d As New Date(1899, 12, 31)
                                     tf.defaultValue = MySqlDate(d, True)
-                                Case FieldTypes.tinyint_1_unsigned, FieldTypes.tinyint_2, FieldTypes.int_unsigned, FieldTypes.double_
+                                Case FieldTypes.tinyint_1_unsigned, FieldTypes.tinyint_2, FieldTypes.int_unsigned, FieldTypes.double_, FieldTypes.int, FieldTypes.bigint, FieldTypes.smallint, FieldTypes.decimal
                                     tf.defaultValue = "0"
                                 Case Else
                                     tf.defaultValue = ""
@@ -1221,21 +1276,21 @@ Public Class SQL2
 
 #Region "GET TABLE"
 
-        Private Shared Function GetOleDBConnection(dbConnection As UniConnection) As Data.OleDb.OleDbConnection
+        Private Shared Function GetOleDBConnection(dbConnection As UniConnection) As Global.System.Data.OleDb.OleDbConnection
             If Not dbConnection.State = ConnectionState.Closed Then dbConnection.Close()
-            Return New Data.OleDb.OleDbConnection(Replace(dbConnection.ConnectionString, "MS Access", "Microsoft.Jet.OLEDB.4.0"))
+            Return New Global.System.Data.OleDb.OleDbConnection(Replace(dbConnection.ConnectionString, "MS Access", "Microsoft.Jet.OLEDB.4.0"))
         End Function
 
         Friend Shared Function GetDataTable(query As String) As DataTable
             Dim DT As New DataTable
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
                 OleDbConnection.Open()
             End If
             If OleDbConnection.State = ConnectionState.Open Then
-                Dim DA As New Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
+                Dim DA As New Global.System.Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
                 DA.Fill(DT)
                 OleDbConnection.Close()
                 OleDbConnection.Dispose()
@@ -1251,13 +1306,13 @@ Public Class SQL2
         Friend Shared Function GetScalar(query As String) As Object
             Dim scalarValue As Object = Nothing
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
                 OleDbConnection.Open()
             End If
             If OleDbConnection.State = ConnectionState.Open Then
-                Dim DC As New Data.OleDb.OleDbCommand(query, OleDbConnection)
+                Dim DC As New Global.System.Data.OleDb.OleDbCommand(query, OleDbConnection)
                 scalarValue = DC.ExecuteScalar()
                 OleDbConnection.Close()
                 OleDbConnection.Dispose()
@@ -1273,14 +1328,14 @@ Public Class SQL2
         Friend Shared Function GetArrayList(query As String) As ArrayList
             Dim AL As New ArrayList
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
                 OleDbConnection.Open()
             End If
             If OleDbConnection.State = ConnectionState.Open Then
-                Dim DC As New Data.OleDb.OleDbCommand(query, OleDbConnection)
-                Dim DR As Data.OleDb.OleDbDataReader = DC.ExecuteReader
+                Dim DC As New Global.System.Data.OleDb.OleDbCommand(query, OleDbConnection)
+                Dim DR As Global.System.Data.OleDb.OleDbDataReader = DC.ExecuteReader
                 Do While DR.Read()
                     AL.Add(DR.GetValue(0))
                 Loop
@@ -1299,13 +1354,13 @@ Public Class SQL2
         Friend Shared Function ExecuteCommand(query As String) As Boolean
             Dim executed As Boolean = False
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
                 OleDbConnection.Open()
             End If
             If OleDbConnection.State = ConnectionState.Open Then
-                Dim DC As New Data.OleDb.OleDbCommand(query, OleDbConnection)
+                Dim DC As New Global.System.Data.OleDb.OleDbCommand(query, OleDbConnection)
                 executed = DC.ExecuteNonQuery()
                 OleDbConnection.Close()
                 OleDbConnection.Dispose()
@@ -1323,8 +1378,8 @@ Public Class SQL2
             Dim condition As String = IIf(TypeOf guidValue Is String, String.Format("{0}='{1}'", guidField, EscapeSqlValue(guidValue)), String.Format("{0}={1}", guidField, guidValue))
             Dim query As String = QUERY_SELECT_FROM_TABLE(tableName, condition)
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
-            Dim OleDbAdapter As New Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbAdapter As New Global.System.Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
             Dim DT As New DataTable
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
@@ -1333,7 +1388,7 @@ Public Class SQL2
             If OleDbConnection.State = ConnectionState.Open Then
                 OleDbAdapter.Fill(DT)
                 SetRowValues(DT, dbType, tableName, forceInsert, fieldValues, guidField, guidValue)
-                Dim OleDbCommandBulder As New Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
+                Dim OleDbCommandBulder As New Global.System.Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
                 OleDbCommandBulder.SetAllValues = False
                 OleDbCommandBulder.QuotePrefix = "`"
                 OleDbCommandBulder.QuoteSuffix = "`"
@@ -1356,8 +1411,8 @@ Public Class SQL2
             Dim condition As String = IIf(TypeOf guidValue Is String, String.Format("{0}='{1}'", guidField, EscapeSqlValue(guidValue)), String.Format("{0}={1}", guidField, guidValue))
             Dim query As String = QUERY_SELECT_FROM_TABLE(tableName, condition)
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
-            Dim OleDbAdapter As New Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbAdapter As New Global.System.Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
             Dim DT As New DataTable
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
@@ -1366,7 +1421,7 @@ Public Class SQL2
             If OleDbConnection.State = ConnectionState.Open Then
                 OleDbAdapter.Fill(DT)
                 SetRowValues(DT, dbType, tableName, forceInsert, fieldValues, guidField, guidValue)
-                Dim OleDbCommandBulder As New Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
+                Dim OleDbCommandBulder As New Global.System.Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
                 OleDbCommandBulder.SetAllValues = False
                 OleDbCommandBulder.QuotePrefix = "`"
                 OleDbCommandBulder.QuoteSuffix = "`"
@@ -1393,8 +1448,8 @@ Public Class SQL2
 
             Dim query As String = String.Format("SELECT * FROM `{0}` WHERE {1}", tableName, condition)
             Dim UniConStr As UniConnection = GetDbConnection(False)
-            Dim OleDbConnection As Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
-            Dim OleDbAdapter As New Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
+            Dim OleDbConnection As Global.System.Data.OleDb.OleDbConnection = GetOleDBConnection(UniConStr)
+            Dim OleDbAdapter As New Global.System.Data.OleDb.OleDbDataAdapter(query, OleDbConnection)
             Dim DT As New DataTable
             If OleDbConnection.State = ConnectionState.Closed Or _
                 OleDbConnection.State = ConnectionState.Broken Then
@@ -1405,7 +1460,7 @@ Public Class SQL2
                 For Each fieldValues As ArrayList In insertTableRows
                     SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
                 Next
-                Dim OleDbCommandBulder As New Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
+                Dim OleDbCommandBulder As New Global.System.Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
                 OleDbCommandBulder.SetAllValues = False
                 OleDbCommandBulder.QuotePrefix = "`"
                 OleDbCommandBulder.QuoteSuffix = "`"
@@ -1461,6 +1516,32 @@ Public Class SQL2
                 date_time = 15
                 memo = 16
                 OLE_Object = 17
+                yesNo = 18
+                ' the names the CheckDB tables of HelpersAutoprov use
+                isText = nvarchar_64
+                ftText = nvarchar_255
+                db_Text = nvarchar_255
+                VarChar = nvarchar_255
+                Text = nvarchar_255
+                ftMemo = memo
+                ftMemoUnindexed = memo
+                db_Memo = memo
+                db_MemoHTML = memo
+                LongText = memo
+                ftYesNo = yesNo
+                db_Boolean = yesNo
+                ftDate = date_time
+                db_Date = date_time
+                DateTime = date_time
+                ftInt = int
+                ftBigInt = int
+                ftLcid = int
+                db_Integer = int
+                db_Long_Integer = int
+                [Long] = int
+                ftDouble = double_
+                ftLongVarBinary = OLE_Object
+                db_Byte = byte_
             End Enum
 
             Private Shared Function GetFieldType(ByVal fieldType As FieldTypes) As String
@@ -1502,6 +1583,8 @@ Public Class SQL2
                         fType = "SMALLINT"
                     Case FieldTypes.OLE_Object
                         fType = "OLEObject"
+                    Case FieldTypes.yesNo
+                        fType = "YESNO"
                 End Select
                 Return fType
             End Function
@@ -1514,7 +1597,7 @@ Public Class SQL2
 
                 Public Sub New(ByVal inFieldName As String, _
                                ByVal inFieldType As FieldTypes, _
-                               ByVal inDefaultValue As String, _
+                               Optional ByVal inDefaultValue As String = "", _
                                Optional ByVal inIsPrimaryKey As Boolean = False)
                     fieldName = inFieldName
                     fieldType = inFieldType
@@ -1774,10 +1857,21 @@ Public Class SQL2
                 FLOAT
                 [TEXT]
                 BLOB
+                ' the names the CheckDB tables of HelpersAutoprov use; dates are stored as FLOAT (Julian days)
+                db_Text = [TEXT]
+                db_NText = [TEXT]
+                vchar = [TEXT]
+                ftString = [TEXT]
+                db_Numeric = INTEGER_
+                numb = INTEGER_
+                ftInteger = INTEGER_
+                db_Date = FLOAT
+                [Date] = FLOAT
+                ftDate = FLOAT
             End Enum
 
             Private Shared Function GetFieldType(ByVal fieldType As FieldTypes) As String
-                Dim fType As String = System.Enum.GetName(GetType(FieldTypes), fieldType)
+                Dim fType As String = {"NULL", "INTEGER_", "FLOAT", "TEXT", "BLOB"}(fieldType)
                 fType = Replace(fType, "_", "")
                 Return fType
             End Function

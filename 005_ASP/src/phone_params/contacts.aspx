@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" CodeFile="contacts.aspx.vb" Inherits="editor_phone_params_contacts" %>
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" Inherits="editor_phone_params_contacts" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server">
 
 <asp:HiddenField id="hid_SchemeGUID" runat="server" />

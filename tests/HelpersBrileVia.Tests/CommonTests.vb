@@ -1,0 +1,32 @@
+Imports System.Drawing
+Imports HelpersBrileVia
+Imports Xunit
+
+Public Class CommonTests
+
+    <Fact>
+    Public Sub Captcha_SendsJpegOfTheAskedSize()
+        Dim wr As TestRequest = TestRequest.Begin("")
+        Common.Captcha("a7K2q", 150, 50, 20, Color.White, Color.LightGray, Color.Black, Color.Gray)
+        Web.HttpContext.Current.Response.Flush()
+
+        Assert.Equal("image/jpeg", Web.HttpContext.Current.Response.ContentType)
+        wr.Body.Position = 0
+        Using img As Image = Image.FromStream(wr.Body)
+            Assert.Equal(Imaging.ImageFormat.Jpeg.Guid, img.RawFormat.Guid)
+            Assert.Equal(New Size(150, 50), img.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BlowFish_MatchesPublishedVector_AndRoundTrips()
+        ' published test vector: key and plain text all zero bytes
+        Dim zeroKey As New String(ChrW(0), 8)
+        Assert.Equal("4EF997456198DD78", BitConverter.ToString(Crypt.BlowFish.Encrypt(New Byte(7) {}, zeroKey)).Replace("-", ""))
+
+        Dim plain As Byte() = System.Text.Encoding.UTF8.GetBytes("licence data 16b")
+        Dim cipher As Byte() = Crypt.BlowFish.Encrypt(CType(plain.Clone(), Byte()), "salt key")
+        Assert.NotEqual(plain, cipher)
+        Assert.Equal(plain, Crypt.BlowFish.Decrypt(cipher, "salt key"))
+    End Sub
+End Class
