@@ -56,14 +56,14 @@ Public Class [Global]
                         End If
                     Catch ex As Exception
                         boolOk = False
-                        Log.WriteLog("Global.HelpersAutoprov.Queries.CheckDB.CheckDbTables()", ex.Message)
+                        HelpersAutoprov.Log.WriteLog("Global.HelpersAutoprov.Queries.CheckDB.CheckDbTables()", ex.Message)
                     End Try
 
                     Try
                         HelpersAutoprov.Queries.CheckDB.CheckDefaultConfig()
                     Catch ex As Exception
                         boolOk = False
-                        Log.WriteLog("Global.HelpersAutoprov.Queries.CheckDB.CheckDefaultConfig()", ex.Message)
+                        HelpersAutoprov.Log.WriteLog("Global.HelpersAutoprov.Queries.CheckDB.CheckDefaultConfig()", ex.Message)
                     End Try
 
 
@@ -71,7 +71,7 @@ Public Class [Global]
                         HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()
                     Catch ex As Exception
                         boolOk = False
-                        Log.WriteLog("Global.HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()", ex.Message)
+                        HelpersAutoprov.Log.WriteLog("Global.HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()", ex.Message)
                     End Try
                 End If
 

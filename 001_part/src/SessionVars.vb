@@ -184,7 +184,7 @@ Public Class SessionVars
     Public Property sys_softwareFolderPath() As String
         Get
             ' Both an empty and an unset path read as the fixed folder.
-            sys_softwareFolderPath = IIf(pSys_softwareFolderPath = "", "C:\NinjaAutoprovAppData\", pSys_softwareFolderPath)
+            sys_softwareFolderPath = IIf(pSys_softwareFolderPath = "", HelpersAutoprov.INI.AppDataFolder, pSys_softwareFolderPath)
         End Get
         Set(ByVal value As String)
             pSys_softwareFolderPath = value

@@ -160,14 +160,14 @@ Partial Class editor_system_software
         'get sotware locations
         Dim _strBrand0Path As String = Queries2.Settings.GetSettingValue(AutoprovConsts.Intern.SettingType.systemAprTemplatePath_brand0)
         If _strBrand0Path = "" OrElse Not File.Exists(_strBrand0Path) Then
-            _strBrand0Path = "C:\NinjaAutoprovAppData\" & _license.Brands(0).BrandName & ".exe"
+            _strBrand0Path = HelpersAutoprov.INI.AppDataFolder & _license.Brands(0).BrandName & ".exe"
             If File.Exists(_strBrand0Path) Then Queries2.Settings.SaveSetting(AutoprovConsts.Intern.SettingType.systemAprTemplatePath_brand0, _strBrand0Path)
         End If
         hid_brand0_SoftwareTemplatePath.Value = _strBrand0Path
         If _enableBrand1 Then
             Dim _strBrand1Path As String = Queries2.Settings.GetSettingValue(AutoprovConsts.Intern.SettingType.systemAprTemplatePath_brand1)
             If _strBrand1Path = "" OrElse Not File.Exists(_strBrand1Path) Then
-                _strBrand1Path = "C:\NinjaAutoprovAppData\" & _license.Brands(1).BrandName & ".exe"
+                _strBrand1Path = HelpersAutoprov.INI.AppDataFolder & _license.Brands(1).BrandName & ".exe"
                 If File.Exists(_strBrand1Path) Then Queries2.Settings.SaveSetting(AutoprovConsts.Intern.SettingType.systemAprTemplatePath_brand1, _strBrand1Path)
             End If
             hid_brand1_SoftwareTemplatePath.Value = _strBrand1Path
@@ -184,9 +184,9 @@ Partial Class editor_system_software
         If brand.BrandID = _license.Brands(0).BrandID Then _strBrandName = _license.Brands(0).BrandName
         If _enableBrand1 AndAlso brand.BrandID = _license.Brands(1).BrandID Then _strBrandName = _license.Brands(1).BrandName
         '-> existing software
-        Dim _strPath As String = "C:\NinjaAutoprovAppData\" & _strBrandName & ".exe"
+        Dim _strPath As String = HelpersAutoprov.INI.AppDataFolder & _strBrandName & ".exe"
         If Not File.Exists(_strPath) Then
-            Dim _aFiles As String() = Directory.GetFiles("C:\NinjaAutoprovAppData\", _strBrandName & "_*.exe")
+            Dim _aFiles As String() = Directory.GetFiles(HelpersAutoprov.INI.AppDataFolder, _strBrandName & "_*.exe")
             If _aFiles.Length > 0 Then _strPath = _aFiles(_aFiles.Length - 1)
         End If
         If File.Exists(_strPath) Then
@@ -360,7 +360,7 @@ Partial Class editor_system_software
         UpdateSoftware(_license.Brands(1).BrandName, _license.Brands(1).TemplateURL, AutoprovConsts.Intern.SettingType.systemAprTemplatePath_brand1, rGrid_brand1)
     End Sub
     Private Sub UpdateSoftware(brandName As String, templateURL As String, settingType As AutoprovConsts.Intern.SettingType, gridToUpdate As Telerik.Web.UI.RadGrid)
-        Dim savePath As String = String.Format("{0}{1}.exe", "C:\NinjaAutoprovAppData\", brandName)
+        Dim savePath As String = String.Format("{0}{1}.exe", HelpersAutoprov.INI.AppDataFolder, brandName)
         Dim _file As Byte() = HTTP.DownloadFromURL(templateURL)
         If _file Is Nothing OrElse _file.Length = 0 Then
             Dim message As String = String.Format(_t_formatEmptyDownloadFrom, templateURL)
@@ -510,7 +510,7 @@ Partial Class editor_system_software
         _dt.Columns.Add(New DataColumn(_i_version, GetType(String)))
         _dt.Columns.Add(New DataColumn(_i_build, GetType(String)))
         'read all versions
-        Dim _dir As New DirectoryInfo("C:\NinjaAutoprovAppData\")
+        Dim _dir As New DirectoryInfo(HelpersAutoprov.INI.AppDataFolder)
         If brandEnabled Then
             For Each _file As FileInfo In _dir.GetFiles
                 If _file.Name.ToLower.IndexOf(brandName.ToLower) > -1 And _file.Extension.ToLower = ".exe" Then

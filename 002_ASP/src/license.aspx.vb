@@ -250,7 +250,7 @@ Partial Class editor_system_license
             ' brands.
             Dim brandsbuilder As New StringBuilder
             brandsbuilder.Append("<table cellpadding='0' cellspacing='0'>")
-            For Each brand As XLicense.LicBrand In license.Brands()
+            For Each brand As XLicense.LicBrand In license.Brands
                 brandsbuilder.Append(drawLicBrandTR(brand))
             Next
             brandsbuilder.Append("</table>")
@@ -282,7 +282,7 @@ Partial Class editor_system_license
                 licenseInfoAppend(sb, "dalmeTro Licensing Redirections", "")
                 Dim dalmeTroBuilder As New StringBuilder
                 dalmeTroBuilder.Append("<table cellpadding='0' cellspacing='0'>")
-                For Each _dalmeTro As XLicense.LicDalmetro In license.dalmeTro()
+                For Each _dalmeTro As XLicense.LicDalmetro In license.dalmeTro
                     dalmeTroBuilder.Append(drawLicDalmetroTR(_dalmeTro))
                 Next
                 dalmeTroBuilder.Append("</table>")
@@ -381,7 +381,7 @@ Partial Class editor_system_license
             .CellSpacing = 0
         End With
 
-        Return RenderControl(t)
+        Return HelpersBrileVia.HTML.RenderControl(t)
     End Function
 
     Private Function drawLicModules(ByVal licModules As List(Of XLicense.LicModule)) As String
@@ -410,7 +410,7 @@ Partial Class editor_system_license
             .CellSpacing = 0
         End With
 
-        Return RenderControl(t)
+        Return HelpersBrileVia.HTML.RenderControl(t)
     End Function
 
     Private Function drawLicParams(ByVal licParams As List(Of XLicense.LicParam)) As String
@@ -457,7 +457,7 @@ Partial Class editor_system_license
             .CellSpacing = 0
         End With
 
-        Return RenderControl(t)
+        Return HelpersBrileVia.HTML.RenderControl(t)
     End Function
 
     Private Function drawLicDalmetroTR(ByVal dalmetro As XLicense.LicDalmetro) As String
@@ -498,7 +498,7 @@ Partial Class editor_system_license
                             InfoBoxType.Error, 5)
             Else
 
-                filePath = "C:\NinjaAutoprovAppData\licence.lic"
+                filePath = Path.Combine(HelpersAutoprov.INI.AppDataFolder, "licence.lic")
                 ' The upload overwrites any file already at this path. This happens before the new
                 ' Lic is built and stored.
                 file.SaveAs(filePath)
@@ -536,7 +536,7 @@ Partial Class editor_system_license
 
                 ' The cache reset goes to the autoprov URL of the newly loaded licence, with a
                 ' timeout of 30. The report below is shown whatever status or content comes back.
-                Dim url As String = BuildServiceURL(license.autoprovURL, _
+                Dim url As String = Services.BuildServiceURL(license.autoprovURL, _
                                                     Services.Service.System_DoClearCashe, _
                                                     "", _
                                                     "")

@@ -1,4 +1,4 @@
-Imports AutoprovConsts
+Imports HelpersAutoprov.AutoprovConsts
 Imports Consts
 Imports HelpersBrileVia
 Imports HelpersLanbeVia

@@ -271,7 +271,7 @@ Public Class editor_phone_params_brandSetup
 
         tCell = New TableCell
         tRow.Cells.Add(tCell)
-        tCell.Text = HelpersBrileVia.HTML.LinkTag(fetchUrl, HelpersBrileVia.HTML.ImageTag(Consts.URLs.Images.Icons.x16.link, _t_link, "", ""), "", HelpersBrileVia.HTML.LinkTarget._blank)
+        tCell.Text = HelpersBrileVia.HTML.LinkTag(fetchUrl, HelpersBrileVia.HTML.ImageTag(Consts.URLs.Images.Icons.x16.link, _t_link, "", ""), "", HelpersBrileVia.HTML.LinkTarget.blank)
         tCell.VerticalAlign = VerticalAlign.Top
 
         tCell = New TableCell
@@ -371,12 +371,12 @@ Public Class editor_phone_params_brandSetup
             ' Brands(0) is read without a count check. If the scheme's brand matches neither
             ' brand, usedSetting stays _brand0_jtapi and the brand name and URL stay "".
             If schemeBrandID = _license.Brands(0).BrandID Then
-                usedSetting = Intern.SettingType._brand0_jtapi
+                usedSetting = AutoprovConsts.Intern.SettingType._brand0_jtapi
                 tBrandName = _license.Brands(0).BrandName
                 tTemplateURL = _license.Brands(0).TemplateURL
 
             ElseIf _enableBrand1 AndAlso schemeBrandID = _license.Brands(1).BrandID Then
-                usedSetting = Intern.SettingType._brand1_jtapi
+                usedSetting = AutoprovConsts.Intern.SettingType._brand1_jtapi
                 tBrandName = _license.Brands(1).BrandName
                 tTemplateURL = _license.Brands(1).TemplateURL
             End If
@@ -482,7 +482,7 @@ Public Class editor_phone_params_brandSetup
         Dim schemeGUID As String = hid_SchemeGUID.Value
 
         ' The scheme is looked up by its GUID column. A missing row returns False to the caller.
-        schemeRow = Queries2.Common.GetDataRow(dbTables.ninja_schemes, schemeGUID, "GUID")
+        schemeRow = Queries2.Common.GetDataRow(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, "GUID")
 
         If schemeRow Is Nothing Then
             HelpersBrileVia.Scripts.SetInnerHTML(val_Link.ClientID, "Can not find scheme in the DB!", "alertRed", False, 0)

@@ -46,12 +46,12 @@ Public Class INI
     ''' </summary>
     Public Shared ReadOnly Property AppDataFolder As String
         Get
-            Dim folder As String = System.Configuration.ConfigurationManager.AppSettings("NinjaAutoprovAppData")
-            If folder Is Nothing Then Return "C:\NinjaAutoprovAppData\"
-            folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, folder)
+            If pDataFolderSetting Is Nothing Then Return "C:\NinjaAutoprovAppData\"
+            Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, pDataFolderSetting)
             Return folder.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
         End Get
     End Property
+    Private Shared ReadOnly pDataFolderSetting As String = System.Configuration.ConfigurationManager.AppSettings("NinjaAutoprovAppData")
 
     ''' <summary>
     ''' The folder of the APR templates: C:\xwcg\, or the sub-folder "xwcg" of AppDataFolder when
@@ -59,7 +59,7 @@ Public Class INI
     ''' </summary>
     Public Shared ReadOnly Property XwcgFolder As String
         Get
-            If System.Configuration.ConfigurationManager.AppSettings("NinjaAutoprovAppData") Is Nothing Then Return "c:\xwcg\"
+            If pDataFolderSetting Is Nothing Then Return "c:\xwcg\"
             Return Path.Combine(AppDataFolder, "xwcg") & Path.DirectorySeparatorChar
         End Get
     End Property

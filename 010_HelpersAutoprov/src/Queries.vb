@@ -77,7 +77,7 @@ Partial Public Class Queries
             If cntEntries = 0 Then
                 'no entries, check if there is a base configuration
                 Dim importFilename As String = _
-                    String.Format("{0}App_Data\base_configuration.bin", HttpContext.Current.Request.PhysicalApplicationPath)
+                    IO.Path.Combine(HttpContext.Current.Request.PhysicalApplicationPath, "App_Data", "base_configuration.bin")
                 Dim importData = InOut.FileToByteArray("", importFilename)
                 ' A missing or empty file leaves both shared values unchanged. Nothing in this
                 ' class sets the flag back to False.
@@ -150,7 +150,7 @@ Partial Public Class Queries
                 Dim guidConfig As String = Common.NewGUID
                 fValsConfig.Add(New SQL2.FieldValue("GUID", guidConfig))
                 fValsConfig.Add(New SQL2.FieldValue("active", 1))
-                fValsConfig.Add(New SQL2.FieldValue("AprTemplatePath", "c:\xwcg\xwcg_template.apr"))
+                fValsConfig.Add(New SQL2.FieldValue("AprTemplatePath", INI.DefaultValues.apr_template_file_path))
                 fValsConfig.Add(New SQL2.FieldValue("DownloadContentType", "application/apr"))
                 fValsConfig.Add(New SQL2.FieldValue("DownloadFileName", "key.apr"))
                 fValsConfig.Add(New SQL2.FieldValue("UseCryptedParams", 1))

@@ -18,8 +18,8 @@ Public Class Software
 
 
     Public Shared Sub RemoveOldTempFolder(ByVal softwareFolderPath As String)
-        If (softwareFolderPath = "") Then softwareFolderPath = "C:\NinjaAutoprovAppData\"
-        Dim strTempDirPath As String = String.Format("{0}{1}", softwareFolderPath, "Temp\")
+        If (softwareFolderPath = "") Then softwareFolderPath = INI.AppDataFolder
+        Dim strTempDirPath As String = IO.Path.Combine(softwareFolderPath, "Temp")
         Dim dirTemp As New IO.DirectoryInfo(strTempDirPath)
         If (dirTemp.Exists) Then
             For Each dir As IO.DirectoryInfo In dirTemp.GetDirectories()
@@ -51,10 +51,10 @@ Public Class Software
         Dim exeBuff As Byte() = Nothing
         Dim err As String = ""
         If (buffAPR IsNot Nothing AndAlso buffAPR.Length > 0) Then
-            If (softwareFolderPath = "") Then softwareFolderPath = "C:\NinjaAutoprovAppData\"
+            If (softwareFolderPath = "") Then softwareFolderPath = INI.AppDataFolder
             RemoveOldTempFolder(softwareFolderPath)
             Dim strTempDirSubfolder As String = HelpersBrileVia.Common.NewGUID(16)
-            Dim strTempDirPath As String = String.Format("{0}{1}{2}\", softwareFolderPath, "Temp\", strTempDirSubfolder)
+            Dim strTempDirPath As String = IO.Path.Combine(softwareFolderPath, "Temp", strTempDirSubfolder) & IO.Path.DirectorySeparatorChar
             CreateTempFolder(err, strTempDirPath)
             Dim aprName As String = String.Format("{0}.apr", brandName)
             Dim exeName As String = String.Format("{0}.exe", brandName)
@@ -69,7 +69,7 @@ Public Class Software
                 ElseIf (softwareTemplatePath > "" AndAlso IO.File.Exists(softwareTemplatePath)) Then
                     setupPath = softwareTemplatePath
                 Else
-                    setupPath = String.Format("{0}{1}.exe", "C:\NinjaAutoprovAppData\", licenseBrandName)
+                    setupPath = String.Format("{0}{1}.exe", INI.AppDataFolder, licenseBrandName)
                 End If
                 If (IO.File.Exists(setupPath)) Then
                     InOut.CopyFile(err, setupPath, strTempDirPath & exeName)
@@ -124,7 +124,7 @@ Public Class Software
             Return False
         End If
 
-        Dim templateZipPath As String = IO.Path.Combine("C:\NinjaAutoprovAppData\", String.Format("{0}.zip", brandName))
+        Dim templateZipPath As String = IO.Path.Combine(INI.AppDataFolder, String.Format("{0}.zip", brandName))
         If (Not IO.File.Exists(templateZipPath)) Then
             err = "ZIP template does not exists"
             Return False
@@ -184,10 +184,10 @@ Public Class Software
         Dim setupFileName As String
 
         If (buffAPR IsNot Nothing AndAlso buffAPR.Length > 0) Then
-            If (softwareFolderPath = "") Then softwareFolderPath = "C:\NinjaAutoprovAppData\"
+            If (softwareFolderPath = "") Then softwareFolderPath = INI.AppDataFolder
             RemoveOldTempFolder(softwareFolderPath)
             Dim strTempDirSubfolder As String = HelpersBrileVia.Common.NewGUID(16)
-            Dim strTempDirPath As String = String.Format("{0}{1}{2}\", softwareFolderPath, "Temp\", strTempDirSubfolder)
+            Dim strTempDirPath As String = IO.Path.Combine(softwareFolderPath, "Temp", strTempDirSubfolder) & IO.Path.DirectorySeparatorChar
             CreateTempFolder(err, strTempDirPath)
             aprName = String.Format("{0}.apr", brandFileName)
             setupFileName = String.Format("{0}.exe", brandFileName)
@@ -206,7 +206,7 @@ Public Class Software
                 ElseIf (softwareTemplatePath > "" AndAlso IO.File.Exists(softwareTemplatePath)) Then
                     setupPath = softwareTemplatePath
                 Else
-                    setupPath = String.Format("{0}{1}.exe", "C:\NinjaAutoprovAppData\", licenseBrandName)
+                    setupPath = String.Format("{0}{1}.exe", INI.AppDataFolder, licenseBrandName)
                 End If
                 If (IO.File.Exists(setupPath)) Then
                     InOut.CopyFile(err, setupPath, strTempDirPath & setupFileName)
@@ -374,7 +374,7 @@ Public Class Software
                             End If
 
                             If (err = "") Then
-                                Dim savePath As String = String.Format("{0}\{1}", saveDir.FullName, zipFileName)
+                                Dim savePath As String = IO.Path.Combine(saveDir.FullName, zipFileName)
                                 Dim fi = New IO.FileInfo(savePath)
                                 If (fi.Exists) Then
                                     Dim modificationDate As DateTime = fi.LastWriteTime
@@ -580,8 +580,8 @@ Public Class Software
                 sb.AppendFormat("{0}={1}", "\ProjectSpecial\ACSAuth\RememberPassword", "1")
             End If
 
-            Dim templatePath As String = "c:\xwcg\NinjaEnt_template.apr"
-            If (IsFromRequestURL AndAlso IO.File.Exists("c:\xwcg\xwcg_RequestURL_template.apr")) Then templatePath = "c:\xwcg\xwcg_RequestURL_template.apr"
+            Dim templatePath As String = IO.Path.Combine(INI.XwcgFolder, "NinjaEnt_template.apr")
+            If (IsFromRequestURL AndAlso IO.File.Exists(IO.Path.Combine(INI.XwcgFolder, "xwcg_RequestURL_template.apr"))) Then templatePath = IO.Path.Combine(INI.XwcgFolder, "xwcg_RequestURL_template.apr")
 
             Dim MaxAPRSize As Int32 = 0
 
@@ -620,7 +620,7 @@ Public Class Software
         End If
 
         If (license.Err = XLicense.Enums.LicError.NotSet) Then
-            Dim templatePath As String = "c:\xwcg\xwcg_BRAND_template.apr"
+            Dim templatePath As String = IO.Path.Combine(INI.XwcgFolder, "xwcg_BRAND_template.apr")
             Dim templateAlternativePath As String = PhoneParams.GetAprParamValue(schemeParams, "\CompilerValue\AlternativeAPR")
             If (templateAlternativePath > "") Then templatePath = templateAlternativePath
 

@@ -30,7 +30,7 @@ Public Class Software2_XXX
             Return False
         End If
 
-        Dim zipPath = System.IO.Path.Combine("C:\NinjaAutoprovAppData\", String.Format("{0}.zip", brandName))
+        Dim zipPath = System.IO.Path.Combine(INI.AppDataFolder, String.Format("{0}.zip", brandName))
         If Not File.Exists(zipPath) Then
 
             err = "ZIP template does not exists"
@@ -85,7 +85,7 @@ Public Class Software2_XXX
             err = "APR buffer is empty!"
         Else
             If softwareFolderPath = "" Then
-                softwareFolderPath = "C:\NinjaAutoprovAppData\"
+                softwareFolderPath = INI.AppDataFolder
             End If
             Dim originalSetupPath As String
 
@@ -94,7 +94,7 @@ Public Class Software2_XXX
             Dim guid = HelpersBrileVia.Common.NewGUID(16)
 
 
-            Dim scenarioPath = String.Format("{0}{1}{2}\", softwareFolderPath, "Temp\", guid)
+            Dim scenarioPath = Path.Combine(softwareFolderPath, "Temp", guid) & Path.DirectorySeparatorChar
 
             Software.CreateTempFolder(err, scenarioPath)
 
@@ -120,7 +120,7 @@ Public Class Software2_XXX
                 ElseIf softwareTemplatePath > "" AndAlso File.Exists(softwareTemplatePath) Then
                     originalSetupPath = softwareTemplatePath
                 Else
-                    originalSetupPath = String.Format("{0}{1}.exe", "C:\NinjaAutoprovAppData\", licenseBrandName)
+                    originalSetupPath = String.Format("{0}{1}.exe", INI.AppDataFolder, licenseBrandName)
                 End If
 
                 If File.Exists(originalSetupPath) Then
@@ -293,7 +293,7 @@ Public Class Software2_XXX
 
                             If err = "" Then
 
-                                Dim setupFN = String.Format("{0}\{1}", schemeFolder.FullName, enterpriseAppName)
+                                Dim setupFN = Path.Combine(schemeFolder.FullName, enterpriseAppName)
 
                                 Dim setupFI As New System.IO.FileInfo(setupFN)
 
@@ -314,7 +314,7 @@ Public Class Software2_XXX
 
                             downloadFileName = enterpriseAppName
 
-                            Dim tempFolder = String.Format("{0}{1}{2}", softwareFolderPath, "Temp\", HelpersBrileVia.Common.NewGUID(16))
+                            Dim tempFolder = Path.Combine(softwareFolderPath, "Temp", HelpersBrileVia.Common.NewGUID(16))
                             Dim tempDirInfo As New DirectoryInfo(tempFolder)
 
                             Try
@@ -323,7 +323,7 @@ Public Class Software2_XXX
                                 err = "Cannot create temp folder!"
                             End Try
 
-                            tempFilePath = String.Format("{0}\{1}", tempFolder, downloadFileName)
+                            tempFilePath = Path.Combine(tempFolder, downloadFileName)
 
                             zipContainer.WriteExe(tempFilePath)
                         End If
@@ -439,7 +439,7 @@ Public Class Log
         Try
             Dim logFilePath As String
 
-            logFilePath = String.Format("C:\NinjaAutoprovAppData\NinjaAutoprovEditor.log", Web.HttpContext.Current.Request.PhysicalApplicationPath)
+            logFilePath = Path.Combine(INI.AppDataFolder, "NinjaAutoprovEditor.log")
 
             DeleteFileIfTooBig(logFilePath)
 
@@ -459,7 +459,7 @@ Public Class Log
         Try
             Dim logFilePath As String
 
-            logFilePath = String.Format("C:\NinjaAutoprovAppData\NinjaAutoprovPolls.log", Web.HttpContext.Current.Request.PhysicalApplicationPath)
+            logFilePath = Path.Combine(INI.AppDataFolder, "NinjaAutoprovPolls.log")
 
             DeleteFileIfTooBig(logFilePath)
 
@@ -477,7 +477,7 @@ Public Class Log
         Try
             Dim logFilePath As String
 
-            logFilePath = String.Format("C:\NinjaAutoprovAppData\NinjaAutoprovEditor.log", Web.HttpContext.Current.Request.PhysicalApplicationPath)
+            logFilePath = Path.Combine(INI.AppDataFolder, "NinjaAutoprovEditor.log")
 
             DeleteFileIfTooBig(logFilePath)
 
@@ -495,7 +495,7 @@ Public Class Log
         Try
             Dim logFilePath As String
 
-            logFilePath = String.Format("C:\NinjaAutoprovAppData\NinjaAutoprovEditor.log", Web.HttpContext.Current.Request.PhysicalApplicationPath)
+            logFilePath = Path.Combine(INI.AppDataFolder, "NinjaAutoprovEditor.log")
 
             DeleteFileIfTooBig(logFilePath)
 

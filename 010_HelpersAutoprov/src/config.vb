@@ -47,13 +47,13 @@ Public Class SystemConfig
     End Function
 
     ''' <summary>
-    ''' A path whose second character begins ":\" is used as is. Any other path is prefixed with the
+    ''' A rooted path, or one whose second character begins ":\", is used as is. Any other path is prefixed with the
     ''' application root of the current request, so an HttpContext is needed; "App_Data\x.config"
     ''' becomes "&lt;app root&gt;App_Data\x.config".
     ''' </summary>
     Private Shared Function GetXmlPath(WC_CONFIG_DATA_PATH As String) As String
         Dim dsPath As String = WC_CONFIG_DATA_PATH
-        If dsPath > "" AndAlso dsPath.Length > 2 AndAlso Not dsPath.Substring(1).StartsWith(":\") Then
+        If dsPath > "" AndAlso dsPath.Length > 2 AndAlso Not dsPath.Substring(1).StartsWith(":\") AndAlso Not IO.Path.IsPathRooted(dsPath) Then
             Dim request As HttpRequest = HttpContext.Current.Request
             dsPath = request.PhysicalApplicationPath & dsPath
         End If
@@ -127,8 +127,8 @@ Public Class Config
         ' This also runs when the read failed, so an empty path always falls back to the fixed
         ' folder, and that value is passed to XML.SetNodeValue for the software_folder_path node.
         If softwareFolderPath = "" Then
-            softwareFolderPath = "C:\NinjaAutoprovAppData\"
-            Dim pathXMLConfig As String = IO.Path.Combine("C:\NinjaAutoprovAppData\", "system.config")
+            softwareFolderPath = INI.AppDataFolder
+            Dim pathXMLConfig As String = IO.Path.Combine(INI.AppDataFolder, "system.config")
             XML.SetNodeValue(pathXMLConfig, "field[id=""software_folder_path""]", softwareFolderPath)
         End If
 
@@ -138,7 +138,7 @@ Public Class Config
     Public Shared Function ReadAppConfiguration(ByRef ds As DataSet) As Boolean
         Dim successfullyReaded As Boolean = True
         ds = New DataSet("NinjaAutoprov")
-        Dim DBConfigData As String = "C:\NinjaAutoprovAppData\" & "system.config"
+        Dim DBConfigData As String = IO.Path.Combine(INI.AppDataFolder, "system.config")
 
         Dim file As New FileInfo(DBConfigData)
 

@@ -11,7 +11,7 @@ Public Class Common
 
     Public Shared Function System_GetFilePath(defaultPath As String) As String
         Dim dsPath As String = defaultPath
-        If dsPath > "" AndAlso dsPath.Length > 2 AndAlso Not dsPath.Substring(1).StartsWith(":\") Then
+        If dsPath > "" AndAlso dsPath.Length > 2 AndAlso Not dsPath.Substring(1).StartsWith(":\") AndAlso Not IO.Path.IsPathRooted(dsPath) Then
             Dim request As HttpRequest = HttpContext.Current.Request
             dsPath = request.PhysicalApplicationPath & dsPath
         End If

@@ -11,7 +11,7 @@ Friend Class XmlParamsReader
     ''' thrown; a failed read returns an empty DataSet, never Nothing.
     ''' </summary>
     Friend Shared Function ReadTemplateXml(createXmlIfNotFound As Boolean, ByRef err As String) As DataSet
-        Dim xmlParamsPath As String = String.Format("{0}{1}", "C:\NinjaAutoprovAppData\", "base_params.xml")
+        Dim xmlParamsPath As String = Path.Combine(INI.AppDataFolder, "base_params.xml")
 
         If createXmlIfNotFound Then
             Dim appPath As String = HttpContext.Current.Request.PhysicalApplicationPath

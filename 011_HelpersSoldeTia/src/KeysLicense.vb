@@ -212,6 +212,9 @@ Public Class KeysLicense
             Public PhoneIDs As New List(Of JugglerKeyPhoneID)
             Public Params As New List(Of Helpers.AprParam)
 
+            Sub New()
+            End Sub
+
             ''' <summary>
             ''' A missing column gives the default from NotNullValue for the type. Booleans are
             ''' converted with CBool before that.

@@ -20,6 +20,9 @@ Public Module Structures
         Public CustomerCompany As String
         Public CustomerLanguage As Language
 
+        Public Sub New()
+        End Sub
+
         Public Sub New(ByVal aGUID As String, ByVal aAgentType As AgentType, ByVal aRights As String, ByVal aFirstname As String, ByVal aLastname As String, ByVal aEmail As String, ByVal aLastLogin As Date, ByVal aCustomerReferrer As String, ByVal aCustomerNumber As Integer, ByVal aCustomerCompany As String, ByVal aCustomerLanguage As Language)
             GUID = aGUID
             AgentType = aAgentType

@@ -1,0 +1,12 @@
+Public Class Enums
+    ''' <summary>
+    ''' The RequestType column of the licence request history.
+    ''' </summary>
+    Public Enum ServiceRequestType
+        NotSet = 0
+        NewOrder = 1
+        Upgrade = 2
+        Cancellation = 3
+        Update = Upgrade
+    End Enum
+End Class
