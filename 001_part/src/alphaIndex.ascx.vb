@@ -39,5 +39,11 @@ Namespace ASP
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/editor/builder/alphaIndex.ascx"
         End Sub
+
+        Protected Overrides ReadOnly Property SupportAutoEvents() As Boolean
+            Get
+                Return False
+            End Get
+        End Property
     End Class
 End Namespace

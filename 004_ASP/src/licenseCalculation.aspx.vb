@@ -937,10 +937,10 @@ Partial Class editor_licensing_licenseCalculation
                     AddTD(tbl, True, item.InvoiceNumber)
                     AddTD(tbl, False, item.LicenseKey)
                     ' "00" pads to two digits, e.g. 5 becomes "05".
-                    AddTD(tbl, False, Format(item.Quantity, "00"), "right")
+                    AddTD(tbl, False, Strings.Format(item.Quantity, "00"), "right")
                     AddTD(tbl, False, FormatCurrency(item.UnitPrice, 3), "right")
 
-                    AddTD(tbl, False, Format(item.CalculationDays, "00"), "right")
+                    AddTD(tbl, False, Strings.Format(item.CalculationDays, "00"), "right")
                     AddTD(tbl, False, FormatCurrency(totalAmount, 3), "right")
 
                 Next

@@ -248,7 +248,7 @@ Public Class editor_phone_params_brandSetup
         Dim schemeNumber As String = hid_SchemeGUID.Value
         ' + pri default scheme vsude pouzit GUID (2013-04-03)
 
-        Dim fetchUrl As String = HelpersAutoprov.Services.BuildServiceURL(baseUrl, HelpersAutoprov.Services.Service.Link, "", Helpers.BrandSetups.getCodedScheme(schemeNumber, fileExtension))
+        Dim fetchUrl As String = HelpersAutoprov.Services.BuildServiceURL(baseUrl, HelpersAutoprov.Services.Service.download_software_pack, "", Helpers.BrandSetups.getCodedScheme(schemeNumber, fileExtension))
 
 
         Dim tRes As String

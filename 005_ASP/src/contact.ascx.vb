@@ -108,7 +108,7 @@ Partial Class editor_phone_params_contact
         Dim externGUID As String = ""
         Dim persistent, [readOnly] As Integer
         Dim street, zip, city, country, remark As String
-        street = "" : zip = "" : city = "" : country = "" : remark = ""
+        street = "" : zip = "0" : city = "" : country = "" : remark = ""
         Dim DR As DataRow = Nothing
         If contactGUID > "" Then DR = Queries2.Contacts.GetContact(contactGUID)
         If DR IsNot Nothing Then

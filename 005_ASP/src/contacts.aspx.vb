@@ -217,7 +217,7 @@ Partial Class editor_phone_params_contacts
                 End If
                 If Queries2.Contacts.SaveContact(contactGUID, contactID, schemeGUID, CStr(groupRows(0)(_i_GUID)), Val(xContact.@Persistent), Val(xContact.@ReadOnly), _
                         xContact.@FirstName & "", xContact.@LastName & "", xContact.@Company & "", xContact.@Position & "", Val(xContact.@SDI), _
-                        xContact.@Street & "", xContact.@Zip & "", xContact.@City & "", xContact.@Country & "", _
+                        xContact.@Street & "", CStr(Val(xContact.@Zip)), xContact.@City & "", xContact.@Country & "", _
                         xContact.@Phone1 & "", xContact.@Phone2 & "", xContact.@Phone3 & "", xContact.@Phone4 & "", _
                         entity, accountSlot, presence, Replace(xContact.@Remark & "", "\n", Environment.NewLine)) Then count += 1
             Next

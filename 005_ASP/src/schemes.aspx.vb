@@ -6,6 +6,7 @@ Imports Telerik.Web.UI
 
 Partial Class editor_phone_params_schemes
   Inherits System.Web.UI.Page
+  Implements System.Web.SessionState.IRequiresSessionState
 
   Protected vars As SessionVars
   Private _pageInitialized As Boolean = False
@@ -816,7 +817,7 @@ Partial Class editor_phone_params_schemes
       Case _commPollReload
         Queries2.Polling.SetReloadPoll(schemeGUID, "", "", _license.pollTimer)
         HelpersBrileVia.InfoBox.ShowInfobox(_a_PollReload, HelpersBrileVia.InfoBox.InfoBoxType.InfoBox_Info, 3)
-        HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.autoprovPolls)
+        HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.reload_poll_data)
       Case _commDuplicate
         'the duplication is now submited by another btn_duplicate button
       Case _commExport
@@ -845,10 +846,10 @@ Partial Class editor_phone_params_schemes
 
     If performRebind Then
       CType(e.Item.OwnerTableView, GridTableView).OwnerGrid.Rebind()
-      If HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.autoprovPolls) Then
+      If HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.reload_poll_data) Then
         _a_dataSaved &= "<br>Poll data reloaded... OK"
       End If
-      If HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.profiles) Then
+      If HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.reload_profiles) Then
         _a_dataSaved &= "<br>Profiles reloaded... OK"
       End If
       HelpersBrileVia.InfoBox.ShowInfobox(_a_dataSaved, HelpersBrileVia.InfoBox.InfoBoxType.InfoBox_Info, 3)

@@ -150,7 +150,7 @@ Partial Class temp_dev_calculation
 
             For m As Integer = iStartMonth To iEndMonth
                 Dim cMonth As New Date(y, m, 1)
-                Dim strMonth As String = Common.MySqlDate(cMonth, True)
+                Dim strMonth As String = HelpersBrileVia.Common.MySqlDate(cMonth, True)
                 myCondition = String.Format("CustomerGUID='{0}' AND SchemeGUID='{1}' AND CalculationMonth='{2}'", EscapeSqlLiteral(strCustomerGUID), EscapeSqlLiteral(strSchemeGUID), strMonth)
                 Dim strHARDCOPY_GUID As String = SQL2.SELECT_SCALAR_FROM_TABLE(dbt_requestCalculationHardcopy, "GUID", myCondition, GetType(String))
 
@@ -240,7 +240,7 @@ Partial Class temp_dev_calculation
         '       Änderung -> "+1"
 
         ' QUERIES THIS MONTH
-        Dim wq_CalculationLastMonth As String = String.Format("CustomerGUID='{0}' AND SchemeGUID='{1}' AND CalculationMonth='{2}'", EscapeSqlLiteral(customerGUID), EscapeSqlLiteral(schemeGUID), Common.MySqlDate(thisMonth.AddMonths(-1), False))
+        Dim wq_CalculationLastMonth As String = String.Format("CustomerGUID='{0}' AND SchemeGUID='{1}' AND CalculationMonth='{2}'", EscapeSqlLiteral(customerGUID), EscapeSqlLiteral(schemeGUID), HelpersBrileVia.Common.MySqlDate(thisMonth.AddMonths(-1), False))
         ' Only rows whose CalculationMonth is the month before are read. Older rows are reached
         ' only because each run moves the rows it keeps forward into its own month.
         Dim dtLastMonthCalculation As DataTable = SQL2.SELECT_FROM_TABLE(dbt_requestCalculation, wq_CalculationLastMonth, 0)
@@ -249,7 +249,7 @@ Partial Class temp_dev_calculation
         sbRequests.Append(" AND ShowIt=1")
         sbRequests.AppendFormat(" AND SchemeGUID='{0}'", EscapeSqlLiteral(schemeGUID))
         ' The range runs from 00:00:00 on the 1st to 23:59:59 on the last day of the month.
-        sbRequests.AppendFormat(" AND CreatedDate BETWEEN '{0}' AND '{1}'", Common.MySqlDate(thisMonth, True), Common.MySqlDate(thisMonth.AddMonths(1).AddSeconds(-1), True))
+        sbRequests.AppendFormat(" AND CreatedDate BETWEEN '{0}' AND '{1}'", HelpersBrileVia.Common.MySqlDate(thisMonth, True), HelpersBrileVia.Common.MySqlDate(thisMonth.AddMonths(1).AddSeconds(-1), True))
         ' Only entries with ShowIt=1 inside this month are read, oldest first. Several requests
         ' for one licence are therefore applied in the order they were made.
         Dim dtLicenseRequestHistory As DataTable = SQL2.SELECT_FROM_TABLE(dbt_requestHistory, "*", "CreatedDate", SQL2.OrderBY.ascending, sbRequests.ToString, 0)
@@ -308,7 +308,7 @@ Partial Class temp_dev_calculation
                     If monthRequest.UpdateQuantity > 0 Then updateQuantity = monthRequest.UpdateQuantity
                 Next
 
-                If lrh.RequestType = Enums.ServiceRequestType.cancellation Then
+                If lrh.RequestType = HelpersSoldeTia.Enums.ServiceRequestType.cancellation Then
                     ' in den monat eintragen, voller Satz, IsCancellation-Satz
                     lastRequestCancelled = True
                     lastRequestQuantity = updateQuantity
@@ -318,7 +318,7 @@ Partial Class temp_dev_calculation
                     ' the old month and is not carried into the next one.
                     result.Add(New objLicenseRequestCalculation("", lrh.InvoiceNumber, lrh.CustomerNumber, lrh.LicenseKey, unitPrice, sumQuantity, 30, thisMonth, -1, 0))
 
-                ElseIf lrh.RequestType = Enums.ServiceRequestType.update Then
+                ElseIf lrh.RequestType = HelpersSoldeTia.Enums.ServiceRequestType.update Then
                     ' wenn verändert hat sich
                     '   Wenn Aktualisierungssatz kleiner Monatssatz
                     If lrh.Quantity > sumQuantity Then
@@ -473,7 +473,7 @@ Partial Class temp_dev_calculation
 
         ' The hardcopy GUID is made only after the PDF has rendered, and it is handed back through
         ' theGUID.
-        theGUID = Common.NewGUID(32)
+        theGUID = HelpersBrileVia.Common.NewGUID(32)
         wqlist = New List(Of SQL2.FieldValue)
         wqlist.Add(New SQL2.FieldValue("CustomerGUID", customerGUID))
         wqlist.Add(New SQL2.FieldValue("SchemeGUID", schemeGUID))
@@ -609,7 +609,7 @@ Partial Class temp_dev_calculation
         Public LicenseKey As String
         Public CreatedDate As Date
         Public Quantity As Integer
-        Public RequestType As Enums.ServiceRequestType
+        Public RequestType As HelpersSoldeTia.Enums.ServiceRequestType
 
         Public Sub New(_invoiceNumber As String,
                        _customerNumber As String,

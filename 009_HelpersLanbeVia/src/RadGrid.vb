@@ -620,6 +620,13 @@ Public Class RadGrid
         End Sub
 
         ''' <summary>
+        ''' bound column with an empty header, the grid's own width and left alignment
+        ''' </summary>
+        Public Sub New(ByVal _columnName As String, Optional ByVal _visible As Boolean = True)
+            Me.New(_columnName, _visible, "", 0, WebControls.HorizontalAlign.NotSet, WebControls.HorizontalAlign.NotSet)
+        End Sub
+
+        ''' <summary>
         ''' checkbox column
         ''' </summary>
         Public Sub New(ByVal _columnName As String, ByVal _visible As Boolean, ByVal _headerText As String)

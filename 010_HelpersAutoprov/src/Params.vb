@@ -164,7 +164,7 @@ Public Class Params
     ''' <param name="paramName">Param name to get its value</param>
     ''' <returns>The value found in the params string for that param. Otherwise ""</returns>
     ''' <remarks></remarks>
-    Public Shared Function GetParamValue(ByVal [params] As String, ByVal paramName As String, ByVal delimiter As paramsListDelimiter) As String
+    Public Shared Function GetParamValue(ByVal [params] As String, ByVal paramName As String, Optional ByVal delimiter As paramsListDelimiter = paramsListDelimiter.NewLine) As String
         Dim paramSeparator As String = Environment.NewLine
         If delimiter = paramsListDelimiter.ParamsSeparator Then
             paramSeparator = PARAM_DELIMITER

@@ -1,6 +1,6 @@
 Public Class Formatting
 
-    Public Shared Function FormatDate(inDate As DateTime, langCode As LanguageCodes, appendHours As Boolean, appendMinutes As Boolean, appendSeconds As Boolean, noWrap As Boolean) As String
+    Public Shared Function FormatDate(inDate As DateTime, Optional langCode As LanguageCodes = LanguageCodes.English, Optional appendHours As Boolean = False, Optional appendMinutes As Boolean = False, Optional appendSeconds As Boolean = False, Optional noWrap As Boolean = False) As String
         Dim rv As String
         Dim arr() As String
         Dim d1, d2, tmp As String

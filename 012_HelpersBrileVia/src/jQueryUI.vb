@@ -122,7 +122,7 @@ Public Class jQueryUI
     ''' Intercepts clicks on CTRL and shows a confirm dialog. When confirmed, DoPostbak takes
     ''' precedence over HyperLink. If neither is set, confirming only closes the dialog.
     ''' </summary>
-    Public Shared Sub RegisterDialogConfirm(ByVal CTRL As Control, ByVal DialogHTML As String, ByVal ConfirmText As String, ByVal CancelText As String, ByVal DoPostbak As Boolean, ByVal HyperLink As String, ByVal minimizeCode As Boolean)
+    Public Shared Sub RegisterDialogConfirm(ByVal CTRL As Control, ByVal DialogHTML As String, ByVal ConfirmText As String, ByVal CancelText As String, ByVal DoPostbak As Boolean, Optional ByVal HyperLink As String = "", Optional ByVal minimizeCode As Boolean = True)
         Dim sb As New StringBuilder()
         Dim l As String = Environment.NewLine
         ' DialogHTML is substituted only after minimizing, so its spaces and line breaks survive.

@@ -1,5 +1,5 @@
 ' Stand-in for the framework classes of another product (ObnorelPhone: CMSEditors, TextService, SystemData,
-' ApplicationData, OnClientorder, Functions, page helpers, RadWindow.Alert) that agent.aspx.vb and
+' ApplicationData, OnClientorder, Functions, page helpers) that agent.aspx.vb and
 ' licenseKey.aspx.vb use; no registry serves them. Only the members those pages call. The data calls run over
 ' the program's own connection (HelpersBrileVia.SQL2): the framework's tables (_agent, _agentRights,
 ' _functionTypes, _functionCat, _schemes, _agentSchemes, agentTypeDef) are read as views (WITH clauses) over
@@ -130,11 +130,4 @@ Public Module PageFunctions
         Next
         Return found.ToArray
     End Function
-
-    ''' <summary>Shows a message box in the browser.</summary>
-    <Runtime.CompilerServices.Extension()>
-    Public Sub Alert(window As Telerik.Web.UI.RadWindow, text As String)
-        Dim page As Page = TryCast(HttpContext.Current.CurrentHandler, Page)
-        If page IsNot Nothing Then ScriptManager.RegisterStartupScript(page, page.GetType, "radAlert", String.Format("alert('{0}');", HttpUtility.JavaScriptStringEncode(text)), True)
-    End Sub
 End Module

@@ -149,10 +149,10 @@ Namespace Telerik.Web.UI
             End If
             Dim selected As Integer = CInt(state(2))
             If selected >= 0 AndAlso selected < Items.Count Then Items(selected).Selected = True
-            _old = SelectedItem
+            _old = If(SelectedItem, Items.FirstOrDefault())
         End Sub
 
-        ''' <summary>Selects the posted item; a change from the item selected at the last render raises SelectedIndexChanged.</summary>
+        ''' <summary>Selects the posted item; a change from the item shown at the last render raises SelectedIndexChanged.</summary>
         Public Function LoadPostData(postDataKey As String, postCollection As Specialized.NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
             Dim posted As RadComboBoxItem = FindItemByValue(postCollection(postDataKey))
             If posted Is Nothing Then Return False

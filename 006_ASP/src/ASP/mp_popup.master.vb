@@ -159,6 +159,13 @@ Public Class editor_builder_mp_popup_master
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & "</body>" & vbCrLf & "</html>" & vbCrLf))
     End Sub
 
+    ' The code-behind wires its handlers with Handles; automatic wiring would run them twice.
+    Protected Overrides ReadOnly Property SupportAutoEvents() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
     Protected Overrides Sub FrameworkInitialize()
         MyBase.FrameworkInitialize()
         BuildControlTree(Me)
