@@ -229,7 +229,7 @@ Public Class [Global]
         '################################################################################################
         Dim mService As Services.Service = HelpersAutoprov.Service.GetServiceType()
         ' Only the help service stores the licence variable with True.
-        If mService = Services.Service.Help Then
+        If mService = Services.Service.reload_license Then
             '################################################################################################
             'Set the application Variable to all other services can use it for faster executions
             '################################################################################################

@@ -537,7 +537,7 @@ Partial Class editor_system_license
                 ' The cache reset goes to the autoprov URL of the newly loaded licence, with a
                 ' timeout of 30. The report below is shown whatever status or content comes back.
                 Dim url As String = Services.BuildServiceURL(license.autoprovURL, _
-                                                    Services.Service.System_DoClearCashe, _
+                                                    Services.Service.reload_license, _
                                                     "", _
                                                     "")
                 Dim statusCode As HttpStatusCode = HttpStatusCode.OK

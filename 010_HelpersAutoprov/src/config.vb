@@ -147,6 +147,7 @@ Public Class Config
         If Not file.Exists Then
             CheckFieldRows(ds)
             ds.WriteXml(DBConfigData)
+            ds.Clear()
         End If
 
         Try

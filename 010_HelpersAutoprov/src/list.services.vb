@@ -34,11 +34,6 @@ Public Class Services
         tmp_show_profiles
         tmp_show_bps
         tmp_get_anything
-        Help
-        System_DoClearCashe
-        Link
-        autoprovPolls
-        profiles
     End Enum
 
     ''' <summary>
