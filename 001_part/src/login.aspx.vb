@@ -42,7 +42,7 @@ Public Class editor_builder_login
         End If
 
         Dim vars As New SessionVars
-        Dim agentType As HelpersBrileVia.Enums.AgentType = IIf(CInt(dr("IsSuperAdmin")) = 1, HelpersBrileVia.Enums.AgentType.SuperAdmin, HelpersBrileVia.Enums.AgentType.Agent)
+        Dim agentType As HelpersBrileVia.Enums.AgentType = IIf(CInt(dr("IsSuperAdmin")) = 1, HelpersBrileVia.Enums.AgentType.superAdminGlobal, HelpersBrileVia.Enums.AgentType.Agent)
         vars.agent = New Agent(dr("GUID"), agentType, HelpersBrileVia.Common.NotNullValue(dr("Rights"), GetType(String)), HelpersBrileVia.Common.NotNullValue(dr("Schemes"), GetType(String)),
                                HelpersBrileVia.Common.NotNullValue(dr("Firstname"), GetType(String)), HelpersBrileVia.Common.NotNullValue(dr("Lastname"), GetType(String)), HelpersBrileVia.Common.NotNullValue(dr("Email"), GetType(String)), Now)
         Session("SessionVariables") = vars

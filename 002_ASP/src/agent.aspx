@@ -1,4 +1,4 @@
-<%@ Page Language="vb" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeFile="agent.aspx.vb" Inherits="editor_system_agent" %>
+<%@ Page Language="C#" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" Inherits="editor_system_agent" %>
 <%@ MasterType VirtualPath="~/editor/builder/mp_popup.master" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server">
 

@@ -1,6 +1,6 @@
-Imports telerik = Telerik.Web.UI
+Imports Telerik.Web.UI
 
-Partial Class editor_system_agent
+Partial Public Class editor_system_agent
     Inherits System.Web.UI.Page
 
     Dim myText As New TextService
@@ -25,14 +25,14 @@ Partial Class editor_system_agent
     Private Sub loadCombos()
         Dim ds As DataSet
         Dim sql As String
-        Dim comboItem As telerik.RadComboBoxItem
+        Dim comboItem As RadComboBoxItem
         sql = "SELECT agentTypeName, Cast(agentType as int) as agentType"
         sql += " FROM agentTypeDef "
         ds = SystemData.Tables.tData.GetTable(sql)
         Dim idx As Integer = 0
         For Each myRow As DataRow In ds.Tables(0).Rows
 
-            comboItem = New telerik.RadComboBoxItem(CStr(myRow.Item("agentTypeName")), CInt(myRow.Item("agentType")).ToString)
+            comboItem = New RadComboBoxItem(CStr(myRow.Item("agentTypeName")), CInt(myRow.Item("agentType")).ToString)
             Me.cmb_agentType.Items.Add(comboItem)
             idx = idx + 1
 
@@ -43,7 +43,7 @@ Partial Class editor_system_agent
     Private Sub loadData()
         Dim ds As DataSet
         Dim sql As String
-        Dim myMessage As New telerik.RadWindow
+        Dim myMessage As New RadWindow
         Dim GUID As String = getGUID()
         Dim sqlGUID As String = If(GUID, "").Replace("'", "''")
         Me.hid_GUID.Value = GUID

@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" CodeFile="licenseKey.aspx.vb" Inherits="editor_licensing_licenseKey" %>
+<%@ Page Title="" Language="C#" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" Inherits="editor_licensing_licenseKey" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server">
     <asp:HiddenField ID="hid_GUID" runat="server" />
     <asp:HiddenField ID="hid_update" runat="server" />

@@ -5,7 +5,7 @@ Imports HelpersBrileVia, HelpersLanbeVia
 ''' One account (?sid=&amp;gid=&amp;aid=, no aid for a new one): its values and the SIP credentials
 ''' of each proxy of the scheme.
 ''' </summary>
-Partial Class editor_phone_params_account
+Partial Public Class editor_phone_params_account
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
@@ -187,7 +187,7 @@ Partial Class editor_phone_params_account
     Protected Sub btn_SaveAndClose_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btn_SaveAndClose.Click
         If SaveValues() Then
             ' Closes the popup with an argument, so the opener's grid rebinds.
-            Scripts.RegStartupScript("var w = window.frameElement ? window.frameElement.radWindow : null; if (w) w.close(true);", "")
+            Scripts.RegStartupScript("var m = window.parent.GetRadWindowManager ? window.parent.GetRadWindowManager() : null; var w = m ? m.getActiveWindow() : null; if (w) w.close(true);", "")
         End If
     End Sub
 
@@ -195,7 +195,7 @@ Partial Class editor_phone_params_account
     Protected Sub rGrid_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles rGrid.Init
         _initPage()
         RadGrid.SetGeneralSettings(rGrid, True, "Default", 0, 0)
-        Style.RadGrid.SetStyle_Autoprov()
+        HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
         RadGrid.ImgFolder = Consts.URLs.Images.FolderPath
         RadGrid.ImgURLEdit = "ico16_edit.png"
         RadGrid.ImgURLUpdate = "ico16_update.png"

@@ -6,7 +6,7 @@ Imports HelpersBrileVia, HelpersLanbeVia
 ''' the filter and alpha index, reassigning an account to another group and importing accounts
 ''' into a group from a text file.
 ''' </summary>
-Partial Class editor_phone_params_accounts
+Partial Public Class editor_phone_params_accounts
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
@@ -234,7 +234,7 @@ Partial Class editor_phone_params_accounts
     Protected Sub rGrid_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles rGrid.Init
         _initPage()
         RadGrid.SetGeneralSettings(rGrid, True, "Default", 0, 0)
-        Style.RadGrid.SetStyle_Autoprov()
+        HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
         RadGrid.ImgFolder = Consts.URLs.Images.FolderPath
         RadGrid.ImgURLEdit = "ico16_edit.png"
 

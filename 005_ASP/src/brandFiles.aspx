@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" Inherits="editor_phone_params_brandFiles" CodeFile="brandFiles.aspx.vb" %>
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" Inherits="editor_phone_params_brandFiles" %>
 <%@ MasterType VirtualPath="~/editor/builder/mp_popup.master" %>
 <asp:content id="Content1" contentplaceholderid="cph_01" runat="server">
 

@@ -3,7 +3,7 @@ Imports Consts
 Imports HelpersBrileVia
 Imports HelpersLanbeVia
 
-Partial Class editor_phone_params_brandFiles
+Partial Public Class editor_phone_params_brandFiles
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
     Protected vars As SessionVars

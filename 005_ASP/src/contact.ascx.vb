@@ -6,7 +6,7 @@ Imports HelpersBrileVia
 ''' DataItem and binds the form; its save and cancel buttons raise the grid's Update/PerformInsert
 ''' and Cancel commands, and the page then calls SaveContact.
 ''' </summary>
-Partial Class editor_phone_params_contact
+Partial Public Class editor_phone_params_contact
     Inherits System.Web.UI.UserControl
 
     Protected WithEvents hid_UC_PostBack, hid_PageValidator As HiddenField

@@ -6,7 +6,7 @@ Imports HelpersBrileVia, HelpersLanbeVia
 ''' filter, and export and import of the whole list in the chosen format. A contact is edited in
 ''' contact.ascx, the contacts grid's edit form.
 ''' </summary>
-Partial Class editor_phone_params_contacts
+Partial Public Class editor_phone_params_contacts
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
@@ -233,7 +233,7 @@ Partial Class editor_phone_params_contacts
     Protected Sub gGrid_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles gGrid.Init
         _initPage()
         RadGrid.SetGeneralSettings(gGrid, True, "Default", 0, 0)
-        Style.RadGrid.SetStyle_Autoprov()
+        HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
         RadGrid.ImgFolder = Consts.URLs.Images.FolderPath
         Dim hNotSet As HorizontalAlign = HorizontalAlign.NotSet
         _groupCols.Add(New RadGrid.GridColumn(_i_GUID, False, "", 0, hNotSet, hNotSet))
@@ -260,7 +260,7 @@ Partial Class editor_phone_params_contacts
     Protected Sub cGrid_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles cGrid.Init
         _initPage()
         RadGrid.SetGeneralSettings(cGrid, True, "Default", 0, 0)
-        Style.RadGrid.SetStyle_Autoprov()
+        HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
         RadGrid.ImgFolder = Consts.URLs.Images.FolderPath
         RadGrid.ImgURLEdit = "ico16_edit.png"
         Dim hNotSet As HorizontalAlign = HorizontalAlign.NotSet

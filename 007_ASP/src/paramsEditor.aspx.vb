@@ -94,7 +94,7 @@ Public Class editor_phone_params_paramsEditor
         For Each groupControl As editor_phone_params_paramsEditorGroup In _groups
             groupControl.SetParams(schemeParams)
         Next
-        If Queries2.Params.Save(hid_ParamsGUID.Value, hid_SchemeGUID.Value, 1, AutoprovConsts.ParamsTypes.tParams, "", schemeParams.ToString, 0, 0, False) Then
+        If Queries2.Params.Save(hid_ParamsGUID.Value, hid_SchemeGUID.Value, 1, AutoprovConsts.ParamsTypes.tParams, "0", schemeParams.ToString, 0, 0, False) Then
             _params = schemeParams.ToString
             InfoBox.ShowInfobox(_a_dataSaved, InfoBox.InfoBoxType.Info, 3)
         End If

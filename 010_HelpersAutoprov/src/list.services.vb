@@ -76,6 +76,8 @@ Public Class Services
     ''' </summary>
     Public Shared Function ReloadAutoprovAppicationData(autoprovURL As String, ServiceType As Service) As Boolean
         Dim result As String
+        ' Without a licence's URL, this machine's autoprov URL, as Software.GenerateAPR takes it.
+        If autoprovURL = "" Then autoprovURL = Common.GetAutoprovURL(Common.GetAutoprovUrlCaller.NinjaAutoprovEditor)
 
         Dim url As String = Services.BuildServiceURL(autoprovURL, ServiceType, "", "")
 

@@ -15,7 +15,7 @@ Friend Class XmlParamsReader
 
         If createXmlIfNotFound Then
             Dim appPath As String = HttpContext.Current.Request.PhysicalApplicationPath
-            Dim appParamsXmlFilePath As String = String.Format("{0}App_Data\base_params.xml", appPath)
+            Dim appParamsXmlFilePath As String = Path.Combine(appPath, "App_Data", "base_params.xml")
             Dim xmlParamsFi As New FileInfo(xmlParamsPath)
             Dim appParamsFi As New FileInfo(appParamsXmlFilePath)
 

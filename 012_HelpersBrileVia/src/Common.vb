@@ -1014,8 +1014,14 @@ Public Class Common
 
 #Region "Get Processor/OS/Network InfoID"
     Shared Function GetCPUID() As ArrayList
-        Dim mos As New System.Management.ManagementClass("Win32_Processor")   'Win32_OperatingSystem
+        Dim mos As System.Management.ManagementClass
         Dim result As New ArrayList
+        ' Without WMI (Mono) no processor id can be read: the list stays empty, as when every processor fails.
+        Try
+            mos = New System.Management.ManagementClass("Win32_Processor")   'Win32_OperatingSystem
+        Catch
+            Return result
+        End Try
         For Each mo As System.Management.ManagementObject In mos.GetInstances()
             Try
                 Dim ProcessorId As String = CStr(mo("ProcessorId"))   'UniqueId

@@ -49,9 +49,14 @@ Public Class SystemData
         Private Shared Function ForeignTables() As String
             Dim sb As New StringBuilder("WITH RECURSIVE agentTypeDef AS (")
             Dim first As Boolean = True
-            For Each value As Integer In [Enum].GetValues(GetType(AgentType)).Cast(Of Integer).Distinct
+            ' One row per type: the first name declared for each value (the later ones are aliases).
+            Dim types As New Dictionary(Of Integer, String)
+            For Each field As Reflection.FieldInfo In GetType(AgentType).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+                If Not types.ContainsKey(CInt(field.GetValue(Nothing))) Then types.Add(CInt(field.GetValue(Nothing)), field.Name)
+            Next
+            For Each type As KeyValuePair(Of Integer, String) In types
                 If Not first Then sb.Append(" UNION ALL ")
-                sb.AppendFormat("SELECT '{0}' AS agentTypeName, {1} AS agentType", [Enum].GetName(GetType(AgentType), value), value)
+                sb.AppendFormat("SELECT '{0}' AS agentTypeName, {1} AS agentType", type.Value, type.Key)
                 first = False
             Next
             sb.Append("), _agent AS (SELECT GUID AS id, Active AS active, IF(IsSuperAdmin=1, 1, 2) AS FK_agentType, LoginName AS loginName,")

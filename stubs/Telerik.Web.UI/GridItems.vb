@@ -130,9 +130,19 @@ Namespace Telerik.Web.UI
     ''' <summary>The edit form below an edited row (EditForms mode): label/editor pairs, then Update/Insert and Cancel.</summary>
     Public Class GridEditFormItem
         Inherits GridEditableItem
+        ''' <summary>The ID of the user control of a WebUserControl edit form.</summary>
+        Public Const EditFormUserControlID As String = "EditFormControl"
+        Private ReadOnly _userControl As Control
 
         Friend Sub New(owner As GridTableView, columns As List(Of GridColumn), itemIndex As Integer)
             MyBase.New(owner, columns, itemIndex)
+            CssClass = "rgEditForm"
+            If owner.EditFormSettings.EditFormType = GridEditFormType.WebUserControl Then
+                _userControl = owner.Page.LoadControl(owner.EditFormSettings.UserControlName)
+                _userControl.ID = EditFormUserControlID
+                AddSpanCell().Controls.Add(_userControl)
+                Return
+            End If
             Dim form As New Table With {.CellPadding = 2}
             Dim perRow As Integer = Math.Max(1, owner.EditFormSettings.ColumnNumber)
             Dim row As TableRow = Nothing
@@ -158,7 +168,17 @@ Namespace Telerik.Web.UI
             form.Rows.Add(New TableRow)
             form.Rows(form.Rows.Count - 1).Cells.Add(buttons)
             AddSpanCell().Controls.Add(form)
-            CssClass = "rgEditForm"
+        End Sub
+
+        ''' <summary>A user control edit form gets the record (Nothing for a new one) as its DataItem, then binds.</summary>
+        Friend Overrides Sub BindCells(record As Object)
+            If _userControl Is Nothing Then
+                MyBase.BindCells(record)
+                Return
+            End If
+            Dim dataItem As Reflection.PropertyInfo = _userControl.GetType().GetProperty("DataItem")
+            If dataItem IsNot Nothing Then dataItem.SetValue(_userControl, record, Nothing)
+            _userControl.DataBind()
         End Sub
 
         Public Overrides ReadOnly Property IsInEditMode As Boolean

@@ -9,49 +9,61 @@ Imports System.Web.Hosting
 
 Public Module WebHost
     Public Sub Main(args As String())
-        Dim site = Path.GetFullPath(args(0)), prefix = If(args.Length > 1, args(1), "http://127.0.0.1:8080/")
+        site = Path.GetFullPath(args(0))
+        Dim prefix = If(args.Length > 1, args(1), "http://127.0.0.1:8080/")
         Dim listener As New HttpListener()
         listener.Prefixes.Add(prefix)
         listener.Start()
         Console.WriteLine("serving {0} on {1}", site, prefix)
-        Dim app As AppHost = Nothing
         Do
-            Dim ctx = listener.GetContext()
-            Try
-                Dim req = ctx.Request, body As Byte() = {}
-                If req.HasEntityBody Then
-                    Using ms As New MemoryStream() : req.InputStream.CopyTo(ms) : body = ms.ToArray() : End Using
-                End If
-                Dim headers As New List(Of String)
-                For Each k As String In req.Headers.AllKeys : headers.Add(k) : headers.Add(req.Headers(k)) : Next
-                Dim res As Reply = Nothing
-                For attempt = 1 To 2 ' the application domain unloads itself on changes: make a new one then
-                    Try
-                        If app Is Nothing Then app = CType(ApplicationHost.CreateApplicationHost(GetType(AppHost), "/", site), AppHost)
-                        res = app.Process(req.HttpMethod, req.Url.AbsolutePath, req.Url.Query.TrimStart("?"c), "HTTP/" & req.ProtocolVersion.ToString(),
-                                          headers.ToArray(), body, req.RemoteEndPoint.Address.ToString(), req.RemoteEndPoint.Port, req.LocalEndPoint.Port)
-                        Exit For
-                    Catch ex As AppDomainUnloadedException
-                        app = Nothing
-                    End Try
-                Next
-                ctx.Response.StatusCode = res.Status
-                ctx.Response.StatusDescription = res.StatusText
-                For i = 0 To res.Headers.Count - 2 Step 2
-                    Select Case res.Headers(i).ToLowerInvariant()
-                        Case "content-length", "transfer-encoding", "connection", "keep-alive"
-                        Case "content-type" : ctx.Response.ContentType = res.Headers(i + 1)
-                        Case Else : ctx.Response.Headers.Add(res.Headers(i), res.Headers(i + 1))
-                    End Select
-                Next
-                ctx.Response.ContentLength64 = res.Body.Length
-                ctx.Response.OutputStream.Write(res.Body, 0, res.Body.Length)
-            Catch ex As Exception
-                Console.Error.WriteLine(ex)
-                Try : ctx.Response.StatusCode = 500 : Catch : End Try
-            End Try
-            Try : ctx.Response.Close() : Catch : End Try
+            Threading.ThreadPool.QueueUserWorkItem(AddressOf Serve, listener.GetContext())
         Loop
+    End Sub
+
+    Private site As String, app As AppHost, appLock As New Object
+
+    Private Sub Serve(state As Object)
+        Dim ctx = CType(state, HttpListenerContext)
+        Try
+            Dim req = ctx.Request, body As Byte() = {}
+            If req.HasEntityBody Then
+                Using ms As New MemoryStream() : req.InputStream.CopyTo(ms) : body = ms.ToArray() : End Using
+            End If
+            Dim headers As New List(Of String)
+            For Each k As String In req.Headers.AllKeys : headers.Add(k) : headers.Add(req.Headers(k)) : Next
+            Dim res As Reply = Nothing
+            For attempt = 1 To 2 ' the application domain unloads itself on changes: make a new one then
+                Dim host As AppHost
+                SyncLock appLock
+                    If app Is Nothing Then app = CType(ApplicationHost.CreateApplicationHost(GetType(AppHost), "/", site), AppHost)
+                    host = app
+                End SyncLock
+                Try
+                    res = host.Process(req.HttpMethod, req.Url.AbsolutePath, req.Url.Query.TrimStart("?"c), "HTTP/" & req.ProtocolVersion.ToString(),
+                                       headers.ToArray(), body, req.RemoteEndPoint.Address.ToString(), req.RemoteEndPoint.Port, req.LocalEndPoint.Port)
+                    Exit For
+                Catch ex As AppDomainUnloadedException
+                    SyncLock appLock
+                        If app Is host Then app = Nothing
+                    End SyncLock
+                End Try
+            Next
+            ctx.Response.StatusCode = res.Status
+            ctx.Response.StatusDescription = res.StatusText
+            For i = 0 To res.Headers.Count - 2 Step 2
+                Select Case res.Headers(i).ToLowerInvariant()
+                    Case "content-length", "transfer-encoding", "connection", "keep-alive"
+                    Case "content-type" : ctx.Response.ContentType = res.Headers(i + 1)
+                    Case Else : ctx.Response.Headers.Add(res.Headers(i), res.Headers(i + 1))
+                End Select
+            Next
+            ctx.Response.ContentLength64 = res.Body.Length
+            ctx.Response.OutputStream.Write(res.Body, 0, res.Body.Length)
+        Catch ex As Exception
+            Console.Error.WriteLine(ex)
+            Try : ctx.Response.StatusCode = 500 : Catch : End Try
+        End Try
+        Try : ctx.Response.Close() : Catch : End Try
     End Sub
 End Module
 
@@ -161,8 +173,9 @@ Public Class Worker
     Public Overrides Sub SendUnknownResponseHeader(name As String, value As String)
         Reply.Headers.Add(name) : Reply.Headers.Add(value)
     End Sub
+    Private closed As Boolean
     Public Overrides Sub SendResponseFromMemory(data As Byte(), length As Integer)
-        Output.Write(data, 0, length)
+        If Not closed Then Output.Write(data, 0, length)
     End Sub
     Public Overrides Sub SendResponseFromFile(filename As String, offset As Long, length As Long)
         Using f = File.OpenRead(filename)
@@ -177,6 +190,10 @@ Public Class Worker
     Public Overrides Sub FlushResponse(finalFlush As Boolean)
     End Sub
     Public Overrides Sub EndOfRequest()
+        Done.Set()
+    End Sub
+    Public Overrides Sub CloseConnection() ' Response.Close() (nothing written after it goes out), or the runtime's error path
+        closed = True
         Done.Set()
     End Sub
 End Class

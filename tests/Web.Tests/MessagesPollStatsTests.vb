@@ -20,7 +20,7 @@ Public Class MessagesPollStatsTests
         Dim page = OpenEditor(s, "msgScheme1")
         Dim limit = Date.Today.AddDays(2)
         s.Click(page, "btn_Next", New Dictionary(Of String, String) From {
-                {"rEditor", "<b>Hello phones</b>"}, {"tBox_Width", "500"}, {"tBox_Height", "250"}, {"cBox_Modal", "on"},
+                {"rEditor", Uri.EscapeDataString("<b>Hello phones</b>")}, {"tBox_Width", "500"}, {"tBox_Height", "250"}, {"cBox_Modal", "on"},
                 {"tBox_FadeInMS", "300"}, {"rDatePick_DateLimit", limit.ToString("yyyy-MM-dd")},
                 {"tBox_MessageDateLimitHour", "13"}, {"tBox_MessageDateLimitMinutes", "45"}})
 

@@ -28,7 +28,7 @@ Public Class SiteFixture
     End Sub
 
     ''' <param name="withDatabase">False: config.ini defines no database (the wizard's start).</param>
-    Public Sub New(withDatabase As Boolean)
+    Friend Sub New(withDatabase As Boolean)
         Dim cs = If(Environment.GetEnvironmentVariable("AUTOPROV_TEST_MYSQL"), "Host=127.0.0.1;Port=3306;User=autoprov;Pwd=autoprov")
         For Each part In cs.Split(";"c)
             Dim kv = part.Split({"="c}, 2)
@@ -263,7 +263,7 @@ Public Class WebSession
         Dim page = [Get]("editor/builder/login.aspx")
         Dim button = Regex.Match(page.Body, "<input\b[^>]*type=""(submit|image)""[^>]*>", RegexOptions.IgnoreCase)
         Return Click(page, Resp.Attr(button.Value, "name"),
-                     New Dictionary(Of String, String) From {{"LoginName", user}, {"LoginPsw", password}})
+                     New Dictionary(Of String, String) From {{"tBox_LoginName", user}, {"tBox_LoginPsw", password}})
     End Function
 
     Private Shared Function Merge(page As Resp, values As IDictionary(Of String, String)) As NameValueCollection

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/editor/builder/mp_popup.master" Inherits="editor_phone_params_contacts" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" MasterPageFile="~/editor/builder/mp_popup.master" Inherits="editor_phone_params_contacts" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server">
 
 <asp:HiddenField id="hid_SchemeGUID" runat="server" />

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="calculation.aspx.vb" Inherits="temp_dev_calculation" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="temp_dev_calculation" %>
 
 <%@ Register assembly="Telerik.Web.UI" namespace="Telerik.Web.UI" tagprefix="telerik" %>
 
