@@ -282,11 +282,11 @@ Partial Class editor_system_configuration
   Protected Sub img_RemoveLogoBig_Click(sender As Object, e As ImageClickEventArgs) Handles img_RemoveLogoBig.Click
     Dim fsBasePath As String = Request.PhysicalApplicationPath
     Dim fsPath As String = Consts.URLs.Images.FolderPath
-    ' Example: "~/images/" becomes "images\", giving the application root plus
-    ' "images\LogoBig.jpg". The same steps appear in uploadLogos and must stay in step with these.
+    ' Example: "~/images/" becomes "images" plus the path separator, giving the application root plus
+    ' "images/LogoBig.jpg". The same steps appear in uploadLogos and must stay in step with these.
     fsPath = Replace(fsPath, "../", "")
     fsPath = Replace(fsPath, "~/", "")
-    fsPath = Replace(fsPath, "/", "\")
+    fsPath = Replace(fsPath, "/", Path.DirectorySeparatorChar)
     Dim fsFullPath As String = fsBasePath & fsPath & "LogoBig.jpg"
     Dim fsFile As New System.IO.FileInfo(fsFullPath)
     'delete setting from db
@@ -354,7 +354,7 @@ Partial Class editor_system_configuration
   End Sub
   Private Sub uploadLogos()
     Dim val_files As HttpFileCollection = Request.Files
-    If val_files.Count > 0 Then
+    If val_files.Count > 0 AndAlso val_files(0).FileName > "" Then
       ' Only the first posted file is used. GetFileName strips any client folder path from the
       ' name.
       Dim val_fName As String = Path.GetFileName(val_files(0).FileName)
@@ -370,7 +370,7 @@ Partial Class editor_system_configuration
           Dim fsPath As String = Consts.URLs.Images.FolderPath
           fsPath = Replace(fsPath, "../", "")
           fsPath = Replace(fsPath, "~/", "")
-          fsPath = Replace(fsPath, "/", "\")
+          fsPath = Replace(fsPath, "/", Path.DirectorySeparatorChar)
           ' A failed disk write shows an alert, but the database setting saved above is kept.
           Try : val_files(0).SaveAs(fsBasePath & fsPath & "LogoBig.jpg") : Catch ex As Exception : SetAlert(_a_cannotUploadFile) : End Try
         End If

@@ -44,7 +44,12 @@ Public Class editor_system_importExport
     Dim _rightShow, _rightEdit As Boolean
     Dim _license As XLicense.Lic
     Dim _t_pageTitle As String
-    Dim _a_selectFile, _a_importFailed, _a_imported, _a_transferFailed, _a_exported, _t_lastAutobackup As String
+    Const _a_selectFile As String = "Select an export file (.bin) to import!"
+    Const _a_importFailed As String = "Nothing was imported: the file is empty or not an export file."
+    Const _a_imported As String = "Data imported (tables / rows):"
+    Const _a_transferFailed As String = "The transfer with the other server failed."
+    Const _a_exported As String = "Data sent to the other server"
+    Const _t_lastAutobackup As String = "Last auto backup:"
 
     Protected Sub Page_Init(sender As Object, e As System.EventArgs) Handles Me.Init
 
@@ -76,12 +81,6 @@ Public Class editor_system_importExport
         Const resName As String = "editor_builder_system_importExport"
 
         _t_pageTitle = GetString(rm, resName, "", 2, False)
-        _a_selectFile = GetString(rm, resName, "", 3, False)
-        _a_importFailed = GetString(rm, resName, "", 4, False)
-        _a_imported = GetString(rm, resName, "", 5, False)
-        _a_transferFailed = GetString(rm, resName, "", 6, False)
-        _a_exported = GetString(rm, resName, "", 7, False)
-        _t_lastAutobackup = GetString(rm, resName, "", 8, False)
 
         For Each ctrl As System.Web.UI.Control In New System.Web.UI.Control() {lbl_Export, cBox_Agents, cBox_Schemes, cBox_ParamsError, cBox_Messages, lbl_Import}
             GetControlString(rm, resName, "", True, ctrl)
@@ -108,10 +107,6 @@ Public Class editor_system_importExport
         upl_Import.Attributes.Add("size", "70")
         ' The postback starts only with a chosen file; the server checks it again.
         btn_Import.OnClientClick = String.Format("return $('#{0}').val().length>0", upl_Import.ClientID)
-
-        ' Each block is shown when the licence names that other server.
-        div_primary.Visible = GetServerURL(True) > ""
-        div_fallback.Visible = GetServerURL(False) > ""
     End Sub
 
     Private Sub LoadAutobackupInfo()
@@ -123,15 +118,17 @@ Public Class editor_system_importExport
 
     ''' <summary>
     ''' The autoprov URL of the other server: the primary one (the session's, else the licence's first enabled one)
-    ''' or the licence's fallback server.
+    ''' or the licence's fallback server; this machine's own URL when the licence names none.
     ''' </summary>
     Private Function GetServerURL(primary As Boolean) As String
-        If Not primary Then Return _license.fallbackAutoprovURL
-        Dim primaryServer As XLicense.LicPrimaryServer = TryCast(Session("Session_PrimaryServer"), XLicense.LicPrimaryServer)
-        If primaryServer Is Nothing AndAlso _license.PrimaryServers IsNot Nothing Then
-            primaryServer = _license.PrimaryServers.Find(Function(ps) ps.Enabled)
+        Dim url As String = _license.fallbackAutoprovURL
+        If primary Then
+            Dim primaryServer As XLicense.LicPrimaryServer = TryCast(Session("Session_PrimaryServer"), XLicense.LicPrimaryServer)
+            If primaryServer Is Nothing Then primaryServer = _license.PrimaryServers.Find(Function(ps) ps.Enabled)
+            url = If(primaryServer Is Nothing, "", primaryServer.AutoprovURL)
         End If
-        Return If(primaryServer Is Nothing, "", primaryServer.AutoprovURL)
+        If url = "" Then url = Request.Url.GetLeftPart(UriPartial.Authority) & VirtualPathUtility.AppendTrailingSlash(Request.ApplicationPath)
+        Return url
     End Function
 
     Protected Sub btn_Export_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles btn_Export.Click

@@ -2,7 +2,7 @@ Imports HelpersAutoprov
 Imports HelpersBrileVia
 Imports HelpersBrileVia.SQL2
 
-Partial Class editor_wizard_wizard
+Partial Public Class editor_wizard_wizard
 	Inherits System.Web.UI.Page
 
 #Region "Global variables"

@@ -3,7 +3,7 @@ Imports System.Text
 Imports HelpersBrileVia
 Imports HelpersBrileVia.SQL2
 
-Partial Class editor_wizard_wizard_fallback
+Partial Public Class editor_wizard_wizard_fallback
 	Inherits System.Web.UI.Page
 
 #Region "Global parametres"

@@ -13,7 +13,9 @@ Partial Public Class editor_licensing_licenseKey
 
     Dim _rightShow, _rightEdit As Boolean
     Dim _license As HelpersAutoprov.XLicense.Lic
-    Dim _a_dataSaved, _a_noKeyGenerated, _e_checkInput As String
+    Dim _a_dataSaved As String
+    Const _a_noKeyGenerated As String = "No licence key was made: the licence-code generator refused."
+    Const _e_checkInput As String = "Check the date (yyyy-MM-dd) and the counter!"
 
     Protected Sub Page_Init(sender As Object, e As System.EventArgs) Handles Me.Init
         vars = CType(Session("SessionVariables"), SessionVars)
@@ -44,8 +46,6 @@ Partial Public Class editor_licensing_licenseKey
         Const resName As String = "editor_builder_licensing_licenseKey"
 
         _a_dataSaved = GetGeneralString(rm, GeneralStrings.DataSaved, "", False)
-        _a_noKeyGenerated = GetString(rm, resName, "", 2, False)
-        _e_checkInput = GetString(rm, resName, "", 3, False)
         For Each ctrl As System.Web.UI.Control In New System.Web.UI.Control() {lbl_customerNumber, lbl_invoiceNumber, lbl_licenseKey, lbl_licenseDate, lbl_licenseCounter, lbl_params}
             GetControlString(rm, resName, "", True, ctrl)
         Next

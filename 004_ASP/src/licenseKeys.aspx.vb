@@ -36,8 +36,8 @@ Public Class editor_licensing_licenseKeys
     Private _rightShow, _rightEdit As Boolean
     Private _gridCols As New ArrayList
     Private _schemes As DataTable
-    Private _t_pageTitle, _t_all, _t_yes, _t_no As String
-    Private _h_scheme, _h_customerNumber, _h_invoiceNumber, _h_licenseKey, _h_licenseCounter, _h_isActive, _h_isTestKey, _h_licenseDate, _h_validUntil As String
+    Private _t_pageTitle, _t_yes, _t_no As String
+    Private Const _t_all As String = "all"
 
     Private Const _dmLicenseKeys As String = "LicenseKeys"
     Private Const _dmPhoneIDs As String = "PhoneIDs"
@@ -91,18 +91,8 @@ Public Class editor_licensing_licenseKeys
         Dim rm As ResourceManager = GetResourceManager(vars.Language)
         Const resName As String = "editor_builder_licensing_licenseKeys"
         _t_pageTitle = GetString(rm, resName, "", 2, False)
-        _t_all = GetString(rm, resName, "", 3, False)
         _t_yes = GetGeneralString(rm, GeneralStrings.Yes, "", False)
         _t_no = GetGeneralString(rm, GeneralStrings.No, "", False)
-        _h_scheme = GetString(rm, resName, "", 10, True)
-        _h_customerNumber = GetString(rm, resName, "", 11, True)
-        _h_invoiceNumber = GetString(rm, resName, "", 12, True)
-        _h_licenseKey = GetString(rm, resName, "", 13, True)
-        _h_licenseCounter = GetString(rm, resName, "", 14, True)
-        _h_isActive = GetString(rm, resName, "", 15, True)
-        _h_isTestKey = GetString(rm, resName, "", 16, True)
-        _h_licenseDate = GetString(rm, resName, "", 17, True)
-        _h_validUntil = GetString(rm, resName, "", 18, True)
         For Each ctrl As System.Web.UI.Control In New System.Web.UI.Control() {lbl_FilterSchemes, lbl_FilterCustomerNumber, lbl_FilterInvoiceNumber, lbl_FilterLicenseKey, lbl_FilterPhoneID}
             GetControlString(rm, resName, "", True, ctrl)
         Next
@@ -171,15 +161,15 @@ Public Class editor_licensing_licenseKeys
         HelpersLanbeVia.RadGrid.SetGeneralSettings(rGrid, True, "Default", 0, 0)
         HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_GUID, False, "", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_SchemeGUID, True, _h_scheme, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_CustomerNumber, True, _h_customerNumber, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_InvoiceNumber, True, _h_invoiceNumber, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseKey, True, _h_licenseKey, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseCounter, True, _h_licenseCounter, 0, HorizontalAlign.Center, HorizontalAlign.Center))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsActive, True, _h_isActive))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsTestKey, True, _h_isTestKey))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseDate, True, _h_licenseDate, 0, HorizontalAlign.Center, HorizontalAlign.Center))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_ValidUntil, True, _h_validUntil, 0, HorizontalAlign.Center, HorizontalAlign.Center))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_SchemeGUID, True, "Scheme", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_CustomerNumber, True, "Customer no.", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_InvoiceNumber, True, "Invoice no.", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseKey, True, "Licence key", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseCounter, True, "Counter", 0, HorizontalAlign.Center, HorizontalAlign.Center))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsActive, True, "Active"))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsTestKey, True, "Test key"))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseDate, True, "Licence date", 0, HorizontalAlign.Center, HorizontalAlign.Center))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_ValidUntil, True, "Valid until", 0, HorizontalAlign.Center, HorizontalAlign.Center))
         HelpersLanbeVia.RadGrid.RenderTableView(rGrid.MasterTableView, _gridCols)
         rGrid.PageSize = vars.sys_recordsetCountSchemes
         With rGrid.MasterTableView
@@ -210,7 +200,7 @@ Public Class editor_licensing_licenseKeys
             Dim dItem As GridDataItem = CType(e.Item, GridDataItem)
             Dim theGUID As String = CStr(dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_GUID))
             Dim schemes As DataRow() = _schemes.Select(String.Format("GUID='{0}'", dItem(_i_SchemeGUID).Text.Replace("'", "''")))
-            dItem(_i_SchemeGUID).Text = IIf(schemes.Length > 0, schemes(0)("Description"), "&nbsp;")
+            dItem(_i_SchemeGUID).Text = If(schemes.Length > 0, CStr(schemes(0)("Description")), "&nbsp;")
             ' A key opens its record; the valid-until date opens the calendar.
             Dim title As String = HttpUtility.JavaScriptStringEncode(dItem(_i_CustomerNumber).Text)
             dItem(_i_LicenseKey).Text = String.Format("<a href=""#"" onclick=""return showLicenseKey('{0}', '{1}')"">{2}</a>", theGUID, title, IIf(dItem(_i_LicenseKey).Text = "" Or dItem(_i_LicenseKey).Text = "&nbsp;", "&hellip;", dItem(_i_LicenseKey).Text))

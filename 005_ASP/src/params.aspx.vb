@@ -276,7 +276,7 @@ Partial Class editor_phone_params_params
                     InfoBox.ShowInfobox(_e_checkInput, InfoBox.InfoBoxType.WARNING, 5)
                 Else
                     'Save
-                    ok = Queries2.Params.Save(AccessTypeGUID, schemeGUID, boolActive, AutoprovConsts.ParamsTypes.GlobalSet, "", paramsValue, idx, 0, False)
+                    ok = Queries2.Params.Save(AccessTypeGUID, schemeGUID, boolActive, AutoprovConsts.ParamsTypes.GlobalSet, "0", paramsValue, idx, 0, False)
                 End If
 
             Case _c_Delete
