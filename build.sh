@@ -19,7 +19,7 @@ build() {
 # pages that have no ASP.* class, and the static scripts from the npm registry.
 site() {
   local app=001_part/src bin=site/bin
-  mkdir -p site && find site -mindepth 1 -delete && mkdir -p $bin site/js site/css  # the folder stays: a running host keeps it
+  mkdir -p site && find site -mindepth 1 -delete && mkdir -p $bin site/js site/css site/images  # the folder stays: a running host keeps it
   cp -a $app/bin/Debug/. $bin/
   cp $app/App_GlobalResources/bin/Debug/App_GlobalResources.dll stubs/WebHost/bin/Debug/WebHost.exe $bin/
   cp $app/web.config $app/Global.asax $app/PrecompiledApp.config site/

@@ -221,6 +221,9 @@ Public Class XLicense
             dalmeTro = New List(Of LicDalmetro)
 
             ReadLicense(licenseFilePath, enableUpdateLic, forceIsDemo, enableBranding, enableXWCGEchos, licenseDate, customerGUID, cpuID, holderCpuID, saltKey, serverType, serverGUID, enableFallback, seats, allowDisablePolling, activatePollTimer, pollTimer, autoprovURL, fallbackAutoprovURL, AppendIsDemoToPollFetchURL, MasterLicenseOnlineCheck, Brands, PrimaryServers, Params, Modules, Licensing, dalmeTro, Err)
+            ' A file that can't be read stops ReadLicense before the brands: as for a licence without brand rows, the
+            ' Lic holds one brand from the (empty) single-brand values, since callers read Brands(0).
+            If Brands.Count = 0 Then Brands.Add(New LicBrand(True, 0, "", ""))
             If checkCpuId AndAlso Err = Enums.LicError.NotSet AndAlso Not Common.IsValidCpuId(cpuID, holderCpuID) Then Err = Enums.LicError.cpu_id_does_not_match
 
             isValidLicence = (Err = Enums.LicError.NotSet)
