@@ -179,6 +179,8 @@ Partial Public Class Queries
                 columns.Add(New TableField("Quantity", FieldTypes.int))
                 columns.Add(New TableField("LicenseKey", FieldTypes.varchar_255))
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
+                ' ShowIt is read by temp_dev/calculation.aspx: only entries with ShowIt=1 are calculated there.
+                columns.Add(New TableField("ShowIt", FieldTypes.boolean))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, , True))
 
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_history), columns)

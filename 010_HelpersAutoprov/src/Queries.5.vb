@@ -46,6 +46,9 @@ Partial Public Class Queries
                 c.Add(New TableField("Quantity", FieldTypes.Number, "", False, "", False, False))
                 c.Add(New TableField("CalculationDays", FieldTypes.Number, "", False, "", False, False))
                 c.Add(New TableField("CalculationMonth", FieldTypes.Char, "", False, "", False, False))
+                ' IsCancellation and UpdateQuantity are read and written by temp_dev/calculation.aspx.
+                c.Add(New TableField("IsCancellation", FieldTypes.Number, "", False, "", False, False))
+                c.Add(New TableField("UpdateQuantity", FieldTypes.Number, "", False, "", False, False))
                 ' On MySQL, RoboTimeStamp is a TimeStamp column, while the OleDB tables declare it
                 ' as DateTime without the True flag.
                 c.Add(New TableField("RoboTimeStamp", FieldTypes.TimeStamp, "", True, "", False, False))

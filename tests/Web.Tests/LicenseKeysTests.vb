@@ -1,0 +1,59 @@
+Imports Xunit
+
+''' <summary>The licence-key pages, reached by their URLs (the menu shows them only with a licensing licence).</summary>
+<Collection("site")>
+Public Class LicenseKeysTests
+    Private ReadOnly site As SiteFixture
+
+    Public Sub New(site As SiteFixture)
+        Me.site = site
+    End Sub
+
+    ''' <summary>Puts a key record into the table and returns its GUID.</summary>
+    Private Function AddKey(customerNumber As String, licenseKey As String) As String
+        Dim keyGuid = "lk" & System.Guid.NewGuid().ToString("N").Substring(0, 20)
+        site.Sql(String.Format("INSERT INTO ninja_keys_license_codes (GUID, CustomerNumber, InvoiceNumber, SchemeGUID, BrandID, LicenseKey, LicenseCounter, Factor, IsActive, IsTestKey, LicenseDate, ValidUntil, Firstname, Lastname, Company, CustomerNumber2) " &
+                               "VALUES ('{0}', '{1}', 'INV-{1}', '', '0', '{2}', 3, 1.5, 1, 0, '2024-01-15', '1899-12-31', '', '', '', '')", keyGuid, customerNumber, licenseKey))
+        Return keyGuid
+    End Function
+
+    <Fact>
+    Public Sub FilterByCustomerNumberListsOnlyThatCustomersKeys()
+        Dim s As New WebSession(site)
+        s.Login()
+        AddKey("CU-7001", "KEYAAA7001")
+        AddKey("CU-8002", "KEYBBB8002")
+        Dim page = s.Get("editor/licensing/licenseKeys.aspx")
+        Assert.Contains("KEYBBB8002", page.Body)
+        Dim filtered = s.Click(page, "btn_FilterSet", New Dictionary(Of String, String) From {{"tBox_FilterCustomerNumber", "7001"}})
+        Assert.Contains("KEYAAA7001", filtered.Body)
+        Assert.DoesNotContain("KEYBBB8002", filtered.Body)
+        Dim cleared = s.Click(filtered, "btn_FilterClear")
+        Assert.Contains("KEYBBB8002", cleared.Body)
+    End Sub
+
+    <Fact>
+    Public Sub KeyPageShowsTheRecordAndSavesDateAndCounter()
+        Dim s As New WebSession(site)
+        s.Login()
+        Dim guid = AddKey("CU-7101", "KEYCCC7101")
+        Dim page = s.Get("editor/licensing/licenseKey.aspx?GUID=" & guid)
+        Assert.Contains("CU-7101", page.Body)
+        Assert.Contains("KEYCCC7101", page.Body)
+        s.Click(page, "btn_save", New Dictionary(Of String, String) From {{"tbox_licenseDate", "2025-03-04"}, {"tbox_licenseCounter", "7"}})
+        ' 7 phones on a key without expiry: the code's factor for 6 to 10 phones.
+        Assert.Equal("7" & vbTab & "2025-03-04 00:00:00" & vbTab & "1.35",
+                     site.Sql(String.Format("SELECT LicenseCounter, LicenseDate, Factor FROM ninja_keys_license_codes WHERE GUID='{0}'", guid))(0))
+    End Sub
+
+    <Fact>
+    Public Sub GenerateCodeIsRefusedAndTheKeyStays()
+        Dim s As New WebSession(site)
+        s.Login()
+        Dim guid = AddKey("CU-7201", "KEYDDD7201")
+        Dim page = s.Get("editor/licensing/licenseKey.aspx?GUID=" & guid)
+        Dim result = s.Click(page, "btn_generateCode")
+        Assert.Matches("showInfobox\('[^']*', 1,", result.Body)
+        Assert.Equal("KEYDDD7201", site.Scalar(String.Format("SELECT LicenseKey FROM ninja_keys_license_codes WHERE GUID='{0}'", guid)))
+    End Sub
+End Class
