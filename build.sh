@@ -62,7 +62,7 @@ site() {
       mkdir -p jquery jquery-ui && tar -xzf jquery-1.8.2.tgz -C jquery && tar -xzf jquery-ui-1.10.5.tgz -C jquery-ui)
   fi
   cp $npm/jquery/package/tmp/jquery.js site/js/jquery-1.8.2.min.js
-  cp $npm/jquery-ui/package/jquery-ui.js site/js/
+  sed '1{/require(/d}' $npm/jquery-ui/package/jquery-ui.js > site/js/jquery-ui.js  # its line 1 is for CommonJS
   cp -r $npm/jquery-ui/package/themes/base/jquery-ui.css $npm/jquery-ui/package/themes/base/images site/css/
 }
 

@@ -145,7 +145,7 @@ Public Class jQueryUI
         sb.Append(l + "            draggable: false,")                '@NEWLINE
         sb.Append(l + "            zIndex: 10000,")                   '@NEWLINE
         sb.Append(l + "            buttons: {")                       '@NEWLINE
-        sb.AppendFormat(l + "          {0}: function() {{", ConfirmText) '@NEWLINE
+        sb.AppendFormat(l + "          '{0}': function() {{", ConfirmText) '@NEWLINE
         If DoPostbak Then
             ' Posting back with CTRL's UniqueID makes the server raise that control's event as if
             ' it had been clicked.
@@ -156,7 +156,7 @@ Public Class jQueryUI
 
         sb.Append(l + "                    $(this).dialog('close');") '@NEWLINE
         sb.Append(l + "                },")                           '@NEWLINE
-        sb.AppendFormat(l + "          {0}: function() {{", CancelText) '@NEWLINE
+        sb.AppendFormat(l + "          '{0}': function() {{", CancelText) '@NEWLINE
         sb.Append(l + "                    $(this).dialog('close');") '@NEWLINE
         sb.Append(l + "                }")                            '@NEWLINE
         sb.Append(l + "            }")                                '@NEWLINE
@@ -204,12 +204,12 @@ Public Class jQueryUI
         sb.Append(l + "            draggable: false,")                  '@NEWLINE
         sb.Append(l + "            zIndex: 10000,")                     '@NEWLINE
         sb.Append(l + "            buttons: {")                         '@NEWLINE
-        sb.AppendFormat(l + "          {0}: function() {{", ConfirmText) '@NEWLINE
+        sb.AppendFormat(l + "          '{0}': function() {{", ConfirmText) '@NEWLINE
         sb.AppendFormat(l + "              __doPostBack('{0}', '');", PostBackCtrlUniqueID) '@NEWLINE
 
         sb.Append(l + "                    $(this).dialog('close');") '@NEWLINE
         sb.Append(l + "                },")                           '@NEWLINE
-        sb.AppendFormat(l + "          {0}: function() {{", CancelText) '@NEWLINE
+        sb.AppendFormat(l + "          '{0}': function() {{", CancelText) '@NEWLINE
         sb.Append(l + "                    $(this).dialog('close');") '@NEWLINE
         sb.Append(l + "                }")                            '@NEWLINE
         sb.Append(l + "            }")                                '@NEWLINE

@@ -21,6 +21,8 @@ Public Module WebHost
     End Sub
 
     Private site As String, app As AppHost, appLock As New Object
+    Private ReadOnly StaticTypes As New Dictionary(Of String, String) From {{".js", "application/javascript"}, {".css", "text/css"},
+        {".png", "image/png"}, {".gif", "image/gif"}, {".jpg", "image/jpeg"}, {".ico", "image/x-icon"}}
 
     Private Sub Serve(state As Object)
         Dim ctx = CType(state, HttpListenerContext)
@@ -28,6 +30,17 @@ Public Module WebHost
             Dim req = ctx.Request, body As Byte() = {}
             If req.HasEntityBody Then
                 Using ms As New MemoryStream() : req.InputStream.CopyTo(ms) : body = ms.ToArray() : End Using
+            End If
+            ' Like IIS, static files are sent from disk without going through the ASP.NET pipeline.
+            Dim file = Path.GetFullPath(Path.Combine(site, Uri.UnescapeDataString(req.Url.AbsolutePath).TrimStart("/"c)))
+            Dim ext = Path.GetExtension(file).ToLowerInvariant()
+            If StaticTypes.ContainsKey(ext) AndAlso file.StartsWith(site) AndAlso IO.File.Exists(file) Then
+                Dim bytes = IO.File.ReadAllBytes(file)
+                ctx.Response.ContentType = StaticTypes(ext)
+                ctx.Response.ContentLength64 = bytes.Length
+                ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                ctx.Response.Close()
+                Return
             End If
             Dim headers As New List(Of String)
             For Each k As String In req.Headers.AllKeys : headers.Add(k) : headers.Add(req.Headers(k)) : Next

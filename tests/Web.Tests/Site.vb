@@ -56,7 +56,7 @@ Public Class SiteFixture
         Sql("CREATE DATABASE " & Database, "")
         Dim connections = ""
         If withDatabase Then
-            connections = String.Format("<db_connections><db_connection><index>0</index><id></id><type>0</type><connection_string>" &
+            connections = String.Format("<db_connections><db_connection><index>0</index><id /><type>0</type><connection_string>" &
                 "provider=MySQL; Host={0}; Port={1}; Database={2}; User={3}; Pwd={4}; Connect Timeout=30; Pooling=false" &
                 "</connection_string></db_connection></db_connections>", db("Host"), db("Port"), Database, db("User"), db("Pwd"))
         End If
