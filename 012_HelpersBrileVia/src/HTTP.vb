@@ -422,7 +422,7 @@ Public Class HTTP
 	Public Shared Function GetLocalHostAddress() As String
 		Dim ipHE As System.Net.IPHostEntry
 		Dim ret = "localhost"
-		Dim hostName = Current.Request.ServerVariables("HTTP_HOST")
+		Dim hostName = Current.Request.ServerVariables("SERVER_NAME")
 		ipHE = Dns.GetHostEntry(hostName)
 		hostName = ipHE.HostName
 		ipHE = Dns.GetHostEntry(hostName)
