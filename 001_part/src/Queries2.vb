@@ -669,7 +669,7 @@ Public Class Queries2
             Dim tempSqlWhere As String = "isBrand=0 AND brandId=0"
             Dim cntRemainingNullSchemes As Integer = _
                 SQL2.SELECT_COUNT_FROM_TABLE(dbTable, tempSqlWhere)
-            If cntRemainingNullSchemes > 0 AndAlso licenseBrands.Count > 0 Then
+            If cntRemainingNullSchemes > 0 Then
                 'set brandId=currently_licensed_brandId for all remaining NULL schemes
                 SQL2.ExecuteCommand(String.Format("UPDATE {0} SET brandId={1} WHERE {2}", dbTable, licenseBrands(0).BrandID, tempSqlWhere))
             End If

@@ -370,7 +370,7 @@ Public Class editor_phone_params_brandSetup
 
             ' Brands(0) is read without a count check. If the scheme's brand matches neither
             ' brand, usedSetting stays _brand0_jtapi and the brand name and URL stay "".
-            If _license.Brands.Count > 0 AndAlso schemeBrandID = _license.Brands(0).BrandID Then
+            If schemeBrandID = _license.Brands(0).BrandID Then
                 usedSetting = AutoprovConsts.Intern.SettingType._brand0_jtapi
                 tBrandName = _license.Brands(0).BrandName
                 tTemplateURL = _license.Brands(0).TemplateURL

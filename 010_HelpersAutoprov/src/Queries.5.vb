@@ -45,7 +45,7 @@ Partial Public Class Queries
                 c.Add(New TableField("UnitPrice", FieldTypes.Currency, "", False, "", False, False))
                 c.Add(New TableField("Quantity", FieldTypes.Number, "", False, "", False, False))
                 c.Add(New TableField("CalculationDays", FieldTypes.Number, "", False, "", False, False))
-                c.Add(New TableField("CalculationMonth", FieldTypes.Char, "", False, "", False, False))
+                c.Add(New TableField("CalculationMonth", FieldTypes.datetime, "", False, "", False, False))
                 ' IsCancellation and UpdateQuantity are read and written by temp_dev/calculation.aspx.
                 c.Add(New TableField("IsCancellation", FieldTypes.Number, "", False, "", False, False))
                 c.Add(New TableField("UpdateQuantity", FieldTypes.Number, "", False, "", False, False))
@@ -70,7 +70,7 @@ Partial Public Class Queries
                 c.Add(New TableField("CustomerNumber", FieldTypes.VarChar, "", False, "", False, False))
                 c.Add(New TableField("LicenseKey", FieldTypes.VarChar, "", False, "", False, False))
                 c.Add(New TableField("Quantity", FieldTypes.Number, "", False, "", False, False))
-                c.Add(New TableField("CalculationMonth", FieldTypes.Char, "", False, "", False, False))
+                c.Add(New TableField("CalculationMonth", FieldTypes.datetime, "", False, "", False, False))
                 c.Add(New TableField("RoboTimeStamp", FieldTypes.TimeStamp, "", True, "", False, False))
                 HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_updates), c)
             End Sub
@@ -85,7 +85,7 @@ Partial Public Class Queries
                 c.Add(New TableField("InvoiceNumber", FieldTypes.VarChar, "", False, "", False, False))
                 c.Add(New TableField("CustomerNumber", FieldTypes.VarChar, "", False, "", False, False))
                 c.Add(New TableField("LicenseKey", FieldTypes.VarChar, "", False, "", False, False))
-                c.Add(New TableField("CalculationMonth", FieldTypes.Char, "", False, "", False, False))
+                c.Add(New TableField("CalculationMonth", FieldTypes.datetime, "", False, "", False, False))
                 c.Add(New TableField("RoboTimeStamp", FieldTypes.TimeStamp, "", True, "", False, False))
                 HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_cancellations), c)
             End Sub
@@ -97,9 +97,9 @@ Partial Public Class Queries
                 c.Add(New TableField("GUID", FieldTypes.VarChar, "", False, "", True, False))
                 c.Add(New TableField("CustomerGUID", FieldTypes.VarChar, "", False, "", False, False))
                 c.Add(New TableField("SchemeGUID", FieldTypes.VarChar, "", False, "", False, False))
-                c.Add(New TableField("CalculationMonth", FieldTypes.Char, "", False, "", False, False))
-                ' PDF is stored in a Text column.
-                c.Add(New TableField("PDF", FieldTypes.Text, "", False, "", False, False))
+                c.Add(New TableField("CalculationMonth", FieldTypes.datetime, "", False, "", False, False))
+                ' PDF holds the bytes PDF.PrintPDF returns.
+                c.Add(New TableField("PDF", FieldTypes.Binary_Large, "", False, "", False, False))
                 c.Add(New TableField("RoboTimeStamp", FieldTypes.TimeStamp, "", True, "", False, False))
                 HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_calculation_hardcopy), c)
             End Sub

@@ -538,7 +538,7 @@ Public Class Software
             End If
 
             Dim strBrandName As String = ""
-            If (license.Brands.Count > 0 AndAlso brandID = license.Brands(0).BrandID) Then
+            If (brandID = license.Brands(0).BrandID) Then
                 strBrandName = license.Brands(0).BrandName
             ElseIf (license.Brands.Count > 1 AndAlso license.Brands(1).Enabled AndAlso brandID = license.Brands(1).BrandID) Then
                 strBrandName = license.Brands(1).BrandName

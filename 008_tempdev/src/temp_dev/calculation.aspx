@@ -21,7 +21,7 @@
             <tr>
                 <td><telerik:RadComboBox ID="cmb_customers" runat="server"></telerik:RadComboBox></td>
                 <td><telerik:RadComboBox ID="cmb_schemes" runat="server"></telerik:RadComboBox></td>
-                <td><asp:Button ID="btn_get" runat="server" Text="Abrechnung" /></td>
+                <td><asp:Button ID="btn_get" runat="server" Text="Abrechnung" OnClientClick="return checkInputs();" /></td>
             </tr>
         </table>
 
