@@ -43,6 +43,11 @@ Namespace Telerik.Web.UI
         Protected Overrides Function OnBubbleEvent(source As Object, args As EventArgs) As Boolean
             Dim command As CommandEventArgs = TryCast(args, CommandEventArgs)
             If command Is Nothing Then Return False
+            ' As in the real grid, a column that is not visible offers no commands.
+            Dim c As Control = TryCast(source, Control)
+            Do While c IsNot Nothing AndAlso c.Parent IsNot Me : c = c.Parent : Loop
+            Dim i As Integer = If(TypeOf c Is TableCell, Cells.GetCellIndex(CType(c, TableCell)), -1)
+            If i >= 0 AndAlso Cells.Count = Columns.Count AndAlso Not Columns(i).Visible Then Return True
             OwnerTableView.OwnerGrid.OnItemCommand(New GridCommandEventArgs(Me, source, command))
             Return True
         End Function

@@ -149,4 +149,16 @@ Public Class SchemesTests
             Assert.Contains("value=""" & guid & """", window.Body)
         Next
     End Sub
+
+    <Fact>
+    Public Sub HiddenPollReloadDoesNothingWithoutLicence()
+        Dim guid = NewScheme(site, "0 No reload")
+        Dim s As New WebSession(site)
+        Dim page = Open(s)
+        ' Without a licence the poll-reload column is not visible; its button, posted anyway, is refused.
+        Dim reload = Regex.Match(page.Body, "name=""([^""]*" & Regex.Escape(Row(page, guid)) & "c\d+)""[^>]*ico16_reload\.png").Groups(1).Value
+        Assert.NotEqual("", reload)
+        s.Click(page, reload)
+        Assert.Equal("0", site.Scalar("SELECT COUNT(*) FROM ninja_poll_reload WHERE SchemeGUID='" & guid & "'"))
+    End Sub
 End Class
