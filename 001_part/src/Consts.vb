@@ -5,13 +5,14 @@
 Public Class Consts
 
     Public Class ConfigManager
-        Public Const DEFAULT_PAGE_TITLE As String = "Ninja Autoprovisioning Editor"
-        Public Const DEFAULT_COUNT_SCHEMES As Integer = 20
-        Public Const DEFAULT_COUNT_GROUPS As Integer = 20
-        Public Const DEFAULT_COUNT_ACCOUNTS As Integer = 20
-        Public Const DEFAULT_COUNT_AGENTS As Integer = 20
-        Public Const DEFAULT_COUNT_LOGS As Integer = 20
-        Public Const DEFAULT_COUNT_ALL_LOGS As Integer = 20
+        ' The same defaults as the system.config rows (HelpersAutoprov.WebConfig).
+        Public Const DEFAULT_PAGE_TITLE As String = HelpersAutoprov.WebConfig.DEFAULT_PAGE_TITLE
+        Public Const DEFAULT_COUNT_SCHEMES As Integer = HelpersAutoprov.WebConfig.DEFAULT_COUNT_SCHEMES
+        Public Const DEFAULT_COUNT_GROUPS As Integer = HelpersAutoprov.WebConfig.DEFAULT_COUNT_GROUPS
+        Public Const DEFAULT_COUNT_ACCOUNTS As Integer = HelpersAutoprov.WebConfig.DEFAULT_COUNT_ACCOUNTS
+        Public Const DEFAULT_COUNT_AGENTS As Integer = HelpersAutoprov.WebConfig.DEFAULT_COUNT_AGENTS
+        Public Const DEFAULT_COUNT_LOGS As Integer = HelpersAutoprov.WebConfig.DEFAULT_COUNT_LOGS
+        Public Const DEFAULT_COUNT_ALL_LOGS As Integer = HelpersAutoprov.WebConfig.DEFAULT_COUNT_ALL_LOGS
         Public Const WRITE_DB_LOGS As Boolean = False
         Public Const LICENSING_USE_FORM_2 As Boolean = False
         ''' <summary>Above 0 the master shows the session countdown; 0 loads the auto reloader.</summary>

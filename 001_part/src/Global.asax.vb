@@ -225,10 +225,10 @@ Public Class [Global]
         End If
 
         '################################################################################################
-        'For Help only
+        'For the licence-reload service only
         '################################################################################################
         Dim mService As Services.Service = HelpersAutoprov.Service.GetServiceType()
-        ' Only the help service stores the licence variable with True.
+        ' Only the licence-reload service stores the licence variable with True.
         If mService = Services.Service.reload_license Then
             '################################################################################################
             'Set the application Variable to all other services can use it for faster executions

@@ -1,6 +1,3 @@
-Imports System.Web
-Imports System.Web.UI
-
 ''' <summary>
 ''' Page helpers of the web app: the page title in the master, literals, setup build info,
 ''' input filters and the message editor popup.

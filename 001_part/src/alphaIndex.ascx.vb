@@ -1,6 +1,3 @@
-Imports System.Web
-Imports System.Web.UI.WebControls
-
 ''' <summary>
 ''' The alpha index above the schemes and accounts grids: one link per start character ("0" for
 ''' the digits, A-Z) and one for all. Each link reloads the page with ?alphaIndex=X, which the page

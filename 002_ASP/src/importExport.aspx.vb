@@ -1,8 +1,6 @@
 Imports System.Net
 Imports System.Resources
-Imports System.Web
 Imports System.Web.UI.HtmlControls
-Imports System.Web.UI.WebControls
 
 Imports HelpersAutoprov
 Imports HelpersBrileVia.InfoBox

@@ -1,7 +1,5 @@
 Imports System.Resources
-Imports System.Web
 Imports System.Web.UI.HtmlControls
-Imports System.Web.UI.WebControls
 Imports Telerik.Web.UI
 Imports HelpersBrileVia.PageRights
 Imports HelpersBrileVia.Resources

@@ -1,5 +1,3 @@
-Imports System.Web.UI.WebControls
-
 ''' <summary>
 ''' One tab of the params editor: the parameters of one group of the params template (base_params.xml), each with the
 ''' scheme's value or else the template's default.

@@ -1,4 +1,3 @@
-Imports System.Web.UI.WebControls
 Imports HelpersBrileVia, HelpersLanbeVia
 
 ''' <summary>

@@ -124,8 +124,8 @@ Public Class Config
             End If
         End If
 
-        ' This also runs when the read failed, so an empty path always falls back to the fixed
-        ' folder, and that value is passed to XML.SetNodeValue for the software_folder_path node.
+        ' This also runs when the read failed, so an empty path always falls back to the data
+        ' folder (INI.AppDataFolder), and that value is passed to XML.SetNodeValue for the software_folder_path node.
         If softwareFolderPath = "" Then
             softwareFolderPath = INI.AppDataFolder
             Dim pathXMLConfig As String = IO.Path.Combine(INI.AppDataFolder, "system.config")

@@ -1,7 +1,8 @@
 ' Stand-in for the framework classes of another product (ObnorelPhone: CMSEditors, TextService, SystemData,
 ' ApplicationData, OnClientorder, Functions, page helpers) that agent.aspx.vb and
 ' licenseKey.aspx.vb use; no registry serves them. Only the members those pages call. The data calls run over
-' the program's own connection (HelpersBrileVia.SQL2): the framework's tables (_agent, _agentRights,
+' the program's own connection string (HelpersBrileVia.SQL2) through MySqlConnector, with the record GUID of the
+' request bound as @GUID: the framework's tables (_agent, _agentRights,
 ' _functionTypes, _functionCat, _schemes, _agentSchemes, agentTypeDef) are read as views (WITH clauses) over
 ' the program's agents and schemes tables. MySQL only.
 Imports System.Text
@@ -41,8 +42,13 @@ Public Class SystemData
     Public Class Table
         Public Function GetTable(sql As String) As DataSet
             Dim ds As New DataSet
+            Dim cs As New System.Data.Common.DbConnectionStringBuilder With {.ConnectionString = SQL2.GetDbConnection(False).ConnectionString}
+            cs.Remove("provider")
             ' [name] is the framework's (SQL Server) quoting.
-            ds.Tables.Add(SQL2.GetDataTable(ForeignTables() & Regex.Replace(sql, "\[(\w+)\]", "`$1`")))
+            Using da As New MySqlConnector.MySqlDataAdapter(ForeignTables() & Regex.Replace(sql, "\[(\w+)\]", "`$1`"), cs.ConnectionString)
+                da.SelectCommand.Parameters.AddWithValue("@GUID", If(getGUID(), ""))
+                da.Fill(ds)
+            End Using
             Return ds
         End Function
 
@@ -123,7 +129,7 @@ Public Module PageFunctions
     End Function
 
     Public Function getAgentSql(GUID As String) As String
-        Return String.Format("SELECT * FROM _agent WHERE id='{0}'", If(GUID, "").Replace("\", "\\").Replace("'", "''"))
+        Return "SELECT * FROM _agent WHERE id=@GUID"
     End Function
 
     ''' <summary>The radio buttons with this ID in the control and below it.</summary>

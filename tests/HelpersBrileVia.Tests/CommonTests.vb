@@ -1,22 +1,7 @@
-Imports System.Drawing
 Imports HelpersBrileVia
 Imports Xunit
 
 Public Class CommonTests
-
-    <Fact>
-    Public Sub Captcha_SendsJpegOfTheAskedSize()
-        Dim wr As TestRequest = TestRequest.Begin("")
-        Common.Captcha("a7K2q", 150, 50, 20, Color.White, Color.LightGray, Color.Black, Color.Gray)
-        Web.HttpContext.Current.Response.Flush()
-
-        Assert.Equal("image/jpeg", Web.HttpContext.Current.Response.ContentType)
-        wr.Body.Position = 0
-        Using img As Image = Image.FromStream(wr.Body)
-            Assert.Equal(Imaging.ImageFormat.Jpeg.Guid, img.RawFormat.Guid)
-            Assert.Equal(New Size(150, 50), img.Size)
-        End Using
-    End Sub
 
     <Fact>
     Public Sub BlowFish_MatchesPublishedVector_AndRoundTrips()

@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>The licence-key pages, reached by their URLs (the menu shows them only with a licensing licence).</summary>
@@ -33,6 +34,34 @@ Public Class LicenseKeysTests
     End Sub
 
     <Fact>
+    Public Sub DatePickedForARowBecomesItsValidUntil()
+        Dim s As New WebSession(site)
+        s.Login()
+        Dim guid = AddKey("CU-7301", "KEYEEE7301")
+        Dim page = s.Get("editor/licensing/licenseKeys.aspx")
+        s.PostBack(page, "rCal_ValidUntil", "", New Dictionary(Of String, String) From {{"hid_guid", guid}, {"rCal_ValidUntil", "2027-06-30"}})
+        Assert.Equal("2027-06-30 00:00:00", site.Scalar(String.Format("SELECT ValidUntil FROM ninja_keys_license_codes WHERE GUID='{0}'", guid)))
+    End Sub
+
+    <Fact>
+    Public Sub NextPageShowsTheKeysBeyondThePageSize()
+        Dim s As New WebSession(site)
+        s.Login()
+        For i = 10 To 30
+            AddKey("CU-74" & i, "KEYPPP74" & i)
+        Next
+        Dim page = s.Click(s.Get("editor/licensing/licenseKeys.aspx"), "btn_FilterSet", New Dictionary(Of String, String) From {{"tBox_FilterCustomerNumber", "CU-74"}})
+        Dim nextLink = Regex.Match(page.Body, "__doPostBack\((?:'|&#39;)([^'&]*\$next)(?:'|&#39;)").Groups(1).Value
+        Dim page2 = s.PostBack(page, nextLink)
+        ' 21 keys, 20 a page: each key stands on exactly one of the two pages.
+        Dim first = Regex.Matches(page.Body, "KEYPPP74\d\d").Cast(Of Match).Select(Function(m) m.Value).ToList()
+        Dim second = Regex.Matches(page2.Body, "KEYPPP74\d\d").Cast(Of Match).Select(Function(m) m.Value).ToList()
+        Assert.Equal(20, first.Distinct().Count())
+        Assert.Equal(1, second.Distinct().Count())
+        Assert.DoesNotContain(second(0), first)
+    End Sub
+
+    <Fact>
     Public Sub KeyPageShowsTheRecordAndSavesDateAndCounter()
         Dim s As New WebSession(site)
         s.Login()
@@ -53,7 +82,7 @@ Public Class LicenseKeysTests
         Dim guid = AddKey("CU-7201", "KEYDDD7201")
         Dim page = s.Get("editor/licensing/licenseKey.aspx?GUID=" & guid)
         Dim result = s.Click(page, "btn_generateCode")
-        Assert.Matches("showInfobox\('[^']*', 1,", result.Body)
+        Assert.Contains("showInfobox('No licence key was made: the licence-code generator refused.', 1,", result.Body)
         Assert.Equal("KEYDDD7201", site.Scalar(String.Format("SELECT LicenseKey FROM ninja_keys_license_codes WHERE GUID='{0}'", guid)))
     End Sub
 End Class

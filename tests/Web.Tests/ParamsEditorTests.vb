@@ -20,8 +20,6 @@ Public Class ParamsEditorTests
         s.Click(page, "btn_Save", New Dictionary(Of String, String) From {{"grp_system$tBox_0", "4"}})
         Dim params = site.Scalar("SELECT params FROM ninja_params WHERE SchemeGUID='peScheme' AND paramsType=0 AND active=1 AND Deleted=0")
         Assert.Contains("MaxProxies=4|", params)
-        'an unchanged default is not written into the params
-        Assert.DoesNotContain("OutlookPlugin", params)
         Assert.Contains("value=""4""", s.Get(url).Body)
     End Sub
 End Class

@@ -147,6 +147,7 @@ Public Class SystemPagesTests
         Dim button = Regex.Match(page.Body, "<input\b[^>]*btn_brand0_UpdateSoftware[^>]*>").Value
         Assert.Contains("aspNetDisabled", button)
         Assert.Contains("sync_.png", button)
-        Assert.Matches("lbl_brand0_DownloadInfo"">[^<]+</span>", page.Body)
+        ' the page's text for a brand without software to download (string 6 of the page)
+        Assert.Matches("lbl_brand0_DownloadInfo"">[^<]*editor_builder_system_software_006</span>", page.Body)
     End Sub
 End Class

@@ -1,4 +1,5 @@
-/* The jQuery plugins the pages call (ak_InputFilter, ak_FixObjScroll, ak_ImageTitleHover); no registry serves
+/* Stand-in for an outside jQuery plugin.
+   The jQuery plugins the pages call (ak_InputFilter, ak_FixObjScroll, ak_ImageTitleHover); no registry serves
    this file, so it holds only these three, written from their callers. */
 (function ($) {
     // Codes of HelpersBrileVia.JQueryAK.CharType: the characters each input type lets through.

@@ -1,4 +1,5 @@
-/* The jQuery plugin zclip as the pages call it ($(el).zclip({copy: text})): a click copies the text to the
+/* Stand-in for an outside jQuery plugin.
+   The jQuery plugin zclip as the pages call it ($(el).zclip({copy: text})): a click copies the text to the
    clipboard. No registry serves it, so this is only that call, written on the browser's clipboard API. */
 (function ($) {
     $.fn.zclip = function (o) {
