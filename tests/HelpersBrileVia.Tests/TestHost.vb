@@ -4,27 +4,14 @@ Imports System.Web.Hosting
 Imports HelpersBrileVia
 
 ''' <summary>
-''' Gives the tests the request context that SQL2, Common.Captcha and InfoBox read (HttpContext.Current),
-''' with the database connections in Application state as the program keeps them, and the response
-''' body captured as bytes.
+''' Gives the tests the request context that SQL2 reads (HttpContext.Current), with the database
+''' connections in Application state as the program keeps them.
 ''' </summary>
 Friend Class TestRequest
     Inherits SimpleWorkerRequest
 
-    Public ReadOnly Body As New MemoryStream
-
     Public Sub New()
         MyBase.New("/", Path.GetTempPath(), "default.aspx", "", TextWriter.Null)
-    End Sub
-
-    Public Overrides Sub SendResponseFromMemory(data As Byte(), length As Integer)
-        Body.Write(data, 0, length)
-    End Sub
-
-    Public Overrides Sub SendResponseFromMemory(data As IntPtr, length As Integer)
-        Dim buffer(length - 1) As Byte
-        Runtime.InteropServices.Marshal.Copy(data, buffer, 0, length)
-        Body.Write(buffer, 0, length)
     End Sub
 
     ''' <summary>Starts a new request whose database is the given SQL2 connection string.</summary>
