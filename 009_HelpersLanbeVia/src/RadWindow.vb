@@ -12,7 +12,7 @@ Public Class RadWindow
         Dim nl As String = Environment.NewLine
         Dim sb As New Text.StringBuilder
         sb.Append(nl & "function radWin_Open(url, title, width, height, sender) {")
-        sb.Append(nl & "  var radWin = GetRadWindowManager().open(url, null);")
+        sb.Append(nl & "  var radWin = GetRadWindowManager().open(url);")
         sb.Append(nl & "  if (!radWin) return false;")
         sb.Append(nl & "  if (title) radWin.set_title(title);")
         sb.Append(nl & "  if (width) radWin.set_width(width);")

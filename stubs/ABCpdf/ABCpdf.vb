@@ -54,22 +54,15 @@ Namespace Global.WebSupergoo.ABCpdf8
 
         Private ReadOnly _pages As New List(Of StringBuilder)
         Private ReadOnly _chains As New List(Of List(Of String))
-        Private _page As Integer
 
+        ' The current page (1-based); PageNumber is the same.
         Public Property Page As Integer
-            Get
-                Return _page
-            End Get
-            Set(value As Integer)
-                _page = value
-            End Set
-        End Property
         Public Property PageNumber As Integer
             Get
-                Return _page
+                Return Page
             End Get
             Set(value As Integer)
-                _page = value
+                Page = value
             End Set
         End Property
         Public ReadOnly Property PageCount As Integer
@@ -80,8 +73,8 @@ Namespace Global.WebSupergoo.ABCpdf8
 
         Public Function AddPage() As Integer
             _pages.Add(New StringBuilder)
-            _page = _pages.Count
-            Return _page
+            Page = _pages.Count
+            Return Page
         End Function
 
         Public Function AddFont(name As String) As Integer
@@ -156,7 +149,7 @@ Namespace Global.WebSupergoo.ABCpdf8
 
         Private Function CurrentPage() As StringBuilder
             If _pages.Count = 0 Then AddPage()
-            Return _pages(Math.Max(1, Math.Min(_page, _pages.Count)) - 1)
+            Return _pages(Math.Max(1, Math.Min(Page, _pages.Count)) - 1)
         End Function
 
         ' Writes as many lines of the chain as fit in Rect on the current page.

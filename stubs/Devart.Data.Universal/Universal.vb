@@ -81,7 +81,6 @@ Namespace Global.Devart.Data.Universal
             If Inner IsNot Nothing Then Inner.Close()
         End Sub
         Public Function BeginTransaction() As UniTransaction
-            If Inner.State <> ConnectionState.Open Then Inner.Open()
             Return New UniTransaction(Me, Inner.BeginTransaction())
         End Function
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -110,7 +109,6 @@ Namespace Global.Devart.Data.Universal
     End Class
 
     Public Class UniCommand
-        Implements IDisposable
         Friend ReadOnly Inner As DbCommand
         Friend Sub New(inner As DbCommand)
             Me.Inner = inner
@@ -136,13 +134,12 @@ Namespace Global.Devart.Data.Universal
         Public Function ExecuteReader() As UniDataReader
             Return New UniDataReader(Inner.ExecuteReader())
         End Function
-        Public Sub Dispose() Implements IDisposable.Dispose
+        Public Sub Dispose()
             Inner.Dispose()
         End Sub
     End Class
 
     Public Class UniDataReader
-        Implements IDisposable
         Private ReadOnly _inner As DbDataReader
         Friend Sub New(inner As DbDataReader)
             _inner = inner
@@ -156,16 +153,11 @@ Namespace Global.Devart.Data.Universal
         Public Sub Close()
             _inner.Close()
         End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _inner.Dispose()
-        End Sub
     End Class
 
     Public Class UniDataAdapter
-        Implements IDisposable
         Friend ReadOnly Inner As DbDataAdapter
         Friend ReadOnly Factory As DbProviderFactory
-        Private _insert, _update, _delete As UniCommand
 
         Public Sub New(selectCommandText As String, connection As UniConnection)
             Factory = connection.Factory
@@ -180,31 +172,29 @@ Namespace Global.Devart.Data.Universal
                 Inner.ContinueUpdateOnError = value
             End Set
         End Property
+        ' The adapter's commands are the backend's; a wrapper is made when one is read.
         Public Property InsertCommand As UniCommand
             Get
-                Return _insert
+                Return New UniCommand(Inner.InsertCommand)
             End Get
             Set(value As UniCommand)
-                _insert = value
-                Inner.InsertCommand = If(value Is Nothing, Nothing, value.Inner)
+                Inner.InsertCommand = value.Inner
             End Set
         End Property
         Public Property UpdateCommand As UniCommand
             Get
-                Return _update
+                Return New UniCommand(Inner.UpdateCommand)
             End Get
             Set(value As UniCommand)
-                _update = value
-                Inner.UpdateCommand = If(value Is Nothing, Nothing, value.Inner)
+                Inner.UpdateCommand = value.Inner
             End Set
         End Property
         Public Property DeleteCommand As UniCommand
             Get
-                Return _delete
+                Return New UniCommand(Inner.DeleteCommand)
             End Get
             Set(value As UniCommand)
-                _delete = value
-                Inner.DeleteCommand = If(value Is Nothing, Nothing, value.Inner)
+                Inner.DeleteCommand = value.Inner
             End Set
         End Property
         Public Function Fill(dataTable As DataTable) As Integer
@@ -216,13 +206,12 @@ Namespace Global.Devart.Data.Universal
         Public Function Update(dataTable As DataTable) As Integer
             Return Inner.Update(dataTable)
         End Function
-        Public Sub Dispose() Implements IDisposable.Dispose
+        Public Sub Dispose()
             Inner.Dispose()
         End Sub
     End Class
 
     Public Class UniCommandBuilder
-        Implements IDisposable
         Private ReadOnly _inner As DbCommandBuilder
         ' Kept for the callers; the backend's builder writes every column of the row.
         Public Property SetAllValues As Boolean
@@ -240,7 +229,7 @@ Namespace Global.Devart.Data.Universal
         Public Function GetDeleteCommand() As UniCommand
             Return New UniCommand(_inner.GetDeleteCommand())
         End Function
-        Public Sub Dispose() Implements IDisposable.Dispose
+        Public Sub Dispose()
             _inner.Dispose()
         End Sub
     End Class

@@ -48,15 +48,6 @@ Namespace Telerik.Web.UI
             MyBase.InsertItem(index, item)
             _combo.ItemsChanged()
         End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As RadComboBoxItem)
-            item.Owner = Me
-            MyBase.SetItem(index, item)
-            _combo.ItemsChanged()
-        End Sub
-        Protected Overrides Sub RemoveItem(index As Integer)
-            MyBase.RemoveItem(index)
-            _combo.ItemsChanged()
-        End Sub
         Protected Overrides Sub ClearItems()
             MyBase.ClearItems()
             _combo.ItemsChanged()
@@ -65,16 +56,6 @@ Namespace Telerik.Web.UI
 
     Public Class RadComboBoxSelectedIndexChangedEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Text As String
-        Public ReadOnly Property Value As String
-        Public ReadOnly Property OldText As String
-        Public ReadOnly Property OldValue As String
-        Public Sub New(text As String, value As String, oldText As String, oldValue As String)
-            Me.Text = text
-            Me.Value = value
-            Me.OldText = oldText
-            Me.OldValue = oldValue
-        End Sub
     End Class
 
     Public Class RadComboBox
@@ -102,12 +83,6 @@ Namespace Telerik.Web.UI
         Public ReadOnly Property SelectedItem As RadComboBoxItem
             Get
                 Return Items.FirstOrDefault(Function(i) i.Selected)
-            End Get
-        End Property
-
-        Public ReadOnly Property SelectedValue As String
-            Get
-                Return If(SelectedItem Is Nothing, "", SelectedItem.Value)
             End Get
         End Property
 
@@ -161,9 +136,7 @@ Namespace Telerik.Web.UI
         End Function
 
         Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
-            Dim item As RadComboBoxItem = SelectedItem
-            RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs(item.Text, item.Value,
-                                            If(_old Is Nothing, "", _old.Text), If(_old Is Nothing, "", _old.Value)))
+            RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs)
         End Sub
 
         Protected Overrides Sub OnPreRender(e As EventArgs)

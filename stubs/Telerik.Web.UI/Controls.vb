@@ -1,6 +1,6 @@
 ' Stand-in for Telerik UI for ASP.NET AJAX (Telerik.Web.UI), which no package registry serves: tab strip and
-' multi-page, editor, date picker and calendar, chart, progress controls and drop-down tree, written from this
-' program's calls only; plain HTML, no skins.
+' multi-page, editor, date picker and calendar, chart, progress controls and drop-down tree (the members the
+' grid helpers name only), written from this program's calls only; plain HTML, no skins.
 Imports System.Collections.ObjectModel
 Imports System.Globalization
 Imports System.Web.UI
@@ -96,16 +96,6 @@ Namespace Telerik.Web.UI
         Public Sub Add(pageView As RadPageView)
             _owner.Controls.Add(pageView)
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _owner.Controls.OfType(Of RadPageView)().Count()
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(index As Integer) As RadPageView
-            Get
-                Return _owner.Controls.OfType(Of RadPageView)().ElementAt(index)
-            End Get
-        End Property
         Public Function GetEnumerator() As IEnumerator(Of RadPageView) Implements IEnumerable(Of RadPageView).GetEnumerator
             Return _owner.Controls.OfType(Of RadPageView)().GetEnumerator()
         End Function
@@ -114,25 +104,20 @@ Namespace Telerik.Web.UI
         End Function
     End Class
 
-    ''' <summary>Shows the selected page view; the others are rendered hidden so the tab strip can switch on the client.</summary>
+    ''' <summary>
+    ''' Shows the selected page view (set by the tab strip on each request); the others are rendered hidden so
+    ''' the tab strip can switch on the client.
+    ''' </summary>
     <ParseChildren(False), PersistChildren(True)>
     Public Class RadMultiPage
         Inherits WebControl
         Public ReadOnly Property PageViews As RadPageViewCollection
+        Friend Property SelectedIndex As Integer
 
         Public Sub New()
             MyBase.New(HtmlTextWriterTag.Div)
             PageViews = New RadPageViewCollection(Me)
         End Sub
-
-        Public Property SelectedIndex As Integer
-            Get
-                Return If(ViewState("SelectedIndex"), 0)
-            End Get
-            Set(value As Integer)
-                ViewState("SelectedIndex") = value
-            End Set
-        End Property
 
         Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
             Dim i As Integer = 0
@@ -311,7 +296,6 @@ Namespace Telerik.Web.UI
 
 #Region "drop-down tree"
     Public Class RadTreeNode
-        Public Property Text As String = ""
         Public Property Value As String = ""
         Public Property Selected As Boolean
         Public Property Expanded As Boolean
@@ -360,44 +344,18 @@ Namespace Telerik.Web.UI
         End Sub
     End Class
 
-    ''' <summary>A select listing the nodes of its embedded tree (indented by depth); posts SelectedValue.</summary>
+    ''' <summary>
+    ''' The embedded tree's naming container. No page of this program shows one: only the members that
+    ''' HelpersLanbeVia.DropDownTree uses.
+    ''' </summary>
     Public Class RadDropDownTree
         Inherits WebControl
-        Implements INamingContainer, IPostBackDataHandler
+        Implements INamingContainer
         Public ReadOnly Property EmbeddedTree As New RadTreeView
         Public Property SelectedValue As String = ""
 
         Public Sub New()
-            MyBase.New(HtmlTextWriterTag.Select)
             Controls.Add(EmbeddedTree)
-        End Sub
-
-        Protected Overrides Sub AddAttributesToRender(writer As HtmlTextWriter)
-            writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)
-            MyBase.AddAttributesToRender(writer)
-        End Sub
-
-        Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
-            RenderNodes(writer, EmbeddedTree.Nodes, 0)
-        End Sub
-
-        Private Sub RenderNodes(writer As HtmlTextWriter, nodes As RadTreeNodeCollection, depth As Integer)
-            For Each node As RadTreeNode In nodes
-                writer.AddAttribute(HtmlTextWriterAttribute.Value, node.Value)
-                If node.Value = SelectedValue Then writer.AddAttribute(HtmlTextWriterAttribute.Selected, "selected")
-                writer.RenderBeginTag(HtmlTextWriterTag.Option)
-                writer.Write(String.Concat(Enumerable.Repeat("&nbsp;&nbsp;", depth)))
-                writer.WriteEncodedText(node.Text)
-                writer.RenderEndTag()
-                RenderNodes(writer, node.Nodes, depth + 1)
-            Next
-        End Sub
-
-        Public Function LoadPostData(postDataKey As String, postCollection As Specialized.NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
-            SelectedValue = postCollection(postDataKey)
-            Return False
-        End Function
-        Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
         End Sub
     End Class
 #End Region

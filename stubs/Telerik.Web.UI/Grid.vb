@@ -17,22 +17,17 @@ Namespace Telerik.Web.UI
     Public Enum GridCommandItemDisplay
         None
         Top
-        Bottom
-        TopAndBottom
     End Enum
     Public Enum GridEditMode
         EditForms
         InPlace
     End Enum
     Public Enum GridPagerMode
-        NextPrev
-        NumericPages
         NextPrevAndNumeric
     End Enum
     Public Enum GridPagerPosition
         Bottom
         Top
-        TopAndBottom
     End Enum
     Public Enum GridConfirmDialogType
         Classic
@@ -54,10 +49,8 @@ Namespace Telerik.Web.UI
 
     Public Class GridColumnCreatedEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Column As GridColumn
         Public ReadOnly Property OwnerTableView As GridTableView
-        Public Sub New(column As GridColumn, ownerTableView As GridTableView)
-            Me.Column = column
+        Public Sub New(ownerTableView As GridTableView)
             Me.OwnerTableView = ownerTableView
         End Sub
     End Class
@@ -73,13 +66,11 @@ Namespace Telerik.Web.UI
     Public Class GridCommandEventArgs
         Inherits CommandEventArgs
         Public ReadOnly Property Item As GridItem
-        Public ReadOnly Property CommandSource As Object
         ''' <summary>Set by a handler to skip the grid's own handling of the command (e.g. stay in edit mode).</summary>
         Public Property Canceled As Boolean
-        Public Sub New(item As GridItem, commandSource As Object, e As CommandEventArgs)
+        Public Sub New(item As GridItem, e As CommandEventArgs)
             MyBase.New(e)
             Me.Item = item
-            Me.CommandSource = commandSource
         End Sub
     End Class
 #End Region
@@ -321,7 +312,7 @@ Namespace Telerik.Web.UI
             Dim columns As List(Of GridColumn) = AllColumns
             For Each column As GridColumn In columns
                 column.Lists = lists
-                OwnerGrid.OnColumnCreated(New GridColumnCreatedEventArgs(column, Me))
+                OwnerGrid.OnColumnCreated(New GridColumnCreatedEventArgs(Me))
             Next
 
             Dim first As Integer = 0, count As Integer = records.Count, pageCount As Integer = 1
@@ -331,12 +322,10 @@ Namespace Telerik.Web.UI
                 first = CurrentPageIndex * OwnerGrid.PageSize
                 count = Math.Min(OwnerGrid.PageSize, records.Count - first)
             End If
-            If AllowPaging AndAlso PagerStyle.Position <> GridPagerPosition.Bottom Then
+            If AllowPaging AndAlso PagerStyle.Position = GridPagerPosition.Top Then
                 AddItem(New GridPagerItem(Me, columns, CurrentPageIndex, pageCount), "pt", Nothing)
             End If
-            If CommandItemDisplay = GridCommandItemDisplay.Top OrElse CommandItemDisplay = GridCommandItemDisplay.TopAndBottom Then
-                AddItem(New GridCommandItem(Me, columns), "ct", Nothing)
-            End If
+            If CommandItemDisplay = GridCommandItemDisplay.Top Then AddItem(New GridCommandItem(Me, columns), "ct", Nothing)
             If ShowHeader Then AddItem(New GridHeaderItem(Me, columns), "h", Nothing)
             If IsItemInserted Then
                 If EditMode = GridEditMode.InPlace Then
@@ -369,10 +358,7 @@ Namespace Telerik.Web.UI
                 If HierarchyDefaultExpanded AndAlso lists IsNot Nothing Then AddDetailTables(i, record, lists, columns)
             Next
             If count = 0 AndAlso Not IsItemInserted Then AddItem(New GridNoRecordsItem(Me, columns), "nr", Nothing)
-            If CommandItemDisplay = GridCommandItemDisplay.Bottom OrElse CommandItemDisplay = GridCommandItemDisplay.TopAndBottom Then
-                AddItem(New GridCommandItem(Me, columns), "cb", Nothing)
-            End If
-            If AllowPaging AndAlso PagerStyle.Position <> GridPagerPosition.Top Then
+            If AllowPaging AndAlso PagerStyle.Position = GridPagerPosition.Bottom Then
                 AddItem(New GridPagerItem(Me, columns, CurrentPageIndex, pageCount), "pb", Nothing)
             End If
         End Sub

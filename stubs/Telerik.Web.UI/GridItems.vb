@@ -48,7 +48,7 @@ Namespace Telerik.Web.UI
             Do While c IsNot Nothing AndAlso c.Parent IsNot Me : c = c.Parent : Loop
             Dim i As Integer = If(TypeOf c Is TableCell, Cells.GetCellIndex(CType(c, TableCell)), -1)
             If i >= 0 AndAlso Cells.Count = Columns.Count AndAlso Not Columns(i).Visible Then Return True
-            OwnerTableView.OwnerGrid.OnItemCommand(New GridCommandEventArgs(Me, source, command))
+            OwnerTableView.OwnerGrid.OnItemCommand(New GridCommandEventArgs(Me, command))
             Return True
         End Function
 
@@ -229,18 +229,15 @@ Namespace Telerik.Web.UI
         Friend Sub New(owner As GridTableView, columns As List(Of GridColumn), pageIndex As Integer, pageCount As Integer)
             MyBase.New(owner, columns, -1)
             Dim cell As TableCell = AddSpanCell()
-            Dim mode As GridPagerMode = owner.PagerStyle.Mode
-            If mode <> GridPagerMode.NumericPages AndAlso pageIndex > 0 Then AddLink(cell, "prev", "&lt;", "Prev")
-            If mode <> GridPagerMode.NextPrev Then
-                For p As Integer = 1 To pageCount
-                    If p = pageIndex + 1 Then
-                        cell.Controls.Add(New LiteralControl(String.Format(" <b>{0}</b> ", p)))
-                    Else
-                        AddLink(cell, "p" & p, CStr(p), CStr(p))
-                    End If
-                Next
-            End If
-            If mode <> GridPagerMode.NumericPages AndAlso pageIndex < pageCount - 1 Then AddLink(cell, "next", "&gt;", "Next")
+            If pageIndex > 0 Then AddLink(cell, "prev", "&lt;", "Prev")
+            For p As Integer = 1 To pageCount
+                If p = pageIndex + 1 Then
+                    cell.Controls.Add(New LiteralControl(String.Format(" <b>{0}</b> ", p)))
+                Else
+                    AddLink(cell, "p" & p, CStr(p), CStr(p))
+                End If
+            Next
+            If pageIndex < pageCount - 1 Then AddLink(cell, "next", "&gt;", "Next")
             CssClass = "rgPager"
         End Sub
         Private Shared Sub AddLink(cell As TableCell, id As String, text As String, argument As String)

@@ -37,11 +37,11 @@ var TelerikStandIn = TelerikStandIn || (function () {
     w.set_height = function (px) { build(); frame.style.height = (px - 30) + 'px'; };
     w.set_title = function (html) { build(); el.getElementsByTagName('span')[0].innerHTML = html; };
     w.show = function () { build(); if (o.modal) mask.style.display = ''; el.style.display = ''; active = w; };
-    // Calls the OnClientBeforeClose function (window, eventArgs) first; eventArgs.set_cancel(true) keeps it open.
+    // Calls the OnClientBeforeClose function (window, eventArgs) first.
     w.close = function (arg) {
-      var cancel = false, handler = o.onBeforeClose && window[o.onBeforeClose];
-      if (handler) handler(w, { get_argument: function () { return arg; }, set_cancel: function (c) { cancel = c; } });
-      if (cancel || !el) return;
+      var handler = o.onBeforeClose && window[o.onBeforeClose];
+      if (handler) handler(w, { get_argument: function () { return arg; } });
+      if (!el) return;
       el.style.display = 'none';
       mask.style.display = 'none';
       if (active === w) active = null;
@@ -57,9 +57,9 @@ var TelerikStandIn = TelerikStandIn || (function () {
       for (var j = 0; j < m.windows.length; j++) if (m.windows[j].id == id) return m.windows[j];
       return null;
     };
-    // Shows the window with this id (else the first one) with the url.
-    m.open = function (url, id) {
-      var w = (id && m.getWindowById(id)) || m.windows[0];
+    // Shows the first window with the url.
+    m.open = function (url) {
+      var w = m.windows[0];
       if (!w) return null;
       w.setUrl(url);
       w.show();

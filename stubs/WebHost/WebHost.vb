@@ -136,9 +136,6 @@ Public Class Worker
     Public Overrides Function GetLocalPort() As Integer
         Return LocalPort
     End Function
-    Public Overrides Function GetServerName() As String
-        Return "127.0.0.1"
-    End Function
     Public Overrides Function GetAppPath() As String
         Return HttpRuntime.AppDomainAppVirtualPath
     End Function
@@ -150,9 +147,6 @@ Public Class Worker
     End Function
     Public Overrides Function GetFilePathTranslated() As String
         Return MapPath(Path)
-    End Function
-    Public Overrides Function GetPathInfo() As String
-        Return ""
     End Function
     Public Overrides Function MapPath(virtualPath As String) As String
         Return IO.Path.Combine(HttpRuntime.AppDomainAppPath, virtualPath.TrimStart("/"c).Replace("/"c, IO.Path.DirectorySeparatorChar))
