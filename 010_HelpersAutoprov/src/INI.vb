@@ -213,7 +213,7 @@ Public Class INI
             End If
 
             Dim tmp_dbConnections As New ArrayList
-            tmp_dbConnections.Add(New SQL2.DB_Connection(0, HelpersBrileVia.Common.NewGUID(32), dbtype, [cstr]))
+            tmp_dbConnections.Add(New SQL2.DB_Connection(0, Common.NewGUID(32), dbtype, [cstr]))
 
             SQL2.SaveDbConnections(GetIniFilePath, "NinjaAutoprov", tmp_dbConnections)
         End If

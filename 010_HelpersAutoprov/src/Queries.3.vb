@@ -1,3 +1,4 @@
+Imports BrileVia.Lists
 
 Partial Public Class Queries
 

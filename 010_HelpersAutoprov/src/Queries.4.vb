@@ -51,7 +51,7 @@ Partial Public Class Queries
 
                 ' The name is resolved through DB.GetTableName from the constant rather than
                 ' written literally. The list is handed over in the order it was built.
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes), columns)
             End Sub
 
             Private Shared Sub ninja_keys_license_codes_phoneids()
@@ -71,7 +71,7 @@ Partial Public Class Queries
                 ' without a preceding column name.
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp))
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids), columns)
             End Sub
 
             Private Shared Sub ninja_keys_license_codes_params()
@@ -81,7 +81,7 @@ Partial Public Class Queries
                 columns.Add(New TableField("Params", FieldTypes.varchar_max, "IsActive"))
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime, "Params"))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, "CreatedDate", True))
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_params), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_params), columns)
             End Sub
 
             Private Shared Sub ninja_keys_license_codes_logs()
@@ -99,7 +99,7 @@ Partial Public Class Queries
 
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp))
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_logs), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_logs), columns)
             End Sub
 
             ''' <summary>
@@ -111,7 +111,7 @@ Partial Public Class Queries
                 columns.Add(New TableField("Sequence", FieldTypes.varchar_max))
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, , True))
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_xwcg_params), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_xwcg_params), columns)
             End Sub
 
             Private Shared Sub xwcg_modules()
@@ -123,7 +123,7 @@ Partial Public Class Queries
                 columns.Add(New TableField("moduleName", FieldTypes.bigint))
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, , True))
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_xwcg_modules), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_xwcg_modules), columns)
             End Sub
 
             ''' <summary>
@@ -138,7 +138,7 @@ Partial Public Class Queries
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, , True))
 
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_customers), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_customers), columns)
             End Sub
 
             Private Shared Sub ninja_keys_request_license()
@@ -159,7 +159,7 @@ Partial Public Class Queries
                 columns.Add(New TableField("CreatedDate", FieldTypes.datetime))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, , True))
 
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license), columns)
             End Sub
 
             ''' <summary>
@@ -183,7 +183,7 @@ Partial Public Class Queries
                 columns.Add(New TableField("ShowIt", FieldTypes.boolean))
                 columns.Add(New TableField("RoboTimeStamp", FieldTypes.timestamp, , True))
 
-                SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_history), columns)
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_request_license_history), columns)
             End Sub
         End Class
     End Class

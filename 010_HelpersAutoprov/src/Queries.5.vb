@@ -2,12 +2,16 @@ Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports HelpersBrileVia.SQL2.MySQL
 Imports HelpersBrileVia.SQL2.OleDB
-Imports HelpersAutoprov.AutoprovConsts.dbTables
+Imports AutoprovConsts.dbTables
+Imports AutoprovConsts.tableFields
 Imports System.Web
 Imports System.Web.HttpUtility
+Imports HelpersBrileVia.ObnorelEncryption
 Imports HelpersBrileVia
 Imports System.Security.Cryptography
 Imports System.configuration
+Imports HelpersBrileViaTest
+Imports HelpersBrileVia.SafeConverts
 Imports HelpersBrileVia.SQL2
 Imports HelpersBrileVia.SQL2.MySQL.CheckDB
 Imports HelpersBrileVia.SQL2.OleDB.CheckDB
@@ -17,6 +21,9 @@ Imports HelpersBrileVia.SQL2.OleDB.CheckDB.FieldTypes
 Imports System.xml
 Imports Microsoft.VisualBasic
 Imports System.Security.Cryptography.X509Certificates
+Imports HelpersBrileVia.SOAP
+Imports HelpersBrileVia.Validations
+Imports ChilkatDotNet2
 
 
 Partial Public Class Queries

@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
+Imports BrileVia.Lists
 Imports HelpersBrileVia
 
 Partial Public Class Queries

@@ -1,10 +1,11 @@
 Imports System.Web
 Imports System.Web.HttpContext
-Imports HelpersAutoprov.Params
+Imports SydeLix.DAL
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Configuration.ConfigurationManager
 Imports System.Security.Cryptography
+Imports OBNOREL.BL
 Imports Chilkat
 
 Public Class SoftwareNEW

@@ -1,6 +1,7 @@
 Imports HelpersBrileVia
 Imports System.Web.HttpContext
 Imports System.Web
+Imports HelpersBrileVia.Services
 
 Public Class Service
 

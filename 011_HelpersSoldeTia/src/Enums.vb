@@ -3,7 +3,6 @@ Public Class Enums
     ''' The RequestType column of the licence request history.
     ''' </summary>
     Public Enum ServiceRequestType
-        NotSet = 0
         NewOrder = 1
         Upgrade = 2
         Cancellation = 3

@@ -1067,7 +1067,6 @@ Public Class SQL2
                 Text_64 = varchar_64
                 varchar64 = varchar_64
                 FieldType_Char_Unicode = varchar_64
-                [Char] = varchar_64
                 Text_Mittel = varchar_255
                 varchar255 = varchar_255
                 FieldType_Varchar = varchar_255
