@@ -76,11 +76,7 @@ Public Class Helpers
             sb.Append(" var w = inPopup ? window.parent : window;")
             sb.Append(" w.radWin_Open(url, desc, 800, null, null);")
             sb.Append("}")
-            If inHeader Then
-                HelpersBrileVia.Scripts.RegisterBlockHeader(sb.ToString, "js_showMessageEditor")
-            Else
-                HelpersBrileVia.Scripts.RegisterClientScriptBlock(sb.ToString, "js_showMessageEditor")
-            End If
+            HelpersBrileVia.Scripts.RegisterBlockHeader(sb.ToString, "js_showMessageEditor")
         End Sub
     End Class
 

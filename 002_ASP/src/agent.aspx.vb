@@ -1,6 +1,6 @@
 Imports Telerik.Web.UI
 
-Partial Public Class editor_system_agent
+Partial Class editor_system_agent
     Inherits System.Web.UI.Page
 
     Dim myText As New TextService

@@ -1,4 +1,4 @@
-<%@ Page MasterPageFile="~/editor/builder/mp_editor.master" Language="C#" AutoEventWireup="false" Inherits="editor_system_license" ValidateRequest="false" %>
+<%@ Page MasterPageFile="~/editor/builder/mp_editor.master" Language="vb" AutoEventWireup="false" CodeFile="license.aspx.vb" Inherits="editor_system_license" ValidateRequest="false" %>
 
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server" ClientIDMode="Static">
 

@@ -6,7 +6,7 @@ Imports HelpersBrileVia.Resources
 Imports HelpersSoldeTia
 Imports HelpersAutoprov
 
-Partial Public Class editor_licensing_licenseKey
+Partial Class editor_licensing_licenseKey
     Inherits CMSEditors
 
     Protected vars As SessionVars
