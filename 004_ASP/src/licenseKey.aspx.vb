@@ -95,7 +95,7 @@ Partial Class editor_licensing_licenseKey
             Else
                 Queries2.Licensing.RemoveLicenseParams(key.GUID)
             End If
-            hid_update.Value = "1"
+            CType(Master.FindControl("hid_update"), HiddenField).Value = "1" ' the master's flag, which the opener reads on close
             ShowInfobox(_a_dataSaved, InfoBoxType.Info, 3)
         End If
     End Sub
@@ -117,7 +117,7 @@ Partial Class editor_licensing_licenseKey
             ShowInfobox(_a_noKeyGenerated, InfoBoxType.Error, 5)
         ElseIf Queries2.Licensing.SetLicenseNewValues(key.GUID, newKey, key.LicenseCounterOrig, key.Factor, Now) Then
             val_licenseKey.Text = newKey
-            hid_update.Value = "1"
+            CType(Master.FindControl("hid_update"), HiddenField).Value = "1" ' the master's flag, which the opener reads on close
             ShowInfobox(_a_dataSaved, InfoBoxType.Info, 3)
         End If
     End Sub

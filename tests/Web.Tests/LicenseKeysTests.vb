@@ -69,7 +69,9 @@ Public Class LicenseKeysTests
         Dim page = s.Get("editor/licensing/licenseKey.aspx?GUID=" & guid)
         Assert.Contains("CU-7101", page.Body)
         Assert.Contains("KEYCCC7101", page.Body)
-        s.Click(page, "btn_save", New Dictionary(Of String, String) From {{"tbox_licenseDate", "2025-03-04"}, {"tbox_licenseCounter", "7"}})
+        Dim saved = s.Click(page, "btn_save", New Dictionary(Of String, String) From {{"tbox_licenseDate", "2025-03-04"}, {"tbox_licenseCounter", "7"}})
+        ' the popup master's flag that makes the key list reload when the popup closes
+        Assert.Matches("name=""ctl00\$hid_update""[^>]*value=""1""", saved.Body)
         ' 7 phones on a key without expiry: the code's factor for 6 to 10 phones.
         Assert.Equal("7" & vbTab & "2025-03-04 00:00:00" & vbTab & "1.35",
                      site.Sql(String.Format("SELECT LicenseCounter, LicenseDate, Factor FROM ninja_keys_license_codes WHERE GUID='{0}'", guid))(0))
