@@ -25,7 +25,7 @@ Public Class BrandTests
         Dim s As New WebSession(site)
         Dim form = s.Click(Open(s, "params", "parIns"), "mtv$ct$ctl01")
         Dim page = s.Click(form, "mtv$ins$u", New Dictionary(Of String, String) From {{"mtv$ins$e2", "on"}, {"mtv$ins$e3", "\A\B=1::\C=2"}})
-        Assert.Equal("1" & vbTab & "\\A\\B=1::\\C=2" & vbTab & "0", site.Sql("SELECT active, params, Deleted FROM ninja_params WHERE paramsType=3 AND SchemeGUID='parIns'")(0))
+        Assert.Equal("1" & vbTab & "\A\B=1::\C=2" & vbTab & "0", site.Sql("SELECT active, params, Deleted FROM ninja_params WHERE paramsType=3 AND SchemeGUID='parIns'")(0))
         Assert.Contains("\A\B=1::<br>\C=2", page.Body)
     End Sub
 

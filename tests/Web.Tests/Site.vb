@@ -5,6 +5,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Text.RegularExpressions
+Imports MySqlConnector
 Imports Xunit
 
 ''' <summary>
@@ -52,8 +53,8 @@ Public Class SiteFixture
         setting.SetAttribute("value", DataFolder)
         doc.Save(webConfig)
 
-        Sql("DROP DATABASE IF EXISTS " & Database, "")
-        Sql("CREATE DATABASE " & Database, "")
+        Run("", "DROP DATABASE IF EXISTS " & Database, {})
+        Run("", "CREATE DATABASE " & Database, {})
         Dim connections = ""
         If withDatabase Then
             connections = String.Format("<db_connections><db_connection><index>0</index><id /><type>0</type><connection_string>" &
@@ -94,16 +95,41 @@ Public Class SiteFixture
         Loop
     End Sub
 
-    ''' <summary>Runs SQL in this site's database with the mysql client; returns the rows, tab-separated.</summary>
-    Public Function Sql(query As String, Optional database As String = Nothing) As String()
-        Dim args = String.Format("-h{0} -P{1} -u{2} -p{3} -N -B {4} -e ""{5}""", db("Host"), db("Port"), db("User"), db("Pwd"),
-                                 If(database Is Nothing, Me.Database, database), query.Replace("""", "\"""))
-        Return Run("mysql", args).Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+    ''' <summary>Runs SQL in this site's database, values bound as @p0, @p1, ...; returns the rows, tab-separated.</summary>
+    Public Function Sql(query As String, ParamArray values As Object()) As String()
+        Return Run(Database, query, values)
     End Function
 
-    Public Function Scalar(query As String) As String
-        Dim rows = Sql(query)
+    Public Function Scalar(query As String, ParamArray values As Object()) As String
+        Dim rows = Sql(query, values)
         Return If(rows.Length = 0, Nothing, rows(0).Split(ControlChars.Tab)(0))
+    End Function
+
+    ''' <summary>Runs SQL through MySqlConnector; each cell as the mysql client shows it (NULL, dates as yyyy-MM-dd HH:mm:ss).</summary>
+    Private Function Run(database As String, query As String, values As Object()) As String()
+        Dim cs = String.Format("Server={0};Port={1};User ID={2};Password={3};Database={4};GuidFormat=None;TreatTinyAsBoolean=false;" &
+                               "ConvertZeroDateTime=true;AllowUserVariables=true", db("Host"), db("Port"), db("User"), db("Pwd"), database)
+        Dim rows As New List(Of String)
+        Using conn As New MySqlConnection(cs), cmd As New MySqlCommand(query, conn)
+            conn.Open()
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Using r = cmd.ExecuteReader()
+                Do
+                    While r.Read()
+                        Dim cells(r.FieldCount - 1) As String
+                        For c = 0 To r.FieldCount - 1
+                            Dim v = r.GetValue(c)
+                            cells(c) = If(TypeOf v Is DBNull, "NULL", If(TypeOf v Is DateTime, CDate(v).ToString("yyyy-MM-dd HH:mm:ss"),
+                                       If(TypeOf v Is Byte(), Encoding.UTF8.GetString(CType(v, Byte())), Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))))
+                        Next
+                        rows.Add(String.Join(ControlChars.Tab, cells))
+                    End While
+                Loop While r.NextResult()
+            End Using
+        End Using
+        Return rows.ToArray()
     End Function
 
     Private Shared Function Run(file As String, args As String) As String
@@ -124,7 +150,7 @@ Public Class SiteFixture
         Catch
         End Try
         Try
-            Sql("DROP DATABASE IF EXISTS " & Database, "")
+            Run("", "DROP DATABASE IF EXISTS " & Database, {})
             Directory.Delete(work, True)
         Catch
         End Try
