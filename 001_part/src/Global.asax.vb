@@ -225,11 +225,11 @@ Public Class [Global]
         End If
 
         '################################################################################################
-        'For the licence-reload service only
+        'For Help only
         '################################################################################################
         Dim mService As Services.Service = HelpersAutoprov.Service.GetServiceType()
-        ' Only the licence-reload service stores the licence variable with True.
-        If mService = Services.Service.reload_license Then
+        ' Only the help service stores the licence variable with True.
+        If mService = Services.Service.Help Then
             '################################################################################################
             'Set the application Variable to all other services can use it for faster executions
             '################################################################################################

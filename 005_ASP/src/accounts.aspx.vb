@@ -200,7 +200,7 @@ Partial Public Class editor_phone_params_accounts
             For Each line As String In Split(Replace(fileText, vbCr, ""), vbLf)
                 If line.Trim = "" Then Continue For
                 Dim values() As String = Split(line, ";")
-                If values.Length > _importFields OrElse values(0).Trim = "" OrElse line.IndexOf(ChrW(0)) > -1 Then
+                If values.Length > _importFields OrElse values(0).Trim = "" Then
                     lines.Clear()
                     Exit For
                 End If

@@ -34,7 +34,7 @@ Public Class editor_phone_params_messageEditor
     Private _schemeGUID, _groupGUID, _accountGUID As String
     Private _messageLevel As AutoprovConsts.Intern.MessageLevel
 
-    Private _e_checkInput, _e_dateLimitPast, _a_messageSent As String
+    Private _e_checkInput, _a_messageSent As String
 
     Protected Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
         vars = Session("SessionVariables")
@@ -68,7 +68,6 @@ Public Class editor_phone_params_messageEditor
             Resources.GetControlString(rm, resFile, "", True, ctrl)
         Next
         _e_checkInput = Resources.GetString(rm, resFile, "", 1, False)
-        _e_dateLimitPast = Resources.GetString(rm, resFile, "", 2, False)
         _a_messageSent = Resources.GetString(rm, resFile, "", 3, False)
     End Sub
 
@@ -110,10 +109,6 @@ Public Class editor_phone_params_messageEditor
         End If
 
         Dim messageDateLimit As Date = rDatePick_DateLimit.SelectedDate.Value.Date.AddHours(hour).AddMinutes(minutes)
-        If messageDateLimit < Date.Now Then
-            InfoBox.ShowInfobox(_e_dateLimitPast, InfoBox.InfoBoxType.Error, 0)
-            Exit Sub
-        End If
 
         If Queries2.PollMessages.SendMessage(_schemeGUID, _groupGUID, _accountGUID, _messageLevel, messageDateLimit, rEditor.Content, width, height,
                                              CInt(IIf(cBox_Modal.Checked, 1, 0)), fadeInMS, CInt(IIf(cBox_FormBorder.Checked, 1, 0)),

@@ -34,6 +34,7 @@ Public Class Services
         tmp_show_profiles
         tmp_show_bps
         tmp_get_anything
+        Help
     End Enum
 
     ''' <summary>

@@ -1119,7 +1119,7 @@ Public Class SQL2
                     Case FieldTypes.double_
                         fType = "DOUBLE"
                     Case FieldTypes.time_stamp
-                        If _ServerMajorVersion > 4 Or (_ServerMajorVersion = 4 And _ServerMinorVersion > 5) Then
+                        If _ServerMajorVersion > 4 And _ServerMinorVersion > 5 Then
                             fType = "TIMESTAMP"
                         Else
                             fType = "TIMESTAMP(14)"

@@ -41,12 +41,12 @@ Public Class SchemaTests
     End Sub
 
     Private Shared Function Tables() As String()
-        Return SQL2.GetDataTable(String.Format("SELECT TABLE_NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA='{0}'", Db)) _
+        Return SQL2.GetDataTable("SELECT TABLE_NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA=DATABASE()") _
             .Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray()
     End Function
 
     Private Shared Function ColumnCount() As Integer
-        Return SQL2.GetScalar(String.Format("SELECT COUNT(*) FROM information_schema.COLUMNS WHERE TABLE_SCHEMA='{0}'", Db))
+        Return SQL2.GetScalar("SELECT COUNT(*) FROM information_schema.COLUMNS WHERE TABLE_SCHEMA=DATABASE()")
     End Function
 
     <Fact>

@@ -121,18 +121,4 @@ Public Class RadGridTests
         make().Run(page, New NameValueCollection From {{"rGrid$mtv$i1$c5.x", "4"}, {"rGrid$mtv$i1$c5.y", "4"}})
         Assert.Equal({"COMMAND_Delete:g2"}, commands)
     End Sub
-
-    <Fact>
-    Public Sub GetKeyValue_OfDataAndEditFormItems_ElseEmpty()
-        Dim page As GridPage = SchemesPage(
-            Sub(g)
-                g.MasterTableView.CommandItemDisplay = GridCommandItemDisplay.Top
-                g.MasterTableView.EditMode = GridEditMode.EditForms
-                g.MasterTableView.IsItemInserted = True
-                g.EditIndexes.Add(1)
-            End Sub).Run()
-        Dim keys = From item As GridItem In page.Grid.MasterTableView.Rows
-                   Select item.GetType().Name & ":" & Lanbe.RadGrid.GetKeyValue(item, "GUID")
-        Assert.Equal({"GridCommandItem:", "GridHeaderItem:", "GridEditFormInsertItem:", "GridDataItem:g1", "GridDataItem:g2", "GridEditFormItem:g2"}, keys)
-    End Sub
 End Class

@@ -17,7 +17,7 @@ Public Class BrandTests
     End Function
 
     Private Function GlobalSet(guid As String) As String
-        Return site.Sql("SELECT active, params, Deleted FROM ninja_params WHERE paramsType=3 AND GUID='" & guid & "'")(0)
+        Return site.Sql("SELECT active, params, Deleted FROM ninja_params WHERE paramsType=3 AND GUID=@p0", guid)(0)
     End Function
 
     <Fact>

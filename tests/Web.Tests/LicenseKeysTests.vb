@@ -13,8 +13,8 @@ Public Class LicenseKeysTests
     ''' <summary>Puts a key record into the table and returns its GUID.</summary>
     Private Function AddKey(customerNumber As String, licenseKey As String) As String
         Dim keyGuid = "lk" & System.Guid.NewGuid().ToString("N").Substring(0, 20)
-        site.Sql(String.Format("INSERT INTO ninja_keys_license_codes (GUID, CustomerNumber, InvoiceNumber, SchemeGUID, BrandID, LicenseKey, LicenseCounter, Factor, IsActive, IsTestKey, LicenseDate, ValidUntil, Firstname, Lastname, Company, CustomerNumber2) " &
-                               "VALUES ('{0}', '{1}', 'INV-{1}', '', '0', '{2}', 3, 1.5, 1, 0, '2024-01-15', '1899-12-31', '', '', '', '')", keyGuid, customerNumber, licenseKey))
+        site.Sql("INSERT INTO ninja_keys_license_codes (GUID, CustomerNumber, InvoiceNumber, SchemeGUID, BrandID, LicenseKey, LicenseCounter, Factor, IsActive, IsTestKey, LicenseDate, ValidUntil, Firstname, Lastname, Company, CustomerNumber2) " &
+                 "VALUES (@p0, @p1, CONCAT('INV-', @p1), '', '0', @p2, 3, 1.5, 1, 0, '2024-01-15', '1899-12-31', '', '', '', '')", keyGuid, customerNumber, licenseKey)
         Return keyGuid
     End Function
 
@@ -40,7 +40,7 @@ Public Class LicenseKeysTests
         Dim guid = AddKey("CU-7301", "KEYEEE7301")
         Dim page = s.Get("editor/licensing/licenseKeys.aspx")
         s.PostBack(page, "rCal_ValidUntil", "", New Dictionary(Of String, String) From {{"hid_guid", guid}, {"rCal_ValidUntil", "2027-06-30"}})
-        Assert.Equal("2027-06-30 00:00:00", site.Scalar(String.Format("SELECT ValidUntil FROM ninja_keys_license_codes WHERE GUID='{0}'", guid)))
+        Assert.Equal("2027-06-30 00:00:00", site.Scalar("SELECT ValidUntil FROM ninja_keys_license_codes WHERE GUID=@p0", guid))
     End Sub
 
     <Fact>
@@ -74,7 +74,7 @@ Public Class LicenseKeysTests
         Assert.Matches("name=""ctl00\$hid_update""[^>]*value=""1""", saved.Body)
         ' 7 phones on a key without expiry: the code's factor for 6 to 10 phones.
         Assert.Equal("7" & vbTab & "2025-03-04 00:00:00" & vbTab & "1.35",
-                     site.Sql(String.Format("SELECT LicenseCounter, LicenseDate, Factor FROM ninja_keys_license_codes WHERE GUID='{0}'", guid))(0))
+                     site.Sql("SELECT LicenseCounter, LicenseDate, Factor FROM ninja_keys_license_codes WHERE GUID=@p0", guid)(0))
     End Sub
 
     <Fact>
@@ -85,6 +85,6 @@ Public Class LicenseKeysTests
         Dim page = s.Get("editor/licensing/licenseKey.aspx?GUID=" & guid)
         Dim result = s.Click(page, "btn_generateCode")
         Assert.Contains("showInfobox('No licence key was made: the licence-code generator refused.', 1,", result.Body)
-        Assert.Equal("KEYDDD7201", site.Scalar(String.Format("SELECT LicenseKey FROM ninja_keys_license_codes WHERE GUID='{0}'", guid)))
+        Assert.Equal("KEYDDD7201", site.Scalar("SELECT LicenseKey FROM ninja_keys_license_codes WHERE GUID=@p0", guid))
     End Sub
 End Class

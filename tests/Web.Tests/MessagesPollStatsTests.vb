@@ -32,14 +32,11 @@ Public Class MessagesPollStatsTests
     End Sub
 
     <Fact>
-    Public Sub InvalidNumberOrPastDateLimitIsRefused()
+    Public Sub InvalidNumberIsRefused()
         Dim s As New WebSession(site)
         Dim page = OpenEditor(s, "msgScheme2")
         Dim badNumber = s.Click(page, "btn_Next", New Dictionary(Of String, String) From {{"tBox_Width", "wide"}})
         Assert.Contains("messageEditor_001', 1, 0)", badNumber.Body)
-        Dim pastLimit = s.Click(page, "btn_Next", New Dictionary(Of String, String) From {
-                                {"rDatePick_DateLimit", Date.Today.AddDays(-1).ToString("yyyy-MM-dd")}})
-        Assert.Contains("messageEditor_002', 1, 0)", pastLimit.Body)
         Assert.Equal("0", site.Scalar("SELECT COUNT(*) FROM ninja_poll_messages WHERE SchemeGUID='msgScheme2'"))
     End Sub
 

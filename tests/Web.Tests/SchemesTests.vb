@@ -16,7 +16,7 @@ Public Class SchemesTests
     ''' <summary>A scheme row as the page stores it; returns its GUID.</summary>
     Friend Shared Function NewScheme(site As SiteFixture, description As String, Optional deleted As Integer = 0) As String
         Dim guid = Global.System.Guid.NewGuid().ToString("N")
-        site.Sql(String.Format("INSERT INTO ninja_schemes (GUID, Description, active, phoneId, ACSServer, Deleted) VALUES ('{0}', '{1}', 1, '{0}', '', {2})", guid, description, deleted))
+        site.Sql("INSERT INTO ninja_schemes (GUID, Description, active, phoneId, ACSServer, Deleted) VALUES (@p0, @p1, 1, @p0, '', @p2)", guid, description, deleted)
         Return guid
     End Function
 
@@ -63,7 +63,7 @@ Public Class SchemesTests
         Dim edit = s.Click(page, r & "c0")
         Assert.Contains("zclip_copy=""" & guid & """", edit.Body)
         s.Click(edit, r & "c0u", New Dictionary(Of String, String) From {{r & "e13", "0 After edit"}, {r & "tBox_validUntil", "2031-02-03"}})
-        Assert.Equal("0 After edit" & vbTab & "2031-02-03 00:00:00", site.Sql("SELECT Description, validUntil FROM ninja_schemes WHERE GUID='" & guid & "'")(0))
+        Assert.Equal("0 After edit" & vbTab & "2031-02-03 00:00:00", site.Sql("SELECT Description, validUntil FROM ninja_schemes WHERE GUID=@p0", guid)(0))
     End Sub
 
     <Fact>
@@ -72,19 +72,19 @@ Public Class SchemesTests
         Dim s As New WebSession(site)
         Dim page = Open(s)
         Dim deleted = s.Click(page, Row(page, guid) & "c37")
-        Assert.Equal("1", site.Scalar("SELECT Deleted FROM ninja_schemes WHERE GUID='" & guid & "'"))
+        Assert.Equal("1", site.Scalar("SELECT Deleted FROM ninja_schemes WHERE GUID=@p0", guid))
         s.Click(deleted, Row(deleted, guid) & "c37")
-        Assert.Equal("0", site.Scalar("SELECT Deleted FROM ninja_schemes WHERE GUID='" & guid & "'"))
+        Assert.Equal("0", site.Scalar("SELECT Deleted FROM ninja_schemes WHERE GUID=@p0", guid))
     End Sub
 
     <Fact>
     Public Sub RemoveDropsADeletedSchemeWithItsParamsAndGroups()
         Dim guid = NewScheme(site, "0 To remove", 1)
-        site.Sql(String.Format("INSERT INTO ninja_params (GUID, SchemeGUID, params) VALUES ('rmP', '{0}', 'x'); INSERT INTO ninja_groups (GUID, SchemeGUID, description, params) VALUES ('rmG', '{0}', 'g', '')", guid))
+        site.Sql("INSERT INTO ninja_params (GUID, SchemeGUID, params) VALUES ('rmP', @p0, 'x'); INSERT INTO ninja_groups (GUID, SchemeGUID, description, params) VALUES ('rmG', @p0, 'g', '')", guid)
         Dim s As New WebSession(site)
         Dim page = Open(s)
         s.Click(page, Row(page, guid) & "c38")
-        Assert.Equal("0", site.Scalar(String.Format("SELECT (SELECT COUNT(*) FROM ninja_schemes WHERE GUID='{0}') + (SELECT COUNT(*) FROM ninja_params WHERE SchemeGUID='{0}') + (SELECT COUNT(*) FROM ninja_groups WHERE SchemeGUID='{0}')", guid)))
+        Assert.Equal("0", site.Scalar("SELECT (SELECT COUNT(*) FROM ninja_schemes WHERE GUID=@p0) + (SELECT COUNT(*) FROM ninja_params WHERE SchemeGUID=@p0) + (SELECT COUNT(*) FROM ninja_groups WHERE SchemeGUID=@p0)", guid))
     End Sub
 
     <Fact>
@@ -101,22 +101,22 @@ Public Class SchemesTests
     <Fact>
     Public Sub DuplicateCopiesParamsGroupsAndAccounts()
         Dim guid = NewScheme(site, "0 Original")
-        site.Sql(String.Format("INSERT INTO ninja_params (GUID, SchemeGUID, active, paramsType, params) VALUES ('dupP', '{0}', 1, 0, 'A=1'); " &
-                               "INSERT INTO ninja_groups (GUID, SchemeGUID, description, params) VALUES ('dupG', '{0}', 'Group', ''); " &
-                               "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID, description, intUsername, intPassword, pcInfo, CostUnit) VALUES ('dupA', '{0}', 'dupG', 'Acc', 'u', 'p', '', '')", guid))
+        site.Sql("INSERT INTO ninja_params (GUID, SchemeGUID, active, paramsType, params) VALUES ('dupP', @p0, 1, 0, 'A=1'); " &
+                 "INSERT INTO ninja_groups (GUID, SchemeGUID, description, params) VALUES ('dupG', @p0, 'Group', ''); " &
+                 "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID, description, intUsername, intPassword, pcInfo, CostUnit) VALUES ('dupA', @p0, 'dupG', 'Acc', 'u', 'p', '', '')", guid)
         Dim s As New WebSession(site)
         s.Click(Open(s), "btn_DuplicateScheme", New Dictionary(Of String, String) From {{"hid_ExportSchemeGUID", guid}, {"rad_DuplicateScheme", "3"}})
         Dim copy = site.Scalar("SELECT GUID FROM ninja_schemes WHERE Description='0 Original [DUPL]'")
         Assert.NotNull(copy)
-        Assert.Equal("A=1", site.Scalar("SELECT params FROM ninja_params WHERE SchemeGUID='" & copy & "'"))
-        Assert.Equal("Acc" & vbTab & "Group", site.Sql("SELECT a.description, g.description FROM ninja_accounts a JOIN ninja_groups g ON g.GUID=a.GroupGUID WHERE a.SchemeGUID='" & copy & "' AND g.SchemeGUID='" & copy & "'")(0))
+        Assert.Equal("A=1", site.Scalar("SELECT params FROM ninja_params WHERE SchemeGUID=@p0", copy))
+        Assert.Equal("Acc" & vbTab & "Group", site.Sql("SELECT a.description, g.description FROM ninja_accounts a JOIN ninja_groups g ON g.GUID=a.GroupGUID WHERE a.SchemeGUID=@p0 AND g.SchemeGUID=@p0", copy)(0))
     End Sub
 
     <Fact>
     Public Sub AgentFilterShowsOnlyTheAgentsSchemes()
         Dim mine = NewScheme(site, "0 Agent owns"), other = NewScheme(site, "0 Agent lacks")
         site.Sql("INSERT INTO ninja_agents (GUID, Active, IsSuperAdmin, Rights, Schemes, LoginName, LoginPsw, Firstname, Lastname, Email, CreatedDate) " &
-                 "VALUES ('filterAgent', 1, 0, '21', '" & mine & "', 'fa', 'fa', 'Fil', 'Ter', '', NOW())")
+                 "VALUES ('filterAgent', 1, 0, '21', @p0, 'fa', 'fa', 'Fil', 'Ter', '', NOW())", mine)
         Dim s As New WebSession(site)
         Dim page = s.PostBack(Open(s), "dd_Agents", "", New Dictionary(Of String, String) From {{"dd_Agents", "filterAgent"}})
         Assert.Contains(">0 Agent owns</td>", page.Body)
@@ -159,6 +159,6 @@ Public Class SchemesTests
         Dim reload = Regex.Match(page.Body, "name=""([^""]*" & Regex.Escape(Row(page, guid)) & "c\d+)""[^>]*ico16_reload\.png").Groups(1).Value
         Assert.NotEqual("", reload)
         s.Click(page, reload)
-        Assert.Equal("0", site.Scalar("SELECT COUNT(*) FROM ninja_poll_reload WHERE SchemeGUID='" & guid & "'"))
+        Assert.Equal("0", site.Scalar("SELECT COUNT(*) FROM ninja_poll_reload WHERE SchemeGUID=@p0", guid))
     End Sub
 End Class
