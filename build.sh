@@ -103,8 +103,8 @@ start() {
   </db_connections>
 </NinjaAutoprov>
 XML
-  echo "open http://127.0.0.1:$port/editor/builder/login.aspx"
-  cd site && exec mono --debug bin/WebHost.exe . "http://127.0.0.1:$port/"
+  echo "open http://127.0.0.1:$port/NinjaAutoprovEditor/editor/builder/login.aspx"
+  cd site && exec mono --debug bin/WebHost.exe . "http://127.0.0.1:$port/NinjaAutoprovEditor/"
 }
 
 "${1:-build}" "${@:2}"

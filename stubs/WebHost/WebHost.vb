@@ -1,5 +1,6 @@
 ' Stands in for IIS / xsp (Debian's xsp4 does not start on Mono 6.8): a small host that serves an ASP.NET site
-' folder on a loopback address. Usage: mono site/bin/WebHost.exe SITE_FOLDER http://127.0.0.1:8080/
+' folder on a loopback address. Usage: mono site/bin/WebHost.exe SITE_FOLDER http://127.0.0.1:8080/NinjaAutoprovEditor/
+' (the prefix's path is the application's virtual directory).
 ' The listener runs in the default domain; each request is handed, as plain data, to the ASP.NET application
 ' domain that ApplicationHost.CreateApplicationHost made for the site (this assembly also sits in SITE/bin).
 Imports System.IO
@@ -11,6 +12,7 @@ Public Module WebHost
     Public Sub Main(args As String())
         site = Path.GetFullPath(args(0))
         Dim prefix = If(args.Length > 1, args(1), "http://127.0.0.1:8080/")
+        vdir = New Uri(prefix).AbsolutePath
         Dim listener As New HttpListener()
         listener.Prefixes.Add(prefix)
         listener.Start()
@@ -20,7 +22,7 @@ Public Module WebHost
         Loop
     End Sub
 
-    Private site As String, app As AppHost, appLock As New Object
+    Private site, vdir As String, app As AppHost, appLock As New Object
     Private ReadOnly StaticTypes As New Dictionary(Of String, String) From {{".js", "application/javascript"}, {".css", "text/css"},
         {".png", "image/png"}, {".gif", "image/gif"}, {".jpg", "image/jpeg"}, {".ico", "image/x-icon"}}
 
@@ -32,7 +34,7 @@ Public Module WebHost
                 Using ms As New MemoryStream() : req.InputStream.CopyTo(ms) : body = ms.ToArray() : End Using
             End If
             ' Like IIS, static files are sent from disk without going through the ASP.NET pipeline.
-            Dim file = Path.GetFullPath(Path.Combine(site, Uri.UnescapeDataString(req.Url.AbsolutePath).TrimStart("/"c)))
+            Dim file = Path.GetFullPath(Path.Combine(site, Uri.UnescapeDataString(req.Url.AbsolutePath).Substring(vdir.Length)))
             Dim ext = Path.GetExtension(file).ToLowerInvariant()
             If StaticTypes.ContainsKey(ext) AndAlso file.StartsWith(site) AndAlso IO.File.Exists(file) Then
                 Dim bytes = IO.File.ReadAllBytes(file)
@@ -48,7 +50,7 @@ Public Module WebHost
             For attempt = 1 To 2 ' the application domain unloads itself on changes: make a new one then
                 Dim host As AppHost
                 SyncLock appLock
-                    If app Is Nothing Then app = CType(ApplicationHost.CreateApplicationHost(GetType(AppHost), "/", site), AppHost)
+                    If app Is Nothing Then app = CType(ApplicationHost.CreateApplicationHost(GetType(AppHost), If(vdir = "/", vdir, vdir.TrimEnd("/"c)), site), AppHost)
                     host = app
                 End SyncLock
                 Try
@@ -149,7 +151,7 @@ Public Class Worker
         Return MapPath(Path)
     End Function
     Public Overrides Function MapPath(virtualPath As String) As String
-        Return IO.Path.Combine(HttpRuntime.AppDomainAppPath, virtualPath.TrimStart("/"c).Replace("/"c, IO.Path.DirectorySeparatorChar))
+        Return IO.Path.Combine(HttpRuntime.AppDomainAppPath, VirtualPathUtility.ToAppRelative(virtualPath).TrimStart("~/".ToCharArray()).Replace("/"c, IO.Path.DirectorySeparatorChar))
     End Function
     Public Overrides Function GetKnownRequestHeader(index As Integer) As String
         Dim v As String = Nothing
