@@ -116,7 +116,7 @@ Public Class editor_system_importExport
 
     ''' <summary>
     ''' The autoprov URL of the other server: the primary one (the session's, else the licence's first enabled one)
-    ''' or the licence's fallback server; this machine's own URL when the licence names none.
+    ''' or the licence's fallback server; this machine's autoprov URL when the licence names none.
     ''' </summary>
     Private Function GetServerURL(primary As Boolean) As String
         Dim url As String = _license.fallbackAutoprovURL
@@ -125,7 +125,7 @@ Public Class editor_system_importExport
             If primaryServer Is Nothing Then primaryServer = _license.PrimaryServers.Find(Function(ps) ps.Enabled)
             url = If(primaryServer Is Nothing, "", primaryServer.AutoprovURL)
         End If
-        If url = "" Then url = Request.Url.GetLeftPart(UriPartial.Authority) & VirtualPathUtility.AppendTrailingSlash(Request.ApplicationPath)
+        If url = "" Then url = Common.GetAutoprovURL(Common.GetAutoprovUrlCaller.NinjaAutoprovEditor)
         Return url
     End Function
 

@@ -536,9 +536,9 @@ Partial Class editor_system_license
 
                 ' The cache reset goes to the autoprov URL of the newly loaded licence, with a
                 ' timeout of 30. The report below is shown whatever status or content comes back.
-                ' A licence that can't be read names no autoprov URL: then this application's own URL.
+                ' A licence that can't be read names no autoprov URL: then this machine's autoprov URL.
                 Dim autoprovURL As String = license.autoprovURL
-                If autoprovURL = "" Then autoprovURL = Request.Url.GetLeftPart(UriPartial.Authority) & VirtualPathUtility.AppendTrailingSlash(Request.ApplicationPath)
+                If autoprovURL = "" Then autoprovURL = Common.GetAutoprovURL(Common.GetAutoprovUrlCaller.NinjaAutoprovEditor)
                 Dim url As String = Services.BuildServiceURL(autoprovURL, _
                                                     Services.Service.reload_license, _
                                                     "", _

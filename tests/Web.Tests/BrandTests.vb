@@ -102,4 +102,12 @@ Public Class BrandTests
         Assert.Contains("'Empty APR buffer'", s.Click(page, "btn_GenerateSoftwareZip").Body)
         Assert.Contains("Can not find scheme in the DB!", s.Click(Open(s, "brandSetup", "noSuchScheme"), "btn_GenerateSoftware").Body)
     End Sub
+
+    <Fact>
+    Public Sub SetupAttemptTakesThisMachinesAutoprovUrl()
+        Dim s As New WebSession(site)
+        s.Click(Open(s, "brandSetup", SchemesTests.NewScheme(site, "Autoprov URL scheme")), "btn_GenerateSoftware")
+        ' the footer shows the licence's autoprov URL, which the attempt takes from the request (Common.GetAutoprovURL)
+        Assert.Contains("autoprov url: http://127.0.0.1/NinjaAutoprov/", s.Get("editor/phone_params/schemes.aspx").Body)
+    End Sub
 End Class

@@ -67,7 +67,7 @@ Public Class SiteFixture
         listener.Start()
         Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        BaseUrl = String.Format("http://127.0.0.1:{0}/", port)
+        BaseUrl = String.Format("http://127.0.0.1:{0}/NinjaAutoprovEditor/", port)
         Dim psi As New ProcessStartInfo("mono", "bin/WebHost.exe . " & BaseUrl) With {
             .WorkingDirectory = Path.Combine(work, "site"), .UseShellExecute = False,
             .RedirectStandardOutput = True, .RedirectStandardError = True}
