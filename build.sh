@@ -59,7 +59,7 @@ site() {
   fi
   cp $npm/jquery/package/tmp/jquery.js site/js/jquery-1.8.2.min.js
   sed '1{/require(/d}' $npm/jquery-ui/package/jquery-ui.js > site/js/jquery-ui.js  # its line 1 is for CommonJS
-  cp stubs/js/*.js site/js/  # stand-ins for the two plugins no registry serves
+  cp stubs/js/*.js stubs/ObnorelPhone/*.js site/js/  # stand-ins for the two plugins and the framework script no registry serves
   cp -r $npm/jquery-ui/package/themes/base/jquery-ui.css $npm/jquery-ui/package/themes/base/images site/css/
 }
 

@@ -1,6 +1,7 @@
 <%@ Page Language="C#" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" Inherits="editor_system_agent" %>
 <%@ MasterType VirtualPath="~/editor/builder/mp_popup.master" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server">
+<script type="text/javascript" src="../../js/ObnorelPhone.js"></script>
 
 <asp:HiddenField ID="hid_GUID" runat="server" />
 <asp:HiddenField ID="hid_showPasswords" runat="server" />
@@ -51,7 +52,7 @@
                         </table>
                     </td>
                     <td style="padding-left:20px; vertical-align:top">
-	                    <asp:Table ID="tbl_Rights" runat="server"></asp:Table>
+	                    <asp:Table ID="tbl_Rights" runat="server" EnableViewState="false"></asp:Table>
                     </td>
                     <td style="padding-left:20px; vertical-align:top">
                         <table id="tbl_Schemes" runat="server" cellpadding="0" cellspacing="0">
@@ -59,13 +60,13 @@
                                 <td><asp:Label ID="lbl_availableSchemes" runat="server"></asp:Label></td>
                             </tr>
                             <tr>
-                                <td><asp:ListBox ID="list_availableSchemes" runat="server"></asp:ListBox></td>
+                                <td><asp:ListBox ID="list_availableSchemes" runat="server" SelectionMode="Multiple"></asp:ListBox></td>
                             </tr>
                             <tr>
                                 <td style="padding-top:16px;"><asp:Label ID="lbl_assignedSchemes" runat="server"></asp:Label></td>
                             </tr>
                             <tr>
-                                <td><asp:ListBox ID="list_assignedSchemes" runat="server"></asp:ListBox></td>
+                                <td><asp:ListBox ID="list_assignedSchemes" runat="server" SelectionMode="Multiple"></asp:ListBox></td>
                             </tr>
                         </table>
                     </td>

@@ -13,9 +13,55 @@ Partial Class editor_system_agent
 
     End Sub
 
+    ''' <summary>Save and Save &amp; close (their saveAgent lets the page post back): stores the agent as the popup shows it.</summary>
+    Protected Sub btn_Save_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btn_Save.Click, btn_SaveAndClose.Click
+        If saveAgent() Then
+            CType(Master.FindControl("hid_update"), HiddenField).Value = "1"
+            If sender Is btn_SaveAndClose Then HelpersBrileVia.Scripts.RegStartupScript("var m = window.parent.GetRadWindowManager ? window.parent.GetRadWindowManager() : null; var w = m ? m.getActiveWindow() : null; if (w) w.close(true);", "")
+        End If
+        ' Only loadData builds the rights table: show the stored agent again.
+        Me.list_availableSchemes.Items.Clear()
+        Me.list_assignedSchemes.Items.Clear()
+        loadData()
+    End Sub
+
 #End Region
 
 #Region "helpers"
+    Private Function saveAgent() As Boolean
+        Dim GUID As String = Me.hid_GUID.Value
+        Dim loginName As String = Me.tBox_LoginName.Text.Trim
+        If Queries2.Agents.IsUsedLoginName(GUID, loginName) Then
+            Dim myMessage As New RadWindow
+            myMessage.Alert("this login name is already used")
+            Return False
+        End If
+
+        'the rights ticked read or write (each right's radio group posts the ID of its checked button)
+        Dim rights As New List(Of String)
+        Dim rightsShown As Boolean = False
+        For Each key As String In Request.Form.AllKeys
+            Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(If(Request.Form(key), ""), "^li_(NonE|Read|Write)_(\d+)$")
+            rightsShown = rightsShown Or m.Success
+            If m.Success AndAlso m.Groups(1).Value <> "NonE" Then rights.Add(m.Groups(2).Value)
+        Next
+
+        'a scheme selected in either list changes sides
+        Dim schemes As New List(Of String)
+        For Each item As ListItem In Me.list_assignedSchemes.Items
+            If Not item.Selected Then schemes.Add(item.Value)
+        Next
+        For Each item As ListItem In Me.list_availableSchemes.Items
+            If item.Selected Then schemes.Add(item.Value)
+        Next
+
+        Dim agent As DataRow = CType(Session("MyAgentData"), DataSet).Tables(0).Rows(0)
+        Return Queries2.Agents.Save(GUID, IIf(Me.cBox_Active.Checked, 1, 0), IIf(CInt(Me.cmb_agentType.SelectedItem.Value) < HelpersBrileVia.Enums.AgentType.Agent, 1, 0), _
+            String.Join(";", rights), rightsShown, String.Join(";", schemes), True, _
+            loginName, Me.tBox_LoginPsw.Text, Me.tBox_LoginPsw.Text <> agent.Item("encrLoginPsw").ToString, _
+            Me.tBox_Firstname.Text.Trim, Me.tBox_Lastname.Text.Trim, Me.tBox_Email.Text.Trim, 0, False)
+    End Function
+
     Public Sub init()
 
         loadCombos()

@@ -1,10 +1,11 @@
 ' Stand-in for the framework classes of another product (ObnorelPhone: CMSEditors, TextService, SystemData,
 ' ApplicationData, OnClientorder, Functions, page helpers) that agent.aspx.vb and
 ' licenseKey.aspx.vb use; no registry serves them. Only the members those pages call. The data calls run over
-' the program's own connection string (HelpersBrileVia.SQL2) through MySqlConnector, with the record GUID of the
-' request bound as @GUID: the framework's tables (_agent, _agentRights,
+' the program's own connection string (HelpersBrileVia.SQL2) through MySqlConnector, with the GUID given to
+' getAgentSql bound as @GUID: the framework's tables (_agent, _agentRights,
 ' _functionTypes, _functionCat, _schemes, _agentSchemes, agentTypeDef) are read as views (WITH clauses) over
-' the program's agents and schemes tables. MySQL only.
+' the program's agents and schemes tables and its rights (Consts.Rights of App). MySQL only. The client function
+' the agent popup calls (saveAgent) is in ObnorelPhone.js.
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Web
@@ -46,7 +47,7 @@ Public Class SystemData
             cs.Remove("provider")
             ' [name] is the framework's (SQL Server) quoting.
             Using da As New MySqlConnector.MySqlDataAdapter(ForeignTables() & Regex.Replace(sql, "\[(\w+)\]", "`$1`"), cs.ConnectionString)
-                da.SelectCommand.Parameters.AddWithValue("@GUID", If(getGUID(), ""))
+                da.SelectCommand.Parameters.AddWithValue("@GUID", If(HttpContext.Current.Items("getAgentSql"), ""))
                 da.Fill(ds)
             End Using
             Return ds
@@ -72,8 +73,10 @@ Public Class SystemData
             ' A right with an even number is the edit right of its page, an odd one the show right.
             sb.Append(", _agentRights AS (SELECT agentId AS recordEntryID, CAST(item AS INT) AS rightFunctionType, 1 AS viewRightValue,")
             sb.Append(" IF(CAST(item AS INT) MOD 2 = 0, 1, 0) AS writeRightValue FROM _agentRightIds WHERE item > '')")
-            sb.Append(", _functionTypes AS (SELECT DISTINCT rightFunctionType AS functionTypeId, CONCAT('right ', rightFunctionType) AS functionTypeName,")
-            sb.Append(" 1 AS functionTypeCat FROM _agentRights)")
+            ' The functions are the rights the program defines, all in one category.
+            Dim rights As Type = Type.GetType("Consts+Rights, App", True)
+            sb.Append(", _functionTypes AS (").Append(String.Join(" UNION ALL ", [Enum].GetNames(rights).Select(Function(name) String.Format(
+                "SELECT {0} AS functionTypeId, '{1}' AS functionTypeName, 1 AS functionTypeCat", CInt([Enum].Parse(rights, name)), name)))).Append(")")
             sb.Append(", _functionCat AS (SELECT 1 AS functionCatId, 'Rights' AS functionCatName)")
             sb.Append(", _schemes AS (SELECT GUID AS id, Description AS schemeName FROM ninja_schemes WHERE Deleted=0)")
             sb.Append(", _agentSchemeIds AS (").Append(SplitList("Schemes", "_agentSchemeIds")).Append(")")
@@ -128,7 +131,9 @@ Public Module PageFunctions
         Return HttpContext.Current.Request.QueryString("GUID")
     End Function
 
+    ''' <summary>The agent's row; SystemData's GetTable binds the GUID (kept for this request) as @GUID.</summary>
     Public Function getAgentSql(GUID As String) As String
+        HttpContext.Current.Items("getAgentSql") = GUID
         Return "SELECT * FROM _agent WHERE id=@GUID"
     End Function
 
