@@ -42,12 +42,47 @@ Public Class ImportExportAgentTests
         Dim s As New WebSession(site)
         s.Login()
         site.Sql("INSERT INTO ninja_schemes (GUID, Description, phoneId, ACSServer, Deleted) VALUES ('agenttestscheme1', 'Agent test scheme', 'agenttestphone1', '', 0)")
-        site.Sql("UPDATE ninja_agents SET Rights='21;72', Schemes='agenttestscheme1' WHERE LoginName='1'")
+        site.Sql("UPDATE ninja_agents SET Rights='21;82', Schemes='agenttestscheme1' WHERE LoginName='1'")
         Dim guid = site.Scalar("SELECT GUID FROM ninja_agents WHERE LoginName='1'")
         Dim page = s.Get("editor/system/agent.aspx?GUID=" & guid)
         Assert.Equal(200, page.Status)
         Assert.Matches("<input[^>]*value=""1""[^>]*name=""[^""]*tBox_LoginName""", page.Body)
-        Assert.Matches("li_Write_72""[^>]*checked", page.Body)
+        Assert.Matches("li_Write_82""[^>]*checked", page.Body)
         Assert.Matches("<option value=""agenttestscheme1"">Agent test scheme</option>", page.Body)
+    End Sub
+
+    <Fact>
+    Public Sub AgentPopupSavesNamesRightsAndSchemes()
+        Dim s As New WebSession(site)
+        s.Login()
+        site.Sql("INSERT INTO ninja_agents (GUID, Active, IsSuperAdmin, Rights, Schemes, LoginName, LoginPsw, Firstname, Lastname, Email, Deleted) " &
+                 "VALUES ('agenttestagent2', 1, 0, '21', '', 'second', 'pw2', 'Old', 'Name', '', 0)")
+        site.Sql("INSERT INTO ninja_schemes (GUID, Description, phoneId, ACSServer, Deleted) VALUES " &
+                 "('agenttestscheme2a', 'Scheme 2a', 'agenttestphone2a', '', 0), ('agenttestscheme2b', 'Scheme 2b', 'agenttestphone2b', '', 0)")
+        Dim page = s.Get("editor/system/agent.aspx?GUID=agenttestagent2")
+        Dim refused = s.Click(page, "btn_Save", New Dictionary(Of String, String) From {{"tBox_LoginName", "1"}, {"tBox_Firstname", "Second"}})
+        Assert.Contains("alert(", refused.Body)
+        Assert.Equal("Old", site.Scalar("SELECT Firstname FROM ninja_agents WHERE GUID='agenttestagent2'"))
+
+        Dim saved = s.Click(refused, "btn_Save", New Dictionary(Of String, String) From {
+            {"tBox_Firstname", "Second"}, {"tBox_Lastname", "Agent"}, {"RB_21", "li_NonE_21"}, {"RB_22", "li_Write_22"}, {"RB_31", "li_Read_31"},
+            {"list_availableSchemes", "agenttestscheme2a"}})
+        Dim closed = s.Click(saved, "btn_SaveAndClose", New Dictionary(Of String, String) From {{"list_availableSchemes", "agenttestscheme2b"}})
+        Assert.Matches("name=""ctl00\$hid_update""[^>]*value=""1""", closed.Body)
+        Assert.Contains("w.close(true)", closed.Body)
+        Assert.Equal("Second" & vbTab & "Agent" & vbTab & "22;31" & vbTab & "agenttestscheme2a;agenttestscheme2b" & vbTab & "pw2",
+                     site.Sql("SELECT Firstname, Lastname, Rights, Schemes, LoginPsw FROM ninja_agents WHERE GUID='agenttestagent2'")(0))
+    End Sub
+
+    <Fact>
+    Public Sub AgentRightsTableOfAFreshDatabaseListsTheProgramsRights()
+        Using fresh As New SiteFixture
+            Dim s As New WebSession(fresh)
+            s.Login()
+            Dim page = s.Get("editor/system/agent.aspx?GUID=" & fresh.Scalar("SELECT GUID FROM ninja_agents WHERE LoginName='1'"))
+            For Each right As Consts.Rights In [Enum].GetValues(GetType(Consts.Rights))
+                Assert.Contains(String.Format("lbl_func_{0}"">{1}</span>", CInt(right), right), page.Body)
+            Next
+        End Using
     End Sub
 End Class

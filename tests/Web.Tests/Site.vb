@@ -176,7 +176,8 @@ Public Class Resp
         End Get
     End Property
 
-    ''' <summary>The form's fields as a browser posts them: inputs (no buttons), checked boxes, selects, text areas.</summary>
+    ''' <summary>The form's fields as a browser posts them: inputs (no buttons), checked boxes, selects (a multiple one only
+    ''' with an option selected), text areas.</summary>
     Public Function Fields() As NameValueCollection
         Dim result As New NameValueCollection
         Dim html = Body
@@ -192,7 +193,7 @@ Public Class Resp
             Dim options = Regex.Matches(m.Groups(2).Value, "<option\b([^>]*)>(.*?)</option>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim chosen As Match = Nothing
             For Each o As Match In options
-                If chosen Is Nothing Then chosen = o
+                If chosen Is Nothing AndAlso Not Regex.IsMatch(m.Groups(1).Value, "\bmultiple\b", RegexOptions.IgnoreCase) Then chosen = o
                 If Regex.IsMatch(o.Groups(1).Value, "\bselected\b", RegexOptions.IgnoreCase) Then
                     chosen = o
                     Exit For
