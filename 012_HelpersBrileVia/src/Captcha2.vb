@@ -3,8 +3,8 @@ Imports System.Drawing.Drawing2D
 
 ''' <summary>
 ''' The captcha image that Common.Captcha sends: the code drawn character by character, each
-''' slightly turned, over a noisy background and with noise over the text. Image keeps the bitmap
-''' until Dispose.
+''' slightly turned and filled with a hatch of text and text-noise colour, over a noisy background and with noise
+''' over the text. Image keeps the bitmap until Dispose.
 ''' </summary>
 Public Class Captcha2
     Implements IDisposable
@@ -31,8 +31,13 @@ Public Class Captcha2
                 gfx.FillRectangle(bg, 0, 0, width, height)
             End Using
 
-            'text: the characters share the width, each turned by up to 15 degrees
-            Using fnt As New Font(fontFamily, fontSize, FontStyle.Bold), brush As New SolidBrush(textColor)
+            'text: the font shrinks from fontSize until the code fits; the characters share the width, each turned by up to 15 degrees
+            Dim fnt As New Font(fontFamily, fontSize, FontStyle.Bold)
+            Do While fontSize > 1 AndAlso (gfx.MeasureString(code, fnt).Width > width OrElse gfx.MeasureString(code, fnt).Height > height)
+                fontSize -= 1
+                fnt.Dispose() : fnt = New Font(fontFamily, fontSize, FontStyle.Bold)
+            Loop
+            Using brush As New HatchBrush(HatchStyle.LargeConfetti, textColor, textNoiseColor)
                 Dim chars As Char() = If(code, "").ToCharArray
                 Dim stepX As Single = width / Math.Max(1, chars.Length)
                 For i As Integer = 0 To chars.Length - 1
@@ -44,6 +49,7 @@ Public Class Captcha2
                 Next
                 gfx.ResetTransform()
             End Using
+            fnt.Dispose()
 
             'noise over the text: lines and dots
             Using pen As New Pen(textNoiseColor, 1), dots As New SolidBrush(textNoiseColor)
