@@ -175,6 +175,8 @@ Public Class Worker
         Reply.Status = statusCode : Reply.StatusText = statusDescription
     End Sub
     Public Overrides Sub SendKnownResponseHeader(index As Integer, value As String)
+        ' Mono adds the charset to text/html and text/plain only once a page has read Response.Charset: name the response's own.
+        If index = HeaderContentType AndAlso (value = "text/html" OrElse value = "text/plain") AndAlso HttpContext.Current IsNot Nothing Then value &= "; charset=" & HttpContext.Current.Response.Charset
         SendUnknownResponseHeader(GetKnownResponseHeaderName(index), value)
     End Sub
     Public Overrides Sub SendUnknownResponseHeader(name As String, value As String)
