@@ -254,9 +254,9 @@ Partial Class editor_phone_params_params
 
                 'Save paramsValue
                 Dim paramsValue As String = CStr(ht(_i_params))
-                ' Only a break directly after "::" is removed. Any other line breaks the user
-                ' typed are saved as they are.
-                paramsValue = Replace(paramsValue, "::" & Environment.NewLine, "::")
+                ' Only a break directly after "::" is removed (a browser posts its breaks as CR LF). Any other line breaks
+                ' the user typed are saved as they are.
+                paramsValue = Replace(paramsValue, "::" & vbCrLf, "::")
 
                 'CHECK INPUT
                 Dim hasError As Boolean = False

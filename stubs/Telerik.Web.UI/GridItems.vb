@@ -452,7 +452,7 @@ Namespace Telerik.Web.UI
 
     Public Class GridTextBoxColumnEditor
         Inherits GridColumnEditorBase
-        Public ReadOnly Property TextBoxControl As New TextBox
+        Public ReadOnly Property TextBoxControl As TextBox = New EditorTextBox
         Friend Overrides ReadOnly Property Control As Control
             Get
                 Return TextBoxControl
@@ -466,6 +466,17 @@ Namespace Telerik.Web.UI
                 TextBoxControl.Text = GridColumn.ToText(value)
             End Set
         End Property
+    End Class
+
+    ''' <summary>Mono's multi-line TextBox writes the writer's indent (the edit form's table depth) before its text; this one writes the text alone.</summary>
+    Friend Class EditorTextBox
+        Inherits TextBox
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            Dim indent As Integer = writer.Indent
+            writer.Indent = 0
+            MyBase.Render(writer)
+            writer.Indent = indent
+        End Sub
     End Class
 
     Public Class GridCheckBoxColumnEditor
