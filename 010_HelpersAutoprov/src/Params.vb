@@ -58,7 +58,7 @@ Public Class Params
         ParamsSeparator
         LineBreak
         NewLine = LineBreak
-        tNinjaWebProtocol = LineBreak
+        tNinjaWebProtocol = ParamsSeparator
     End Enum
 #End Region
 
