@@ -96,7 +96,7 @@ Public Class editor_system_dbConnection
     End Sub
 
     ''' <summary>
-    ''' Fills the fields from the server's saved connection, or from the INI defaults when it has none.
+    ''' Fills the fields but the password from the server's saved connection, or from the INI defaults when it has none.
     ''' </summary>
     Private Sub LoadValues()
         Dim dbType As dbTypes = INI.DefaultValues.db_type
@@ -119,7 +119,6 @@ Public Class editor_system_dbConnection
                     If cs.ContainsKey("Port") Then tBox_mysql_port.Text = cs("Port")
                     If cs.ContainsKey("Database") Then tBox_mysql_database.Text = cs("Database")
                     If cs.ContainsKey("User") Then tBox_mysql_user.Text = cs("User")
-                    If cs.ContainsKey("Pwd") Then tBox_mysql_password.Text = cs("Pwd")
                     If cs.ContainsKey("Connect Timeout") Then tBox_mysql_timeout.Text = cs("Connect Timeout")
                 Case dbTypes.OleDB
                     If cs.ContainsKey("Data Source") Then tBox_oledb_path.Text = cs("Data Source")
@@ -132,7 +131,7 @@ Public Class editor_system_dbConnection
     End Sub
 
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        ' A password box renders no value; keep it across the test's postback.
+        ' A password box renders no value; keep the typed one across the test's postback (the stored one is never shown).
         tBox_mysql_password.Attributes("value") = tBox_mysql_password.Text
         LoadJS()
     End Sub
