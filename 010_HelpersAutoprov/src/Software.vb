@@ -402,7 +402,7 @@ Public Class Software
                                                       ByVal installDir As String, _
                                                       ByVal deploymentMode As String) As Byte()
         Dim sitePhysicalApplicationPath As String = HttpContext.Current.Request.PhysicalApplicationPath
-        Dim sourcePath As String = String.Format("{0}\App_Data\fwdsetup\", sitePhysicalApplicationPath)
+        Dim sourcePath As String = IO.Path.Combine(sitePhysicalApplicationPath, "App_Data", "fwdsetup")
         Dim fwdsetup As String = IO.Path.Combine(sourcePath, "fwdsetup.exe")
         Dim setup As String = IO.Path.Combine(sourcePath, "setup.msi")
 
