@@ -109,7 +109,7 @@ Public Class editor_system_importExport
 
     Private Sub LoadAutobackupInfo()
         Dim lastBackup As Date = Queries2.ImportExport.GetLastAutoBackup()
-        Dim info As String = String.Format("{0} {1}", _t_lastAutobackup, IIf(lastBackup.Year > 1900, lastBackup.ToString("yyyy-MM-dd HH:mm"), "-"))
+        Dim info As String = String.Format("{0} {1}", _t_lastAutobackup, IIf(lastBackup.Year > 1900, lastBackup.ToString("yyyy-MM-dd"), "-"))
         info_AutobackupPrimary.Text = info
         info_AutobackupFallback.Text = info
     End Sub

@@ -277,9 +277,12 @@ Public Class HTTP
 		If username & password > "" Then req.Credentials = New NetworkCredential(username, password, domain)
 		Dim ret() As Byte = Nothing
 		Try
-			Dim resp = req.GetResponse
-			contentType = resp.ContentType
-			ret = InOut.StreamToByteArray(resp.GetResponseStream, resp.ContentLength)
+			Using resp = req.GetResponse
+				contentType = resp.ContentType
+				ret = InOut.StreamToByteArray(resp.GetResponseStream, resp.ContentLength)
+			End Using
+		Catch ex As WebException
+			If ex.Response IsNot Nothing Then ex.Response.Close()
 		Catch ex As Exception
 
 		End Try
