@@ -40,7 +40,7 @@ Namespace Global.Chilkat
         Public Property ExeSilentProgress As Boolean
 
         Public Function UnlockComponent(unlockCode As String) As Boolean
-            Return True
+            Return False ' a stand-in passes no purchase check
         End Function
 
         Public ReadOnly Property NumEntries As Integer
