@@ -118,6 +118,17 @@ Public Class AccountsContactsTests
         Assert.Equal("Alice S" & vbTab & "pw1", site.Sql(String.Format("SELECT description,intPassword FROM ninja_accounts WHERE GUID='{0}Alice'", sid))(0))
     End Sub
 
+    ''' <summary>The popup's icons call radWin_Open: its master defines it, with its window and the close handler that rebinds.</summary>
+    <Fact>
+    Public Sub AccountsPopupDefinesTheWindowItsIconsOpen()
+        Dim s As New WebSession(site)
+        Dim page = s.Get("editor/phone_params/accounts.aspx?sid=" & Scheme(s, "Alice")).Body
+        Assert.Contains("radWin_Open('account.aspx?sid=", page)
+        Assert.Contains("function radWin_Open(", page)
+        Assert.Contains("onBeforeClose:'rWinManager_BeforeClose'", page)
+        Assert.Contains("function rWinManager_BeforeClose(", page)
+    End Sub
+
     <Fact>
     Public Sub AccountWithoutDescriptionIsRefused()
         Dim s As New WebSession(site)

@@ -48,6 +48,14 @@ Public Class BrandTests
     End Sub
 
     <Fact>
+    Public Sub ParamsEditFormKeepsTheStoredValue()
+        site.Sql("INSERT INTO ninja_params (GUID, SchemeGUID, active, paramsType, params) VALUES ('parKeep', 'parKeepS', 1, 3, @p0)", "\X=10::\Y=2")
+        Dim s As New WebSession(site)
+        s.Click(s.Click(Open(s, "params", "parKeepS"), "mtv$i0$c1"), "mtv$f0$u")
+        Assert.Equal("1" & vbTab & "\X=10::\Y=2" & vbTab & "0", GlobalSet("parKeep"))
+    End Sub
+
+    <Fact>
     Public Sub ParamsDeleteMarksThemDeleted()
         site.Sql("INSERT INTO ninja_params (GUID, SchemeGUID, active, paramsType, params) VALUES ('parDel', 'parDelS', 1, 3, 'gone')")
         Dim s As New WebSession(site)

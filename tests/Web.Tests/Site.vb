@@ -176,7 +176,7 @@ Public Class Resp
         End Get
     End Property
 
-    ''' <summary>The form's fields as a browser posts them: inputs (no buttons), checked boxes, selects, text areas.</summary>
+    ''' <summary>The form's fields as a browser posts them: inputs (no buttons), checked boxes, selects, text areas (their line breaks as CR LF).</summary>
     Public Function Fields() As NameValueCollection
         Dim result As New NameValueCollection
         Dim html = Body
@@ -202,7 +202,7 @@ Public Class Resp
         Next
         For Each m As Match In Regex.Matches(html, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim name = Attr("<x " & m.Groups(1).Value & ">", "name")
-            If name IsNot Nothing Then result(name) = WebUtility.HtmlDecode(m.Groups(2).Value)
+            If name IsNot Nothing Then result(name) = Regex.Replace(WebUtility.HtmlDecode(m.Groups(2).Value), "^\r?\n", "").Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
         Next
         Return result
     End Function

@@ -21,6 +21,7 @@ Public Class StartTests
     Public Sub LoginLandsOnSchemesInsideTheEditorMaster()
         Dim page = New WebSession(site).Login()
         Assert.Contains("/editor/phone_params/schemes.aspx", page.Url)
+        Assert.Equal("text/html; charset=utf-8", page.ContentType)
         Assert.Contains("system/configuration.aspx", page.Body)
     End Sub
 
@@ -37,15 +38,28 @@ Public Class StartTests
         Assert.Contains("/editor/builder/error.aspx", page.Url)
     End Sub
 
+    ''' <summary>After a failed login the captcha shows its code: far more pixels stand out from the background (#ddd) than without one.</summary>
     <Fact>
-    Public Sub CaptchaIsAnImageOfTheAskedSize()
+    Public Sub CaptchaShowsItsCodeInAnImageOfTheAskedSize()
         Dim s As New WebSession(site)
         s.Get("editor/builder/login.aspx")
-        Dim img = s.Get("editor/builder/captcha.aspx?w=80&h=30")
+        Dim noCode = Marked(s.Get("editor/builder/captcha.aspx?w=200&h=80"))
+        s.Login("1", "wrong")
+        Dim img = s.Get("editor/builder/captcha.aspx?w=200&h=80")
         Assert.Equal("image/jpeg", img.ContentType)
-        Using bmp As New Drawing.Bitmap(New IO.MemoryStream(img.Bytes))
-            Assert.Equal(80, bmp.Width)
-            Assert.Equal(30, bmp.Height)
-        End Using
+        Assert.True(Marked(img) > 3 * noCode, Marked(img) & " / " & noCode)
     End Sub
+
+    Private Shared Function Marked(img As Resp) As Integer
+        Using bmp As New Drawing.Bitmap(New IO.MemoryStream(img.Bytes))
+            Assert.Equal(200, bmp.Width)
+            Assert.Equal(80, bmp.Height)
+            For x = 0 To bmp.Width - 1
+                For y = 0 To bmp.Height - 1
+                    Dim c = bmp.GetPixel(x, y)
+                    If Math.Abs(c.R - 221) + Math.Abs(c.G - 221) + Math.Abs(c.B - 221) > 30 Then Marked += 1
+                Next
+            Next
+        End Using
+    End Function
 End Class

@@ -80,6 +80,7 @@ Public Class WizardTests
             Dim s As New WebSession(site)
             Dim page = s.Get("editor/wizard/wizard_fallback.aspx")
             Assert.Contains("/editor/wizard/wizard.aspx", page.Url)
+            Assert.Matches("<input type=""password""[^>]*value=""""", page.Body) ' the stored password stays out of the page
             page = s.Post(New Uri(New Uri(site.BaseUrl), "editor/wizard/wizard_fallback.aspx").ToString(),
                           New Specialized.NameValueCollection From {{"ctl00$cph_01$btn_save", "Save connections"}})
             Assert.Contains("/editor/wizard/wizard.aspx", page.Url)
