@@ -16,7 +16,7 @@ Public Class RadGridTests
         Dim t As DataTable = ds.Tables.Add("Schemes")
         t.Columns.Add("GUID") : t.Columns.Add("Description") : t.Columns.Add("Active", GetType(Boolean))
         t.Columns.Add("PollIndex", GetType(Integer)) : t.Columns.Add("Secret")
-        t.Rows.Add("g1", "First scheme", True, 1, "s1")
+        t.Rows.Add("g1", "First scheme", True, 1, "not-listed")
         t.Rows.Add("g2", "Second", False, 2, "s2")
         Dim polls As DataTable = ds.Tables.Add("Polls")
         polls.Columns.Add("value", GetType(Integer)) : polls.Columns.Add("name")
@@ -72,7 +72,7 @@ Public Class RadGridTests
         Assert.Contains("confirm(&#39;Delete it?&#39;)", row(5)(1))
         Assert.Equal("daily", page.Cells("rGrid_mtv_i1")(4)(1))
         ' the grid shows the listed columns only
-        Assert.DoesNotContain("s1", page.Html)
+        Assert.DoesNotContain("not-listed", page.Html)
     End Sub
 
     ''' <summary>Renders the grid with the command row on top, the page's ItemCreated handler calling render.</summary>
