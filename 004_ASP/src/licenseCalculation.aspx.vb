@@ -503,7 +503,9 @@ Partial Class editor_licensing_licenseCalculation
             ElseIf historyItem.RequestType = ServiceRequestType.Upgrade Then
 
                 'Find the last months calculation, to see what is the difference between the last calculation and the new amount being set.
+                'A key ordered this month has no last months row yet: compare with the quantity already billed this month.
                 Dim findLastMonth As Objects.objLicenseRequestCalculation = lastMonthCalculations.Find(Function(x) x.InvoiceNumber = invoiceNumber And x.CustomerNumber = customerNumber And x.LicenseKey = licenseKey)
+                If findLastMonth Is Nothing Then findLastMonth = thisMonthCalculation.Find(Function(x) x.InvoiceNumber = invoiceNumber And x.CustomerNumber = customerNumber And x.LicenseKey = licenseKey)
 
                 'Downgrade
                 If quantity < findLastMonth.Quantity Then

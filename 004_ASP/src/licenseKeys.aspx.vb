@@ -32,10 +32,10 @@ Public Class editor_licensing_licenseKeys
 
     Private _pageInitialized As Boolean = False
     Private _rightShow, _rightEdit As Boolean
-    Private _gridCols As New ArrayList
+    Private _gridCols, _phoneIDCols, _logCols As New ArrayList
     Private _schemes As DataTable
-    Private _t_pageTitle, _t_yes, _t_no As String
-    Private Const _t_all As String = "all"
+    Private _t_pageTitle, _t_yes, _t_no, _t_all As String
+    Private _h As New Dictionary(Of String, String)
 
     Private Const _dmLicenseKeys As String = "LicenseKeys"
     Private Const _dmPhoneIDs As String = "PhoneIDs"
@@ -52,6 +52,10 @@ Public Class editor_licensing_licenseKeys
     Private Const _i_IsTestKey As String = "IsTestKey"
     Private Const _i_LicenseDate As String = "LicenseDate"
     Private Const _i_ValidUntil As String = "ValidUntil"
+    Private Const _i_PhoneId As String = "PhoneId"
+    Private Const _i_CreatedDate As String = "CreatedDate"
+    Private ReadOnly _i_PhoneIDCols As String() = {_i_PhoneId, "MD5", "PhoneStatus", "SoftwareVersion", "LocalIP", "LastVersionUpdate", _i_CreatedDate}
+    Private ReadOnly _i_LogCols As String() = {"SoftwareVersion", "PhoneStatus", "Reason", "ReasonString", _i_CreatedDate}
 
     Private Sub _initPage()
         If _pageInitialized Then Exit Sub
@@ -91,6 +95,19 @@ Public Class editor_licensing_licenseKeys
         _t_pageTitle = GetString(rm, resName, "", 2, False)
         _t_yes = GetGeneralString(rm, GeneralStrings.Yes, "", False)
         _t_no = GetGeneralString(rm, GeneralStrings.No, "", False)
+        _t_all = GetString(rm, resName, "", 3, False)
+        ' column headers: the key list 10-18, its phone IDs 20-26, their logs 30-34
+        Dim i As Integer = 10
+        For Each col As String In {_i_SchemeGUID, _i_CustomerNumber, _i_InvoiceNumber, _i_LicenseKey, _i_LicenseCounter, _i_IsActive, _i_IsTestKey, _i_LicenseDate, _i_ValidUntil}
+            _h(col) = GetString(rm, resName, "", i, True)
+            i += 1
+        Next
+        For i = 0 To _i_PhoneIDCols.Length - 1
+            _h(_dmPhoneIDs & _i_PhoneIDCols(i)) = GetString(rm, resName, "", 20 + i, True)
+        Next
+        For i = 0 To _i_LogCols.Length - 1
+            _h(_dmLogs & _i_LogCols(i)) = GetString(rm, resName, "", 30 + i, True)
+        Next
         For Each ctrl As System.Web.UI.Control In New System.Web.UI.Control() {lbl_FilterSchemes, lbl_FilterCustomerNumber, lbl_FilterInvoiceNumber, lbl_FilterLicenseKey, lbl_FilterPhoneID}
             GetControlString(rm, resName, "", True, ctrl)
         Next
@@ -159,15 +176,15 @@ Public Class editor_licensing_licenseKeys
         HelpersLanbeVia.RadGrid.SetGeneralSettings(rGrid, True, "Default", 0, 0)
         HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_GUID, False, "", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_SchemeGUID, True, "Scheme", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_CustomerNumber, True, "Customer no.", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_InvoiceNumber, True, "Invoice no.", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseKey, True, "Licence key", 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseCounter, True, "Counter", 0, HorizontalAlign.Center, HorizontalAlign.Center))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsActive, True, "Active"))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsTestKey, True, "Test key"))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseDate, True, "Licence date", 0, HorizontalAlign.Center, HorizontalAlign.Center))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_ValidUntil, True, "Valid until", 0, HorizontalAlign.Center, HorizontalAlign.Center))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_SchemeGUID, True, _h(_i_SchemeGUID), 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_CustomerNumber, True, _h(_i_CustomerNumber), 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_InvoiceNumber, True, _h(_i_InvoiceNumber), 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseKey, True, _h(_i_LicenseKey), 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseCounter, True, _h(_i_LicenseCounter), 0, HorizontalAlign.Center, HorizontalAlign.Center))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsActive, True, _h(_i_IsActive)))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_IsTestKey, True, _h(_i_IsTestKey)))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_LicenseDate, True, _h(_i_LicenseDate), 0, HorizontalAlign.Center, HorizontalAlign.Center))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_ValidUntil, True, _h(_i_ValidUntil), 0, HorizontalAlign.Center, HorizontalAlign.Center))
         HelpersLanbeVia.RadGrid.RenderTableView(rGrid.MasterTableView, _gridCols)
         rGrid.PageSize = vars.sys_recordsetCountSchemes
         With rGrid.MasterTableView
@@ -177,8 +194,28 @@ Public Class editor_licensing_licenseKeys
             .AllowPaging = True
             .PagerStyle.Mode = GridPagerMode.NextPrevAndNumeric
             .PagerStyle.Position = GridPagerPosition.Top
+            .HierarchyDefaultExpanded = True
         End With
+        ' each key's phone IDs, and below each phone ID its logs, as GetLicenseKeys gives them
+        Dim tvPhoneIDs As GridTableView = AddDetailTable(rGrid.MasterTableView, _dmPhoneIDs, _i_PhoneIDCols, _phoneIDCols, _i_LicenseKey)
+        tvPhoneIDs.HierarchyDefaultExpanded = True
+        AddDetailTable(tvPhoneIDs, _dmLogs, _i_LogCols, _logCols, _i_LicenseKey, _i_PhoneId)
     End Sub
+
+    Private Function AddDetailTable(parent As GridTableView, dataMember As String, columns As String(), gridCols As ArrayList, ParamArray keys As String()) As GridTableView
+        Dim tv As New GridTableView(rGrid)
+        For Each key As String In keys
+            tv.ParentTableRelation.Add(New GridRelationFields With {.MasterKeyField = key, .DetailKeyField = key})
+        Next
+        tv.DataMember = dataMember
+        tv.DataKeyNames = New String() {_i_GUID}
+        For Each col As String In columns
+            gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(col, True, _h(dataMember & col), 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+        Next
+        HelpersLanbeVia.RadGrid.RenderTableView(tv, gridCols)
+        parent.DetailTables.Add(tv)
+        Return tv
+    End Function
 
     Protected Sub rGrid_NeedDataSource(source As Object, e As GridNeedDataSourceEventArgs) Handles rGrid.NeedDataSource
         Dim count As Integer
@@ -188,13 +225,12 @@ Public Class editor_licensing_licenseKeys
     End Sub
 
     Protected Sub rGrid_ColumnCreated(sender As Object, e As GridColumnCreatedEventArgs) Handles rGrid.ColumnCreated
-        If e.OwnerTableView.DataMember = _dmLicenseKeys Then
-            HelpersLanbeVia.RadGrid.RenderColumnCreated(_gridCols, e.OwnerTableView.Columns)
-        End If
+        Dim dm As String = e.OwnerTableView.DataMember
+        HelpersLanbeVia.RadGrid.RenderColumnCreated(If(dm = _dmPhoneIDs, _phoneIDCols, If(dm = _dmLogs, _logCols, _gridCols)), e.OwnerTableView.Columns)
     End Sub
 
     Protected Sub rGrid_ItemDataBound(sender As Object, e As GridItemEventArgs) Handles rGrid.ItemDataBound
-        If TypeOf e.Item Is GridDataItem AndAlso e.Item.ItemIndex > -1 Then
+        If TypeOf e.Item Is GridDataItem AndAlso e.Item.ItemIndex > -1 AndAlso e.Item.OwnerTableView.DataMember = _dmLicenseKeys Then
             Dim dItem As GridDataItem = CType(e.Item, GridDataItem)
             Dim theGUID As String = CStr(dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_GUID))
             Dim schemes As DataRow() = _schemes.Select(String.Format("GUID='{0}'", dItem(_i_SchemeGUID).Text.Replace("'", "''")))

@@ -366,7 +366,9 @@ Namespace Telerik.Web.UI
         Private Sub AddDetailTables(index As Integer, record As Object, lists As DataSet, columns As List(Of GridColumn))
             For d As Integer = 0 To DetailTables.Count - 1
                 Dim template As GridTableView = DetailTables(d)
-                Dim detail As New GridTableView(OwnerGrid) With {.ID = String.Format("d{0}_{1}", index, d), .DataMember = template.DataMember, .DataKeyNames = template.DataKeyNames}
+                Dim detail As New GridTableView(OwnerGrid) With {.ID = String.Format("d{0}_{1}", index, d), .DataMember = template.DataMember, .DataKeyNames = template.DataKeyNames,
+                                                                 .HierarchyDefaultExpanded = template.HierarchyDefaultExpanded}
+                detail.DetailTables.AddRange(template.DetailTables)
                 For Each column As GridColumn In template.Columns
                     detail.Columns.Add(column)
                 Next

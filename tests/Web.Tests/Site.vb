@@ -100,6 +100,18 @@ Public Class SiteFixture
         Return Run(Database, query, values)
     End Function
 
+    ''' <summary>
+    ''' Begins behind the licence check: runs on this site's database (from its config.ini) the program's own schema
+    ''' check that a licensed start runs (Global: CheckDbTables with the licence's UseInternRequest). Makes no licence.
+    ''' </summary>
+    Public Sub CheckDbTablesAsLicensedStart()
+        AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(work, "site") & "/")
+        Web.HttpContext.Current = New Web.HttpContext(New Web.Hosting.SimpleWorkerRequest("/", work, "default.aspx", "", TextWriter.Null))
+        Web.HttpContext.Current.Application.Set(HelpersBrileVia.SQL2.appVars_dbConnections,
+            HelpersBrileVia.SQL2.ReadDbConnections(Path.Combine(DataFolder, "config.ini"), "NinjaAutoprov", Nothing))
+        HelpersAutoprov.Queries.CheckDB.CheckDbTables(HelpersAutoprov.XLicense.Enums.ServerType.Master, True)
+    End Sub
+
     Public Function Scalar(query As String, ParamArray values As Object()) As String
         Dim rows = Sql(query, values)
         Return If(rows.Length = 0, Nothing, rows(0).Split(ControlChars.Tab)(0))
