@@ -34,6 +34,22 @@ Public Class LicenseKeysTests
     End Sub
 
     <Fact>
+    Public Sub KeyListShowsTheKeysPhoneIDsAndTheirLogs()
+        Dim s As New WebSession(site)
+        s.Login()
+        AddKey("CU-7601", "KEYPHN7601")
+        site.Sql("INSERT INTO ninja_keys_license_codes_phoneids (GUID, LicenseKey, PhoneId, MD5, PhoneStatus, SoftwareVersion, LocalIP, WinUser, LastVersionUpdate, CreatedDate) " &
+                 "VALUES ('ph7601', @p0, 760100123, 'md5ph7601', 1, '5.1.2', '', 0, NOW(), NOW())", "KEYPHN7601")
+        site.Sql("INSERT INTO ninja_keys_license_codes_logs (GUID, LicenseKey, PhoneId, SoftwareVersion, PhoneStatus, Reason, ReasonString, CreatedDate) " &
+                 "VALUES ('lg7601', @p0, 760100123, '5.1.2', 1, 7, 'first registration 7601', NOW())", "KEYPHN7601")
+        Dim body = s.Get("editor/licensing/licenseKeys.aspx").Body
+        Dim keyAt = body.IndexOf("KEYPHN7601")
+        ' below the key its phone ID, below that the phone's log
+        Assert.True(keyAt > 0)
+        Assert.InRange(body.IndexOf(">760100123<"), keyAt, body.IndexOf(">first registration 7601<"))
+    End Sub
+
+    <Fact>
     Public Sub DatePickedForARowBecomesItsValidUntil()
         Dim s As New WebSession(site)
         s.Login()
