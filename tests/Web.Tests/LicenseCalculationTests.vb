@@ -94,7 +94,7 @@ Public Class LicenseCalculationTests
     <Fact>
     Public Sub AgentWithTheCalculationRightsIsRefusedWithoutALicence()
         site.Sql("INSERT INTO ninja_agents (GUID, Active, IsSuperAdmin, Rights, Schemes, LoginName, LoginPsw, Firstname, Lastname, Email, CreatedDate) " &
-                 "VALUES ('calcagent', 1, 0, '131,132', '', 'calc', 'calc', 'Cal', 'Agent', '', NOW())")
+                 "VALUES ('calcagent', 1, 0, '131;132', '', 'calc', 'calc', 'Cal', 'Agent', '', NOW())")
         Dim s As New WebSession(site)
         s.Login("calc", "calc")
         Assert.Equal("You are not allowed to see this page!", s.Get("editor/licensing/licenseCalculation.aspx").Body)
