@@ -119,9 +119,10 @@ Public Class [Global]
 
     Private Sub RedirectToWizard(wizardUrl As String)
         Dim redirUrl As String = Request.Url.AbsoluteUri
-        ' Does nothing when the request already targets the wizard page; otherwise every wizard
-        ' request would redirect again.
-        If redirUrl.ToLower.EndsWith(wizardUrl.Substring(wizardUrl.LastIndexOf("/"))) Then
+        Dim reqPath As String = Request.Url.AbsolutePath.ToLower
+        ' Does nothing when the request already targets the wizard page or one of its resources;
+        ' otherwise every wizard request would redirect again.
+        If reqPath.EndsWith(wizardUrl.Substring(wizardUrl.LastIndexOf("/"))) OrElse (reqPath.Contains("/editor/wizard/") AndAlso Not reqPath.EndsWith(".aspx")) Then
             Return
         Else
             ' From ".../app/editor/builder/page.aspx" this builds
@@ -179,6 +180,7 @@ Public Class [Global]
     ''' their definition is checked, and the definition is checked before the structure is verified.
     ''' </summary>
     Private Sub Global_BeginRequest(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.BeginRequest
+        pApplicationErrorString = ""
         '################################################################################################
         'Reset Application Variables
         '################################################################################################
