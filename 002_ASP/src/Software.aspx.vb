@@ -16,6 +16,7 @@ Partial Class editor_system_software
     Private _rAjaxLoadPanel As Telerik.Web.UI.RadAjaxLoadingPanel
     Private _license As HelpersAutoprov.XLicense.Lic
     Private _enableBrand1 As Boolean
+    Private _softwareGenerated As Boolean = False
 #End Region
 #Region " *** LANGUAGE STRINGS *** "
     Private _t_addNew, _t_edit As String
@@ -229,7 +230,7 @@ Partial Class editor_system_software
             End If
             'determine new version
             If Not _newVersionAvailable_template AndAlso Not (_strOnlineVersion_ProductVersion = _strX_ProductVersion AndAlso _strOnlineVersion_FileVersion = _strX_FileVersion) Then
-                Try : _newVersionAvailable_template = (HelpersBrileVia.Common.StringToDouble(Replace(_strOnlineVersion_ProductVersion, ".", "")) < HelpersBrileVia.Common.StringToDouble(Replace(_strX_ProductVersion, ".", "")) _
+                Try : _newVersionAvailable_template = (_compareVersionParts(_strOnlineVersion_ProductVersion, _strX_ProductVersion) < 0 _
                                           Or HelpersBrileVia.Common.StringToDouble(_strOnlineVersion_FileVersion) < HelpersBrileVia.Common.StringToDouble(_strX_FileVersion))
                 Catch ex As Exception : _newVersionAvailable_template = False
                 End Try
@@ -263,6 +264,17 @@ Partial Class editor_system_software
             HelpersBrileVia.jQueryUI.RegisterDialogConfirm(btn_brand1_UpdateSoftware, _a_updateSoftware, _t_dialogOK, _t_dialogCancel, True)
         End If
     End Sub
+
+    Private Function _compareVersionParts(a As String, b As String) As Integer
+        Dim pa As String() = Split(a, "."), pb As String() = Split(b, ".")
+        For i As Integer = 0 To Math.Max(pa.Length, pb.Length) - 1
+            Dim va As Double = 0, vb As Double = 0
+            If i < pa.Length AndAlso pa(i) > "" Then va = HelpersBrileVia.Common.StringToDouble(pa(i))
+            If i < pb.Length AndAlso pb(i) > "" Then vb = HelpersBrileVia.Common.StringToDouble(pb(i))
+            If va <> vb Then Return If(va < vb, -1, 1)
+        Next
+        Return 0
+    End Function
 
     Private Sub GenerateSoftware(softwareTemplatePath As String, brandId As Integer)
         Dim _err As String = ""
@@ -310,6 +322,7 @@ Partial Class editor_system_software
             HelpersAutoprov.Software.GenerateNinjaEnterprise_FULL(_err, _fileName, _cpeCode, aprFile, vars.sys_softwareFolderPath, softwareTemplatePath, schemeGUID, brandName, isBrand, checkExeName, archiveName, schemeParams, _dtFiles, False, Nothing)
             'prepare response or add error
             If _err = "" Then
+                _softwareGenerated = True
                 If _fileName > "" Then
                     HTTP.ResponseFile(_err, _fileName, "")
                 End If
@@ -551,7 +564,7 @@ Partial Class editor_system_software
                     Dim _version As String = RadGrid.GetKeyValue(item, _i_version),
                         _build As String = RadGrid.GetKeyValue(item, _i_build)
                     _msg = String.Format(_a_softwareGeneratedFormat, _version, _build)
-                    InfoBox.ShowInfobox(_msg, InfoBox.InfoBoxType.Info, 5)
+                    If _softwareGenerated Then InfoBox.ShowInfobox(_msg, InfoBox.InfoBoxType.Info, 5)
                 Else
                     _msg = String.Format("Brand 0{0} is NULL.<br>Please check your license!", brandIndex)
                     InfoBox.ShowInfobox(_msg, InfoBox.InfoBoxType.Warning, 5)
