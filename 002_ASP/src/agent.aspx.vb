@@ -242,7 +242,6 @@ Partial Class editor_system_agent
                 Me.tbl_Rights.Rows.Add(rw)
             Next
 
-            Me.lbl_availableSchemes.Text += CStr(ds.Tables(0).Rows.Count)
         Next
 
 
@@ -351,6 +350,7 @@ Partial Class editor_system_agent
             ddi.Text = Functions.getConfigDisplay(CStr(myRow.Item("schemeName")), CStr(myRow.Item("id")), True)
             Me.list_availableSchemes.Items.Add(ddi)
         Next
+        Me.lbl_availableSchemes.Text += CStr(ds.Tables(0).Rows.Count)
 
 
         sql = "SELECT sc.*, gs.agent_id as assigned " _
