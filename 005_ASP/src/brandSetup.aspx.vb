@@ -449,6 +449,10 @@ Public Class editor_phone_params_brandSetup
         ' Called only for its effect before LastBuildPath is read. The returned text is discarded.
         Helpers.BrandSetups.getBuildVersionNumber(vars.sys_softwareFolderPath, hid_SchemeGUID.Value, False)
         Dim apr As Byte() = HelpersBrileVia.InOut.FileToByteArray(cErr, Helpers.BrandSetups.LastBuildPath)
+        If cErr > "" Then
+            HelpersBrileVia.Scripts.SetInnerHTML(val_Link.ClientID, cErr, "alertRed", True, 0)
+            Exit Sub
+        End If
 
         zip = Queries2.Params.getParamValue(hid_SchemeGUID.Value, "\CompilerValue\ArchiveName", False)
         src = Queries2.Params.getParamValue(hid_SchemeGUID.Value, "\CompilerValue\Dir", False)
