@@ -418,7 +418,7 @@ Partial Class editor_phone_params_schemes
     _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_copyGUID, _rightEdit, "", 1, HorizontalAlign.NotSet, HorizontalAlign.Center))
     _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_boolActive, True, _h_active))
     _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_Description, True, _h_description, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
-    _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_phoneId, False, _h_description, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+    _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_phoneId, False, _h_phoneId, 0, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
     _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_boolDisablePoll, allowFallbackURL, _h_disablePoll))
     _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_pollTimer, True, _h_pollTimer, 1, _dataMemberPollTimer, "value", "name", HorizontalAlign.NotSet, HorizontalAlign.Right))
     _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_boolPriorPoll, True, _h_priorPoll))
@@ -526,8 +526,9 @@ Partial Class editor_phone_params_schemes
       cb = CType(dItem(_i_boolDisablePoll).Controls(0), CheckBox)
       cb.Checked = Not cb.Checked
     End If
-    Dim jsShowDetail As String = String.Format("return showDetails({{0}}, '{0}', '{1}')", schemeGUID, schemeDesc)
-    Dim jsDuplicateItem As String = String.Format("showDuplicateScheme('{0}', '{1}')", schemeGUID, schemeDesc)
+    Dim jsSchemeDesc As String = HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(schemeDesc)))
+    Dim jsShowDetail As String = String.Format("return showDetails({{0}}, '{0}', '{1}')", schemeGUID, jsSchemeDesc)
+    Dim jsDuplicateItem As String = String.Format("showDuplicateScheme('{0}', '{1}')", schemeGUID, jsSchemeDesc)
     Dim fetchUrlQS As New System.Text.StringBuilder     'query string
     Dim urlEcho As String
     Dim linkEcho As String
