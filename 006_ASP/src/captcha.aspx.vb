@@ -18,8 +18,8 @@ Public Class editor_builder_captcha
 
     Protected Sub Page_Init(sender As Object, e As System.EventArgs) Handles Me.Init
 
-        Dim intWidth As Integer = CType(IIf(IsNumeric(Request.QueryString("w")), Request.QueryString("w"), 64), Integer)
-        Dim intHeight As Integer = CType(IIf(IsNumeric(Request.QueryString("h")), Request.QueryString("h"), 24), Integer)
+        Dim intWidth As Integer = CType(IIf(IsNumeric(Request.QueryString("w")) AndAlso Math.Abs(CDbl(Request.QueryString("w"))) < Integer.MaxValue, Request.QueryString("w"), 64), Integer)
+        Dim intHeight As Integer = CType(IIf(IsNumeric(Request.QueryString("h")) AndAlso Math.Abs(CDbl(Request.QueryString("h"))) < Integer.MaxValue, Request.QueryString("h"), 24), Integer)
 
         HelpersBrileVia.Common.Captcha(Session("SessionLoginCaptcha"), intWidth, intHeight, 96, ColorTranslator.FromHtml("#ddd"), ColorTranslator.FromHtml("#ddd"), ColorTranslator.FromHtml("#ddd"), Color.LightSteelBlue)
 
