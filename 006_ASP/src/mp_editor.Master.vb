@@ -308,7 +308,7 @@ Public Class editor_builder_mp_editor
             'document.ready(. . .)
             .Append(cr & "$(document).ready(function(){")
             .Append(cr & "    $(window).resize(function(){")
-            .Append(cr & "        rWin_Resize;")
+            .Append(cr & "        rWin_Resize();")
             .Append(cr & "    });")
             .Append(cr & "});")
         End With
