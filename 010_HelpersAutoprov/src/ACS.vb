@@ -312,10 +312,14 @@ Public Class ACS
         End Function
 
         Friend Shared Function GetWebResponse(ByVal webRequest As HttpWebRequest) As HttpWebResponse
-            ' Blocks the calling thread until the response arrives. Failures, including HTTP error
-            ' statuses, surface as exceptions from EndGetResponse, which callers catch.
+            ' Blocks the calling thread until the response arrives or the request Timeout passes.
+            ' Failures, including HTTP error statuses, surface as exceptions from EndGetResponse,
+            ' which callers catch.
             Dim wr1 As IAsyncResult = webRequest.BeginGetResponse(Nothing, Nothing)
-            wr1.AsyncWaitHandle.WaitOne()
+            If Not wr1.AsyncWaitHandle.WaitOne(webRequest.Timeout, False) Then
+                webRequest.Abort()
+                Throw New WebException("The operation has timed out", WebExceptionStatus.Timeout)
+            End If
             Dim webResponse As HttpWebResponse = webRequest.EndGetResponse(wr1)
 
             Return webResponse
@@ -438,15 +442,18 @@ Public Class ACS
             ' still attempted, and any error it raises overwrites this code.
             Try
                 Dim requestStream As Stream = webRequest.GetRequestStream
-                xmlDoc.Save(requestStream)
-                requestStream.Dispose()
-                requestStream.Close()
+                Try
+                    xmlDoc.Save(requestStream)
+                Finally
+                    requestStream.Dispose()
+                    requestStream.Close()
+                End Try
             Catch ex As Exception
                 _errorCode = ErrorCodes.ShakeHandsFailed
                 logEvents.Add(New LogEvent("HelpersAutoprov.ACS.ACSRequest.ShakeHands(). ErrorCodes.ShakeHandsFailed[1]"))
-                ' Timeouts are told apart from other failures only by the word "timeout" in the
-                ' exception message.
-                If ex.Message.ToLower.IndexOf("timeout") > -1 Then
+                ' Timeouts are told apart from other failures only by the words "timeout" or
+                ' "timed out" in the exception message.
+                If ex.Message.ToLower.IndexOf("timeout") > -1 OrElse ex.Message.ToLower.IndexOf("timed out") > -1 Then
                     _errorCode = ErrorCodes.ShakeHandsRequestTimeout
                     logEvents.Add(New LogEvent("HelpersAutoprov.ACS.ACSRequest.ShakeHands(). ErrorCodes.ShakeHandsRequestTimeout[1]"))
                 End If
@@ -526,11 +533,12 @@ Public Class ACS
                     _errorCode = ErrorCodes.ShakeHandsStatusCodeNot200
                     logEvents.Add(New LogEvent("HelpersAutoprov.ACS.ACSRequest.ShakeHands(). ErrorCodes.ShakeHandsStatusCodeNot200"))
                 End If
+                webResponse.Close()
 
             Catch ex As Exception
                 _errorCode = ErrorCodes.ShakeHandsFailed
                 logEvents.Add(New LogEvent("HelpersAutoprov.ACS.ACSRequest.ShakeHands(). ErrorCodes.ShakeHandsFailed[2]"))
-                If ex.Message.ToLower.IndexOf("timeout") > -1 Then
+                If ex.Message.ToLower.IndexOf("timeout") > -1 OrElse ex.Message.ToLower.IndexOf("timed out") > -1 Then
                     _errorCode = ErrorCodes.ShakeHandsRequestTimeout
                     logEvents.Add(New LogEvent("HelpersAutoprov.ACS.ACSRequest.ShakeHands(). ErrorCodes.ShakeHandsRequestTimeout[2]"))
                 End If
@@ -593,11 +601,13 @@ Public Class ACS
 
                 Catch ex As Exception
                     _errorCode = ErrorCodes.CallParamsResponseXmlIsCorrupt
+                Finally
+                    webResponse.Close()
                 End Try
 
             Catch ex As Exception
                 _errorCode = ErrorCodes.CallParamsResponseStreamFailed
-                If ex.Message.ToLower.IndexOf("timeout") > -1 Then _errorCode = ErrorCodes.CallParamsTimeout
+                If ex.Message.ToLower.IndexOf("timeout") > -1 OrElse ex.Message.ToLower.IndexOf("timed out") > -1 Then _errorCode = ErrorCodes.CallParamsTimeout
             End Try
 
         End Sub
@@ -617,15 +627,16 @@ Public Class ACS
                 requestStream.Close()
             Catch ex As Exception
                 _errorCode = ErrorCodes.SendStatusFailed
-                If ex.Message.ToLower.IndexOf("timeout") > -1 Then _errorCode = ErrorCodes.SendStatusRequestTimeout
+                If ex.Message.ToLower.IndexOf("timeout") > -1 OrElse ex.Message.ToLower.IndexOf("timed out") > -1 Then _errorCode = ErrorCodes.SendStatusRequestTimeout
             End Try
 
             Try
                 Dim webResponse = Helpers.GetWebResponse(webRequest)
+                webResponse.Close()
 
             Catch ex As Exception
                 _errorCode = ErrorCodes.SendStatusFailed
-                If ex.Message.ToLower.IndexOf("timeout") > -1 Then _errorCode = ErrorCodes.SendStatusResponseTimeout
+                If ex.Message.ToLower.IndexOf("timeout") > -1 OrElse ex.Message.ToLower.IndexOf("timed out") > -1 Then _errorCode = ErrorCodes.SendStatusResponseTimeout
             End Try
         End Sub
 
