@@ -107,6 +107,7 @@ Public Class Application
             If iHttpApplication(varName) Is Nothing Or reloadValue = True Then
                 Dim objLoadVal As Object = Nothing
                 iHttpApplication.Lock()
+                Try
                 Select Case varName
                     Case "Application_NinjaToolsHelper"
                         objLoadVal = New NinjaTools.NinjaComToolsClass
@@ -132,7 +133,9 @@ Public Class Application
                 End Select
                 ' Any name not listed in the Select stores Nothing, which clears that entry.
                 iHttpApplication(varName) = objLoadVal
-                iHttpApplication.UnLock()
+                Finally
+                    iHttpApplication.UnLock()
+                End Try
             End If
         Catch ex As Exception
             Log.WriteLog("SetApplicationGlobalVariable", String.Format("Application({0}). Error: {1}", varName, ex.Message))
