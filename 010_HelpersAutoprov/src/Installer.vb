@@ -17,11 +17,13 @@ Public Class Installer
                 Dim PoolExists As Boolean = AppPoolExists(strMetabasePath, strAppPoolName)
 
                 If Not PoolExists Then
-                    Dim objAppPools As DirectoryEntry = New DirectoryEntry(strMetabasePath)
+                    Using objAppPools As DirectoryEntry = New DirectoryEntry(strMetabasePath)
                     ' The pool exists only after CommitChanges.
-                    Dim objAppPool As DirectoryEntry = objAppPools.Children.Add(strAppPoolName, "IIsApplicationPool")
+                    Using objAppPool As DirectoryEntry = objAppPools.Children.Add(strAppPoolName, "IIsApplicationPool")
 
                     objAppPool.CommitChanges()
+                    End Using
+                    End Using
                 End If
             Else
                 Throw New Exception("Application pools can only be created in the */W3SVC/AppPools node.")
@@ -37,7 +39,7 @@ Public Class Installer
     ''' </summary>
     Public Shared Sub AssignVDirToAppPool(ByVal strMetabasePath As String, ByVal strAppPoolName As String)
         Try
-            Dim objVDir As DirectoryEntry = New DirectoryEntry(strMetabasePath)
+            Using objVDir As DirectoryEntry = New DirectoryEntry(strMetabasePath)
 
             Dim objClass As String = objVDir.SchemaClassName.ToString()
 
@@ -53,10 +55,12 @@ Public Class Installer
                 'We need this in order to change the AppIsolated property to 2.
                 'This tells IIS that your ASP.NET application will run in an isolated process. 2 = Pooled.
                 objVDir.Properties("AppIsolated")(0) = "2"
+                objVDir.CommitChanges()
 
             Else
                 Throw New Exception("Only virtual directories can be assigned to application pools")
             End If
+            End Using
         Catch e As Exception
             Throw New Exception("Failed in AssignVDirToAppPool with the following exception: " + e.Message)
         End Try
