@@ -384,6 +384,7 @@ Public Class Params
                 Dim reorderedParamsSkipList As New StringBuilder
 
                 For Each skipListParam As String In Split(strSkipList, PARAM_SPLIT)
+                    If skipListParam = "" Then Continue For
                     Dim paramName As String = Left(skipListParam, skipListParam.IndexOf("="))
                     Dim paramValue As String = Right(skipListParam, skipListParam.Length - skipListParam.IndexOf("=") - 1)
 
@@ -610,7 +611,7 @@ Public Class Params
         Next
 
         Dim result As New StringBuilder
-        result.Append("\SkipList")
+        result.Append("\SkipList=")
         For Each newParam As STRUCT_PARAM In newParams
             result.AppendFormat("{0}={1}{2}", newParam.paramName, newParam.paramValue, PARAM_SPLIT)
         Next
