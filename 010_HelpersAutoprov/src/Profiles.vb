@@ -16,8 +16,8 @@ Public Class Profiles
         For Each drSchemes As DataRow In dtSchemes.Rows
             sDefaultValues = ""
             sSkipList = ""
-            Dim drValues As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drSchemes("GUID"), Structures.AutoprovProfile.ValuesType.GroupParams))
-            Dim drSkipList As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drSchemes("GUID"), Structures.AutoprovProfile.ValuesType.DefaultValues))
+            Dim drValues As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drSchemes("GUID"), Structures.AutoprovProfile.ValuesType.DefaultValues))
+            Dim drSkipList As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drSchemes("GUID"), Structures.AutoprovProfile.ValuesType.GroupParams))
             If drValues.Length > 0 Then sDefaultValues = drValues(0)("Params")
             If drSkipList.Length > 0 Then sSkipList = drSkipList(0)("Params")
 
