@@ -138,7 +138,7 @@ Partial Public Class Queries
                 tables.Add(New TableField("GUID", FieldTypes.vchar, "", True, False))
                 tables.Add(New TableField("SchemeGUID", FieldTypes.vchar, "", False, False))
                 tables.Add(New TableField("FileName", FieldTypes.vchar, "", False, False))
-                tables.Add(New TableField("FileSize", FieldTypes.date, "0", False, False))
+                tables.Add(New TableField("FileSize", FieldTypes.numb, "0", False, False))
                 tables.Add(New TableField("FileBytes", FieldTypes.blob, "", False, False))
                 tables.Add(New TableField("CreatedDate", FieldTypes.date, Common.OleDbDate(DateTime.MinValue, True), False, False))
                 tables.Add(New TableField("RoboTimeStamp", FieldTypes.date, "", False, False))
