@@ -296,7 +296,7 @@ Partial Public Class Queries
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("active", SQL2.MySQL.CheckDB.FieldTypes.Boolean_0_1, "GroupGUID"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("description", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "active"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("pollIndex", SQL2.MySQL.CheckDB.FieldTypes.Number_BigInteger, "description"))
-                addFields.Add(New SQL2.MySQL.CheckDB.TableField("intUsername", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "AccountCredetialsGUID"))
+                addFields.Add(New SQL2.MySQL.CheckDB.TableField("intUsername", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "pollIndex"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("intPassword", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "intUsername"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("pcInfo", SQL2.MySQL.CheckDB.FieldTypes.Text_Unlimited, "intPassword"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("CostUnit", SQL2.MySQL.CheckDB.FieldTypes.Text_Unlimited, "pcInfo"))
@@ -320,7 +320,7 @@ Partial Public Class Queries
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("Username", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "DisplayName"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("AuthUsername", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "Username"))
                 addFields.Add(New SQL2.MySQL.CheckDB.TableField("Password", SQL2.MySQL.CheckDB.FieldTypes.Text_Mittel, "AuthUsername"))
-                addFields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", SQL2.MySQL.CheckDB.FieldTypes.Date_Time, "Deleted"))
+                addFields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", SQL2.MySQL.CheckDB.FieldTypes.Date_Time, "Password"))
 
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), addFields)
 
