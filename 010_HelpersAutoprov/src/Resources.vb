@@ -12,10 +12,12 @@ Public Class Resources
         Dim executingAssembly As Assembly = Assembly.GetExecutingAssembly()
         ' resourcePath must be the full manifest resource name. If it does not match, the stream
         ' is Nothing and FromStream throws.
-        Dim stream As Stream = executingAssembly.GetManifestResourceStream(resourcePath)
-        Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(stream)
-        ' Whatever the source format, the image is re-encoded as JPEG.
-        img.Save(context.Response.OutputStream, ImageFormat.Jpeg)
+        Using stream As Stream = executingAssembly.GetManifestResourceStream(resourcePath)
+            Using img As System.Drawing.Image = System.Drawing.Image.FromStream(stream)
+                ' Whatever the source format, the image is encoded as GIF.
+                img.Save(context.Response.OutputStream, ImageFormat.Gif)
+            End Using
+        End Using
 
     End Sub
 End Class
