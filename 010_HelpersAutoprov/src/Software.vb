@@ -23,7 +23,7 @@ Public Class Software
         Dim dirTemp As New IO.DirectoryInfo(strTempDirPath)
         If (dirTemp.Exists) Then
             For Each dir As IO.DirectoryInfo In dirTemp.GetDirectories()
-                Dim allFilesOlderThan1hour As Boolean = True
+                Dim allFilesOlderThan1hour As Boolean = (dir.CreationTime < Now.AddMinutes(-60))
                 For Each file As IO.FileInfo In dir.GetFiles()
                     allFilesOlderThan1hour = allFilesOlderThan1hour And (file.LastWriteTime < Now.AddMinutes(-60))
                     If (file.LastWriteTime < Now.AddMinutes(-60)) Then file.Delete()
@@ -147,6 +147,8 @@ Public Class Software
             Dim zipEntry As Chilkat.ZipEntry = ZIPtemplate.GetEntryByIndex(I)
             ZIP.AppendData(zipEntry.FileName, zipEntry.Inflate())
         Next
+        ZIPtemplate.CloseZip()
+        ZIPtemplate.Dispose()
 
         Dim aprName As String = String.Format("{0}.apr", brandName)
         Dim zipName As String = String.Format("{0}.zip", brandName)
@@ -156,9 +158,9 @@ Public Class Software
         ZIP.CloseZip()
 
         HTTP.ResponseBYTE(archiveBuff, zipName, HTTP.ResponseType.ZIP, False)
-        err = ZIP.LastErrorHtml
+        If (archiveBuff Is Nothing OrElse archiveBuff.Length = 0) Then err = ZIP.LastErrorHtml
 
-        Return False
+        Return (err = "")
     End Function
 
     Public Shared Function GenerateNinjaEnterprise_FULL(ByRef err As String, _
@@ -589,7 +591,7 @@ Public Class Software
             RequestURLParams = Replace(RequestURLParams, Environment.NewLine, "|")
             For Each param As String In Split(RequestURLParams, "|")
                 If (param > "" AndAlso param.IndexOf("=") > 0) Then
-                    Dim paramSplit As String() = Split(param, "=")
+                    Dim paramSplit As String() = Split(param, "=", 2)
                     If (paramSplit(0) > "") Then
                         Params.serializeParams(paramsAPR, paramSplit(0) & "=", paramSplit(1), True, True)
                     End If
