@@ -18,8 +18,8 @@ Public Class XmlParams2
                 row = rows(i)
 
                 ' Each value holds a whole "name=value" line and the match is a case-insensitive
-                ' prefix. The first enabled row that matches wins.
-                If CStr(row("value")).ToLower.StartsWith(paramName.ToLower) Then
+                ' prefix of the name followed by "=". The first enabled row that matches wins.
+                If CStr(row("value")).ToLower.StartsWith(paramName.ToLower & "=") Then
                     retVal = CStr(row("value"))
                     Exit For
                 End If
