@@ -29,7 +29,7 @@ Public Class SystemConfig
                 settingsAlreadyInitialized = True
 
                 For Each fld As DataRow In field.Rows
-                    Dim fldValue As String = fld("value")
+                    Dim fldValue As String = HelpersBrileVia.Common.NotNullValue(fld("value"), GetType(String))
                     ' String comparison: true for any non-empty value, while Nothing compares
                     ' equal to "" and is skipped.
                     If fldValue > "" Then
