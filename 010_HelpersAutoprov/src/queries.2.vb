@@ -112,7 +112,7 @@ Partial Public Class Queries
                 Fields.Add(New TableField("description", FieldTypes.FieldType_Varchar, "active", False, "", False, False))
                 Fields.Add(New TableField("priorPoll", FieldTypes.FieldType_BoolInt, "description", False, "", False, False))
                 Fields.Add(New TableField("pollIndex", FieldTypes.FieldType_Long, "priorPoll", False, "", False, False))
-                Fields.Add(New TableField("params", FieldTypes.FieldType_Text_Unicode, "pollForceMessage", False, "", False, False))
+                Fields.Add(New TableField("params", FieldTypes.FieldType_Text_Unicode, "pollIndex", False, "", False, False))
                 Fields.Add(New TableField("Deleted", FieldTypes.FieldType_BoolInt, "params", False, "", False, False))
                 Fields.Add(New TableField("RoboTimeStamp", FieldTypes.FieldType_TimeStamp, "Deleted", True, "", False, False))
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), Fields)
