@@ -38,7 +38,7 @@ Public Class Captcha
     Private random As New Random
 
     Private Sub Captcha_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        Me.m_image.Dispose()
+        If Me.m_image IsNot Nothing Then Me.m_image.Dispose()
     End Sub
 
     Private Sub Captcha_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -66,6 +66,7 @@ Public Class Captcha
 
         Do
             fontSize -= 1
+            If font IsNot Nothing Then font.Dispose()
             font = New Font(familyName, fontSize, FontStyle.Bold)
             size = gfx.MeasureString(m_text, font)
         Loop While size.Width > rect.Width
@@ -89,6 +90,7 @@ Public Class Captcha
         ' bottom-right.
         path.Warp(points, rect, matrix, WarpMode.Perspective, 0.0F)
 
+        hatchBrush.Dispose()
         hatchBrush = New HatchBrush(HatchStyle.LargeConfetti, _
              Color.LightGray, Color.DarkGray)
         gfx.FillPath(hatchBrush, path)
@@ -105,6 +107,9 @@ Public Class Captcha
         Next i
 
         font.Dispose()
+        format.Dispose()
+        path.Dispose()
+        matrix.Dispose()
         hatchBrush.Dispose()
         gfx.Dispose()
 
