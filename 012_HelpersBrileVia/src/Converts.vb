@@ -40,9 +40,9 @@ Public Class Converts
     ''' <returns>Integer (totalSeconds)</returns>
     ''' <remarks></remarks>
     Public Shared Function DateToUnixTimestamp(ByVal inDate As Date) As Integer
-        ' The input is moved back two hours before measuring from the epoch, so an input of
-        ' 1970-01-01 02:00 returns 0.
-        inDate = inDate.AddHours(-2)
+        ' The input is converted to universal time before measuring from the epoch, so an input of
+        ' 1970-01-01 00:00 UTC returns 0.
+        inDate = inDate.ToUniversalTime()
         Dim unixDate As New DateTime(1970, 1, 1, 0, 0, 0, 0)
         Dim span As TimeSpan = inDate - unixDate
 
