@@ -243,7 +243,7 @@ Public Class Crypt
             Dim count As Integer
             keyPointer = 0
             For count = 0 To key.Length - 1
-                keyPointer = keyPointer + Asc(key.Substring(count, 1))
+                keyPointer = (keyPointer + Asc(key.Substring(count, 1))) And &HFF
             Next
             For count = 1 To Len(inString)
                 outString.Append(Chr(keyPointer Xor Asc(Mid(inString, count, 1))))
