@@ -69,6 +69,7 @@ Public Class Data
                 outBuff = Crypt.NinjaToolsXWCG.EncryptBuffer(outBuff, encryptKey)
             Catch ex As Exception
                 err = "ERROR; could not encrypt output buffer (encryption method: Crypt.NinjaToolsXWCG.EncryptBuffer()) " & ex.Message
+                outBuff = Nothing
             End Try
 
         Catch ex As Exception
@@ -189,7 +190,7 @@ Public Class Data
             Dim xr As System.Xml.XmlReader = System.Xml.XmlReader.Create(sr, settings)
             rv.ReadXml(xr)
         Catch ex As Exception
-            'dummy
+            rv = Nothing
         Finally
             sr.Close()
             sr.Dispose()
@@ -252,14 +253,14 @@ Public Class Data
 
         Dim fields() = GetType(T).GetFields()
         For Each field In fields
-            rv.Columns.Add(field.Name, field.FieldType)
+            rv.Columns.Add(field.Name, If(Nullable.GetUnderlyingType(field.FieldType), field.FieldType))
         Next
 
         For Each item As T In list
             Dim row As DataRow = rv.NewRow()
 
             For Each field In fields
-                row(field.Name) = field.GetValue(item)
+                row(field.Name) = If(field.GetValue(item), DBNull.Value)
             Next
             rv.Rows.Add(row)
         Next
