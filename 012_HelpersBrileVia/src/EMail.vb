@@ -100,6 +100,9 @@ Public Class EMail
             mailSent = True
         Catch e As Exception
             exceptionMessage = e.Message
+        Finally
+            mailMessage.Dispose()
+            Client.Dispose()
         End Try
 
         Return mailSent
