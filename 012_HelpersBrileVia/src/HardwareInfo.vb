@@ -239,11 +239,12 @@ Public Class HardwareInfo
                 propertyType = GetType(Properties_Processor)
         End Select
         ' The enum name becomes the WMI class name, for example Win32_Processor.
-        Dim mc As New ManagementClass(System.Enum.GetName(GetType(ManagmentClassName), className))
+        Using mc As New ManagementClass(System.Enum.GetName(GetType(ManagmentClassName), className))
         ' Starting at -1 numbers the first instance 0, so every output line is prefixed with its
         ' instance index.
         Dim number As Integer = -1
-        For Each mo As ManagementObject In mc.GetInstances()
+        Using moc As ManagementObjectCollection = mc.GetInstances()
+        For Each mo As ManagementObject In moc
             number += 1
             For Each propertyName As String In System.Enum.GetNames(propertyType)
                 ' A property missing on the instance, or an array value that CStr cannot convert,
@@ -255,7 +256,10 @@ Public Class HardwareInfo
                 Catch
                 End Try
             Next
+            mo.Dispose()
         Next
+        End Using
+        End Using
         Return result.ToString
     End Function
 #Region "class DiskDrive"
@@ -298,12 +302,17 @@ Public Class HardwareInfo
        ManagmentClassName.Win32_DiskDrive)
             Dim sMgmtProperty As String = [Enum].GetName(GetType(Properties_DiskDrive), _
                  Properties_DiskDrive.Signature)
-            Dim mc As New ManagementClass(sMgmtClass)
+            Using mc As New ManagementClass(sMgmtClass)
             ' Only the first instance WMI yields is read. A null Signature converts to 0, the same
             ' value as when there are no drives.
-            For Each mo As ManagementObject In mc.GetInstances()
-                Return CUInt(mo.Properties(sMgmtProperty).Value)
+            Using moc As ManagementObjectCollection = mc.GetInstances()
+            For Each mo As ManagementObject In moc
+                Using mo
+                    Return CUInt(mo.Properties(sMgmtProperty).Value)
+                End Using
             Next
+            End Using
+            End Using
             Return 0
         End Function
         Private Shared Function GetPhysicalMediaSerialNumber() As String
@@ -313,10 +322,15 @@ ManagmentClassName.Win32_PhysicalMedia)
             ' Win32_PhysicalMedia, which works because both classes name it SerialNumber.
             Dim sMgmtProperty As String = [Enum].GetName(GetType(Properties_DiskDrive), _
                  Properties_DiskDrive.SerialNumber)
-            Dim mc As New ManagementClass(sMgmtClass)
-            For Each mo As ManagementObject In mc.GetInstances()
-                Return CStr(mo.Properties(sMgmtProperty).Value)
+            Using mc As New ManagementClass(sMgmtClass)
+            Using moc As ManagementObjectCollection = mc.GetInstances()
+            For Each mo As ManagementObject In moc
+                Using mo
+                    Return CStr(mo.Properties(sMgmtProperty).Value)
+                End Using
             Next
+            End Using
+            End Using
             ' "unknown" is returned only when no physical media instance exists.
             Return "unknown"
         End Function
@@ -357,10 +371,15 @@ ManagmentClassName.Win32_PhysicalMedia)
                        ManagmentClassName.Win32_Processor)
             Dim sMgmtProperty As String = [Enum].GetName(GetType(Properties_Processor), _
                                  Properties_Processor.ProcessorId)
-            Dim mc As New ManagementClass(sMgmtClass)
-            For Each mo As ManagementObject In mc.GetInstances()
-                Return CStr(mo.Properties(sMgmtProperty).Value)
+            Using mc As New ManagementClass(sMgmtClass)
+            Using moc As ManagementObjectCollection = mc.GetInstances()
+            For Each mo As ManagementObject In moc
+                Using mo
+                    Return CStr(mo.Properties(sMgmtProperty).Value)
+                End Using
             Next
+            End Using
+            End Using
             Return "0000000000000000"
         End Function
     End Class
