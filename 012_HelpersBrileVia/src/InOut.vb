@@ -175,7 +175,7 @@ Public Class InOut
     ''' </summary>
     Public Shared Function StringToMemoryStream(ByVal str As String) As MemoryStream
         Dim ms As MemoryStream = New MemoryStream
-        Dim writer As New StreamWriter(ms)
+        Dim writer As New StreamWriter(ms, New UTF8Encoding(False), 1024, True)
         writer.Write(str)
         writer.Flush()
         writer.Close()
@@ -230,7 +230,8 @@ Public Class InOut
             fStream.Close()
             fStream.Dispose()
             retBytes = data
-        Else
+        ElseIf fStream IsNot Nothing Then
+            fStream.Close()
             err = String.Format("File ""{0}"" is empty!", inFilePath)
         End If
 
