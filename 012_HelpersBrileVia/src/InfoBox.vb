@@ -89,7 +89,7 @@ Public Class InfoBox
         JSCode.AppendFormat(newLine & "  $('.{0}').html(html);", className_infobox)
         JSCode.Append(newLine & "        if (timeout>0) {")
         JSCode.Append(newLine & "            setTimeout(function() {")
-        JSCode.AppendFormat(newLine & "          $('.infobox').animate({{top: -$(this).outerHeight()}}, {0});", speed * 1000 * 2) ' x2 to support pages under the infobox
+        JSCode.AppendFormat(newLine & "          $('.{0}').animate({{top: -$('.{0}').outerHeight()}}, {1});", className_infobox, speed * 1000 * 2) ' x2 to support pages under the infobox
         JSCode.Append(newLine & "            }, timeout);")
         JSCode.Append(newLine & "        }")
         JSCode.Append(newLine & "}")
