@@ -744,7 +744,7 @@ Public Class Scripts
     Public Shared Sub SetAlert(ByVal alertString As String)
 
 
-        Dim script As String = "alert(""" & alertString & """);"
+        Dim script As String = "alert(""" & Replace(Replace(Replace(alertString, """", "\"""), vbCr, "\r"), vbLf, "\n") & """);"
 
         RegisterBlockHeader(script)
 
@@ -761,10 +761,10 @@ Public Class Scripts
 
         If jQuery Then
             txt.Append(" $(document).ready(function() {")
-            txt.AppendFormat(" $('#{0}').val('{1}');", containerClientID, value)
+            txt.AppendFormat(" $('#{0}').val('{1}');", containerClientID, JsEscape(value))
             txt.Append(" });")
         Else
-            txt.AppendFormat("document.getElementById('{0}').value = '{1}';", containerClientID, value)
+            txt.AppendFormat("document.getElementById('{0}').value = '{1}';", containerClientID, JsEscape(value))
         End If
 
         If radAjaxManager Is Nothing Then
@@ -804,6 +804,7 @@ Public Class Scripts
         ' Single quotes become double quotes so the HTML fits inside the single-quoted
         ' JavaScript strings built below.
         html = Replace(html, "'", """")
+        html = JsEscape(html)
 
         If jQuery Then
             txt.Append(" $(document).ready(function() {")
@@ -831,6 +832,11 @@ Public Class Scripts
 
         End If
         Return txt.ToString
+    End Function
+
+    Private Shared Function JsEscape(ByVal s As String) As String
+        If s Is Nothing Then Return s
+        Return s.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
     End Function
 
 
