@@ -47,9 +47,12 @@ Public Class WebSetup
                 ' Each line reads: timestamp, tab, name, three tabs, value, newline.
                 output.AppendFormat("{0}{1}{1}{1}", name, vbTab)
                 output.AppendFormat("{0}{1}", value, Environment.NewLine)
-                writer.Write(output.ToString)
-                writer.Flush()
-                writer.Close()
+                Try
+                    writer.Write(output.ToString)
+                    writer.Flush()
+                Finally
+                    writer.Close()
+                End Try
             Catch ex As Exception
 
             End Try
@@ -124,9 +127,11 @@ Public Class WebSetup
                     If poolExists Then
                         Log.WriteLine("CreateApplicationPool", "AppPoolExists. MetabasePath=""" + metabasePath + """, AppPoolName=""" + appPoolName + """")
                     Else
-                        Dim appPools As DirectoryEntry = New DirectoryEntry(metabasePath)
-                        Dim newAppPool As DirectoryEntry = appPools.Children.Add(appPoolName, "IIsApplicationPool")
-                        newAppPool.CommitChanges()
+                        Using appPools As DirectoryEntry = New DirectoryEntry(metabasePath)
+                            Using newAppPool As DirectoryEntry = appPools.Children.Add(appPoolName, "IIsApplicationPool")
+                                newAppPool.CommitChanges()
+                            End Using
+                        End Using
                         Log.WriteLine("CreateApplicationPool", "AppPoolCreated. MetabasePath=""" + metabasePath + """, AppPoolName=""" + appPoolName + """")
                     End If
                 Else
@@ -138,8 +143,9 @@ Public Class WebSetup
             End Try
         End Sub
         Public Shared Sub AssignVDirToAppPool(metabasePath As String, appPoolName As String)
+            Dim objVdir As DirectoryEntry = Nothing
             Try
-                Dim objVdir As DirectoryEntry = New DirectoryEntry(metabasePath)
+                objVdir = New DirectoryEntry(metabasePath)
                 Dim schemaClassName As String = objVdir.SchemaClassName.ToString()
 
                 ' Only IIS virtual directory entries are accepted; anything else is logged and
@@ -153,12 +159,15 @@ Public Class WebSetup
                     objParams(2) = True
                     objVdir.Invoke("AppCreate3", objParams)
                     objVdir.Properties("AppIsolated")(0) = "2"
+                    objVdir.CommitChanges()
                     Log.WriteLine("AssignVDirToAppPool", "AppPoolAssigned. objVdir.Name=""" + objVdir.Name + """, objVdir.Path=""" + objVdir.Path + """")
                 Else
                     Log.WriteLine("AssignVDirToAppPool", "Only virtual directories can be assigned to application pools")
                 End If
             Catch ex As Exception
                 Log.WriteLine("AssignVDirToAppPool", "Failed in AssignVDirToAppPool with the following exception: " + ex.Message)
+            Finally
+                If objVdir IsNot Nothing Then objVdir.Dispose()
             End Try
         End Sub
         Private Shared Function AppPoolExists(metabasePath As String, appPoolName As String) As Boolean
