@@ -22,6 +22,7 @@ Partial Public Class XML
             End If
         End If
         ndDoc.Save(xmlPath)
+        Return Not node Is Nothing AndAlso Not valueNode Is Nothing
     End Function
     ''' <summary>
     ''' Walks slash-separated names from parent and creates any that are missing; for example,
