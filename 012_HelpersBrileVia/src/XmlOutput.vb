@@ -31,6 +31,7 @@ Partial Public Class XML
         ''' recent BuildXmlDocument.
         ''' </summary>
         Friend Shared xmlDoc As XmlDocument
+        Private Shared ReadOnly _xmlDocLock As New Object
         Private _rootNodeName As String
         Private _subRootNodeName As String
         Private _nodes As List(Of Node)
@@ -79,12 +80,16 @@ Partial Public Class XML
         ''' written later reaches the client.
         ''' </summary>
         Public Sub ResponseToPage()
-            BuildXmlDocument()
+            Dim doc As XmlDocument
+            SyncLock _xmlDocLock
+                BuildXmlDocument()
+                doc = xmlDoc
+            End SyncLock
             With HttpContext.Current.Response
                 .Clear()
                 .ContentType = "text/xml"
                 .ContentEncoding = System.Text.Encoding.UTF8
-                xmlDoc.Save(.Output)
+                doc.Save(.Output)
                 .Flush()
                 .Close()
             End With
