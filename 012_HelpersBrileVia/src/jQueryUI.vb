@@ -111,7 +111,7 @@ Public Class jQueryUI
             ' postback. The current handler must be a Page, or the cast throws.
             If registerWithScriptManager Then
                 Dim p As Page = CType(HttpContext.Current.CurrentHandler, Page)
-                ScriptManager.RegisterStartupScript(p, p.GetType(), "", sb.ToString(), True)
+                ScriptManager.RegisterStartupScript(p, p.GetType(), Guid.NewGuid().ToString(), sb.ToString(), True)
             Else
                 Scripts.RegisterClientScriptBlock(sb.ToString(), "")
             End If
