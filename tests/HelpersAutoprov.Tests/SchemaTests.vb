@@ -63,6 +63,12 @@ Public Class SchemaTests
         Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.Master, True)
         Assert.Equal(expected, Tables())
         Assert.Equal(columns, ColumnCount())
+
+        ' tables of an older schema get their missing columns back
+        SQL2.ExecuteCommand("ALTER TABLE ninja_accounts DROP COLUMN intUsername")
+        SQL2.ExecuteCommand("ALTER TABLE ninja_account_credentials DROP COLUMN RoboTimeStamp")
+        Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.Master, True)
+        Assert.Equal(columns, ColumnCount())
     End Sub
 
     <Fact>

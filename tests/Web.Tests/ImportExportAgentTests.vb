@@ -83,6 +83,7 @@ Public Class ImportExportAgentTests
             For Each right As Consts.Rights In [Enum].GetValues(GetType(Consts.Rights))
                 Assert.Contains(String.Format("lbl_func_{0}"">{1}</span>", CInt(right), right), page.Body)
             Next
+            Assert.Contains("lbl_availableSchemes"">availableSchemes: " & fresh.Scalar("SELECT COUNT(*) FROM ninja_schemes") & "</span>", page.Body)
         End Using
     End Sub
 End Class

@@ -137,8 +137,10 @@ Public Class SchemesTests
     <Fact>
     Public Sub RowIconsOpenThePopupsOfTheScheme()
         Dim guid = NewScheme(site, "0 Popups")
+        Dim quoted = NewScheme(site, "0 Bob's popups")
         Dim s As New WebSession(site)
         Dim page = Open(s)
+        Assert.Contains("showDuplicateScheme('" & quoted & "', '0 Bob&amp;#39;s popups')", page.Body)
         Assert.Contains("xwcg.aspx?", page.Body)
         Assert.Contains("showMessageEditor(false, 1, '" & guid & "'", page.Body)
         For Each popup In {"params", "paramsEditor", "accounts", "contacts", "brandFiles", "brandSetup", "pollStats"}
