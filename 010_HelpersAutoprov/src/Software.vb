@@ -358,12 +358,12 @@ Public Class Software
                             buffSoftware = zip.WriteExeToMemory()
                         Else
                             Dim exeVersion = FileVersionInfo.GetVersionInfo(setupPath)
-                            Dim appName As String = ""
-                            Dim appVersion As String = ""
+                            Dim productVersion As String = ""
+                            Dim fileVersion As String = ""
                             If (Not exeVersion Is Nothing) Then
-                                appName = Replace(exeVersion.ProductVersion, " ", "")
-                                appVersion = Replace(exeVersion.FileVersion, " ", "")
-                                zipFileName = String.Format("{0}___{1}___{2}{3}", appName, appVersion, archiveName, ".exe")
+                                productVersion = Replace(exeVersion.ProductVersion, " ", "")
+                                fileVersion = Replace(exeVersion.FileVersion, " ", "")
+                                zipFileName = String.Format("{0}___{1}___{2}{3}", productVersion, fileVersion, archiveName, ".exe")
                             End If
 
                             Dim saveDir As New IO.DirectoryInfo(String.Format("{0}{1}", softwareFolderPath, schemeGUID))
