@@ -240,6 +240,7 @@ Public Class Queries2
                             End If
                         End If
                     Catch ex As Exception
+                        errors += 1
                         HelpersAutoprov.Log.WriteLog("ImportDatabase", String.Format("Table: {0}, Exception: {1}", tableName, ex.Message))
                     End Try
                 Next
@@ -247,7 +248,7 @@ Public Class Queries2
                 DS = Nothing
             End If
 
-            importSuccess = True
+            importSuccess = (errors = 0)
 
             Return importSuccess
         End Function
@@ -786,8 +787,8 @@ Public Class Queries2
             Dim fieldNames As String = "GUID, Description, isBrand, brandId"
             Dim SQL_WHERE As New Text.StringBuilder
             SQL_WHERE.Append("GUID<>'' AND Deleted=0")
-            If Not isSuperAdmin And agentSchemes IsNot Nothing AndAlso agentSchemes.Count > 0 Then
-                SQL_WHERE.AppendFormat(" AND GUID IN ({0})", HelpersBrileVia.Common.ArrayToString(agentSchemes, ",", "'", "'"))
+            If Not isSuperAdmin And agentSchemes IsNot Nothing Then
+                SQL_WHERE.AppendFormat(" AND GUID IN ({0})", If(agentSchemes.Count > 0, HelpersBrileVia.Common.ArrayToString(agentSchemes, ",", "'", "'"), "''"))
             End If
 
             Return SQL2.SELECT_FROM_TABLE(dbTable, fieldNames, "Description", SQL2.OrderBY.ASC, SQL_WHERE.ToString, 0)
@@ -907,6 +908,8 @@ Public Class Queries2
                         Dim arrNewAccountGUIDs As New ArrayList
                         arrFiles = New ArrayList
                         For Each DR_Account As DataRow In SQL2.SELECT_FROM_TABLE(tableAccount, strWhere, False).Rows
+                            ' An account whose group was not copied (deleted or missing) is left out.
+                            If arrAccountGroupGUIDs.IndexOf(DR_Account("GroupGUID")) < 0 Then Continue For
                             Dim newAccountGroupGUID As String = arrNewAccountGroupGUIDs(arrAccountGroupGUIDs.IndexOf(DR_Account("GroupGUID")))
                             Dim newAccountGUID As String = HelpersBrileVia.Common.NewGUID(32)
                             arrAccountGUIDs.Add(DR_Account("GUID"))
@@ -1810,7 +1813,7 @@ Public Class Queries2
                 For Each DRow As DataRow In DTParams.Rows
                     If DRow("params") > "" AndAlso CStr(DRow("params")).Length > longestParams Then
                         longestParams = CStr(DRow("params")).Length
-                    Else
+                    ElseIf Not DRow("params") > "" Then
                         arrAllEmptyParamGUIDs.Add(DRow("GUID"))
                     End If
                 Next

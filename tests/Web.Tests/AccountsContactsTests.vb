@@ -101,7 +101,11 @@ Public Class AccountsContactsTests
     Public Sub AccountSaveStoresItsValuesAndTheSipCredentials()
         Dim s As New WebSession(site)
         Dim sid = Scheme(s, "Alice")
+        ' opening the account reads the scheme's installation params, which drops only their empty rows
+        site.Sql("INSERT INTO ninja_params (GUID, SchemeGUID, active, paramsType, params) VALUES " &
+                 "(CONCAT(@p0,'i1'),@p0,1,2,'\A=long::'),(CONCAT(@p0,'i2'),@p0,1,2,'\B=1::'),(CONCAT(@p0,'i3'),@p0,1,2,'')", sid)
         Dim page = s.Get(String.Format("editor/phone_params/account.aspx?sid={0}&gid={0}g1&aid={0}Alice", sid))
+        Assert.Equal("2", site.Scalar("SELECT COUNT(*) FROM ninja_params WHERE SchemeGUID=@p0", sid))
         page = s.Click(page, "btn_Save", Values("tbox_description", "Alice Smith", "tbox_intUsername", "asmith", "tbox_intPassword", "pw1",
                                                 "dd_pcInfoType", "2", "tbox_pcInfo", "PC-01", "tbox_costUnit", "CU7", "cbox_active", ""))
         Assert.Equal("Alice Smith" & vbTab & "asmith" & vbTab & "pw1" & vbTab & "wincomputername=PC-01" & vbTab & "CU7" & vbTab & "0",

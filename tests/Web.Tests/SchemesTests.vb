@@ -104,12 +104,16 @@ Public Class SchemesTests
         site.Sql("INSERT INTO ninja_params (GUID, SchemeGUID, active, paramsType, params) VALUES ('dupP', @p0, 1, 0, 'A=1'); " &
                  "INSERT INTO ninja_groups (GUID, SchemeGUID, description, params) VALUES ('dupG', @p0, 'Group', ''); " &
                  "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID, description, intUsername, intPassword, pcInfo, CostUnit) VALUES ('dupA', @p0, 'dupG', 'Acc', 'u', 'p', '', '')", guid)
+        ' an account of a deleted group is left out of the copy
+        site.Sql("INSERT INTO ninja_groups (GUID, SchemeGUID, description, params, Deleted) VALUES ('dupD', @p0, 'Gone', '', 1); " &
+                 "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID, description, intUsername, intPassword, pcInfo, CostUnit) VALUES ('dupB', @p0, 'dupD', 'Acc gone', 'u', 'p', '', '')", guid)
         Dim s As New WebSession(site)
         s.Click(Open(s), "btn_DuplicateScheme", New Dictionary(Of String, String) From {{"hid_ExportSchemeGUID", guid}, {"rad_DuplicateScheme", "3"}})
         Dim copy = site.Scalar("SELECT GUID FROM ninja_schemes WHERE Description='0 Original [DUPL]'")
         Assert.NotNull(copy)
         Assert.Equal("A=1", site.Scalar("SELECT params FROM ninja_params WHERE SchemeGUID=@p0", copy))
         Assert.Equal("Acc" & vbTab & "Group", site.Sql("SELECT a.description, g.description FROM ninja_accounts a JOIN ninja_groups g ON g.GUID=a.GroupGUID WHERE a.SchemeGUID=@p0 AND g.SchemeGUID=@p0", copy)(0))
+        Assert.Equal("1", site.Scalar("SELECT COUNT(*) FROM ninja_accounts WHERE SchemeGUID=@p0", copy))
     End Sub
 
     <Fact>

@@ -140,6 +140,17 @@ Public Class SystemPagesTests
     End Sub
 
     <Fact>
+    Public Sub Software_AnAgentWithoutSchemesIsOfferedNone()
+        SchemesTests.NewScheme(site, "0 Not this agent's")
+        site.Sql("INSERT INTO ninja_agents (GUID, Active, IsSuperAdmin, Rights, Schemes, LoginName, LoginPsw, Firstname, Lastname, Email, CreatedDate) " &
+                 "VALUES ('softAgent', 1, 0, '81', '', 'sa', 'sa', 'Soft', 'Agent', '', NOW())")
+        Dim s As New WebSession(site)
+        s.Login("sa", "sa")
+        Dim list = Regex.Match(s.Get("editor/system/software.aspx").Body, "<select[^>]*dd_brand0_scheme.*?</select>", RegexOptions.Singleline).Value
+        Assert.Single(Regex.Matches(list, "<option"))
+    End Sub
+
+    <Fact>
     Public Sub Software_WithoutLicenceTheUpdateIsOffAndSaysWhy()
         Dim s As New WebSession(site)
         s.Login()
