@@ -274,13 +274,13 @@ Partial Class editor_phone_params_params
                     ' rebind or saved message follows.
                     e.Canceled = True
                     InfoBox.ShowInfobox(_e_checkInput, InfoBox.InfoBoxType.WARNING, 5)
-                Else
+                ElseIf _rightEdit Then
                     'Save
                     ok = Queries2.Params.Save(AccessTypeGUID, schemeGUID, boolActive, AutoprovConsts.ParamsTypes.GlobalSet, "0", paramsValue, idx, 0, False)
                 End If
 
             Case _c_Delete
-                ok = Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.ninja_params, AccessTypeGUID, _i_GUID)
+                ok = _rightEdit AndAlso Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.ninja_params, AccessTypeGUID, _i_GUID)
         End Select
         ' The grid is reloaded and confirmed only after success. A failed save or delete shows no
         ' message.

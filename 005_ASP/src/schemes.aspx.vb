@@ -808,6 +808,7 @@ Partial Class editor_phone_params_schemes
       Case _commEdit
         e.Item.OwnerTableView.IsItemInserted = False
       Case RadGrid.PerformInsertCommandName, RadGrid.UpdateCommandName
+        If Not _rightEdit Then Exit Sub
         Dim errors As New ArrayList
         rGridSave(schemeGUID, e.Item, errors)
         performRebind = (errors.Count = 0)
@@ -838,11 +839,11 @@ Partial Class editor_phone_params_schemes
       Case _commToggleBrand
         performRebind = Queries2.Schemes.ToggleIsBrand(schemeGUID)
       Case _commDelete
-        performRebind = Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, _i_GUID)
+        performRebind = _rightEdit AndAlso Queries2.Common.SetAsDeleted(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, _i_GUID)
       Case _commRestore
-        performRebind = Queries2.Common.SetAsRestored(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, _i_GUID)
+        performRebind = _rightEdit AndAlso Queries2.Common.SetAsRestored(AutoprovConsts.dbTables.ninja_schemes, schemeGUID, _i_GUID)
       Case _commRemove
-        performRebind = Queries2.Schemes.RemoveScheme(schemeGUID)
+        performRebind = _rightEdit AndAlso Queries2.Schemes.RemoveScheme(schemeGUID)
     End Select
 
     If performRebind Then
