@@ -157,10 +157,11 @@ Partial Public Class Queries
                 Catch ex As Exception
                 End Try
 
-                ' Failure is ignored the same way, so a table without a reqID column passes
-                ' through this step unchanged.
+                ' Drops an index named reqID and keeps the column, which the field list still holds.
+                ' Failure is ignored the same way, so a table without such an index passes through
+                ' this step unchanged.
                 Try
-                    Dim SQL As String = String.Format("ALTER TABLE {0} DROP reqID;", tbln)
+                    Dim SQL As String = String.Format("ALTER TABLE {0} DROP INDEX reqID;", tbln)
                     SQL2.ExecuteCommand(SQL)
                 Catch ex As Exception
                 End Try

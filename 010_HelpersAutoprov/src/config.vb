@@ -69,7 +69,7 @@ Public Class Config
     ''' table has both id and value columns, even if no row matched.
     ''' </summary>
     Public Shared Function GetAppConfiguration(ByRef softwareFolderPath As String, ByRef pageTitle As String, ByRef countAccounts As Integer, ByRef countAgents As Integer, ByRef countAllLogs As Integer, _
-                               ByVal countGroups As Integer, ByRef countLogs As Integer, ByRef countSchemes As Integer _
+                               ByRef countGroups As Integer, ByRef countLogs As Integer, ByRef countSchemes As Integer _
                                ) As Boolean
         Dim settingsAlreadyInitialized As Boolean = False
         Dim ds As DataSet = Nothing

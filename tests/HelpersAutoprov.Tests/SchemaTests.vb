@@ -59,10 +59,12 @@ Public Class SchemaTests
         Assert.Equal(expected, Tables())
         Assert.Contains("LoginPsw", SQL2.SELECT_FROM_TABLE_LIMIT_0("ninja_agents").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Dim columns As Integer = ColumnCount()
+        SQL2.ExecuteCommand("SET SESSION sql_mode=''; INSERT INTO ninja_logs (GUID, reqID) VALUES ('log1', 'req1')")
 
         Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.Master, True)
         Assert.Equal(expected, Tables())
         Assert.Equal(columns, ColumnCount())
+        Assert.Equal("req1", SQL2.SELECT_SCALAR_FROM_TABLE("ninja_logs", "reqID", "GUID='log1'", GetType(String)))
 
         ' tables of an older schema get their missing columns back
         SQL2.ExecuteCommand("ALTER TABLE ninja_accounts DROP COLUMN intUsername")
