@@ -294,7 +294,7 @@ Public Class HTTP
 		Dim req = WebRequest.Create(RequestUriString)
 		Dim resp = req.GetResponse()
 		Dim strmReader = New BinaryReader(resp.GetResponseStream())
-		Dim fstr = New FileStream(SavePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+		Dim fstr = New FileStream(SavePath, FileMode.Create, FileAccess.ReadWrite)
 		Dim bwf = New BinaryWriter(fstr)
 		Dim ret1 As Boolean
 		Try
@@ -339,7 +339,7 @@ Public Class HTTP
 		req.Method = "GET"
 		Dim resp = req.GetResponse()
 		Dim strmReader = New BinaryReader(resp.GetResponseStream())
-		Dim fstr = New FileStream(SavePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+		Dim fstr = New FileStream(SavePath, FileMode.Create, FileAccess.ReadWrite)
 		Dim bwf = New BinaryWriter(fstr)
 		Dim ret1 As Boolean
 		Try
@@ -400,6 +400,8 @@ Public Class HTTP
 		gr.FillRectangle(Brushes.White, 0, 0, newImageWidth, newImageHeight)
 		gr.DrawImage(bmpAsChart, 0, 0, newImageWidth, newImageHeight)
 		bmpAsChart.Dispose()
+		gr.Dispose()
+		resp.Close()
 		Dim imageMIMEType = "image/jpeg"
 		Dim imgFormat = ImageFormat.Jpeg
 		Dim fileExt = imageURL.ToLower.Substring(imageURL.LastIndexOf("."))
@@ -420,6 +422,7 @@ Public Class HTTP
 		Else
 			bmp.Save(resp1.OutputStream, imgFormat)
 		End If
+		bmp.Dispose()
 	End Sub
 
 	Public Shared Function GetLocalHostAddress() As String

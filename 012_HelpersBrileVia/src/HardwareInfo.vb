@@ -221,7 +221,7 @@ Public Class HardwareInfo
 
 #End Region
     ''' <summary>
-    ''' Only the four classes handled below are mapped to a property list.
+    ''' Only the four classes handled below are mapped to a property list; any other class lists nothing.
     ''' </summary>
     Public Shared Function List(ByVal lineBreak As String, ByVal className As ManagmentClassName) As String
         Dim result As New StringBuilder()
@@ -238,6 +238,7 @@ Public Class HardwareInfo
             Case ManagmentClassName.Win32_Processor
                 propertyType = GetType(Properties_Processor)
         End Select
+        If propertyType Is Nothing Then Return result.ToString()
         ' The enum name becomes the WMI class name, for example Win32_Processor.
         Using mc As New ManagementClass(System.Enum.GetName(GetType(ManagmentClassName), className))
         ' Starting at -1 numbers the first instance 0, so every output line is prefixed with its

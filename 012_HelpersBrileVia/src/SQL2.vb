@@ -148,6 +148,9 @@ Public Class SQL2
                 dbType = dbConnection.DBType
             End If
         Next
+        If dbType = dbTypes.NotSet And CType(appVars.Item(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
+            dbType = CType(appVars.Item(appVars_dbConnections), List(Of DB_Connection)).Item(0).DBType
+        End If
 
         Return dbType
     End Function
@@ -1119,7 +1122,7 @@ Public Class SQL2
                     Case FieldTypes.double_
                         fType = "DOUBLE"
                     Case FieldTypes.time_stamp
-                        If _ServerMajorVersion > 4 And _ServerMinorVersion > 5 Then
+                        If _ServerMajorVersion > 5 Or (_ServerMajorVersion = 5 And _ServerMinorVersion > 4) Then
                             fType = "TIMESTAMP"
                         Else
                             fType = "TIMESTAMP(14)"
@@ -1456,9 +1459,15 @@ Public Class SQL2
             End If
             If OleDbConnection.State = ConnectionState.Open Then
                 OleDbAdapter.Fill(DT)
-                For Each fieldValues As ArrayList In insertTableRows
-                    SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
-                Next
+                If TypeOf insertTableRows.Item(0) Is List(Of FieldValue) Then
+                    For Each fieldValues As List(Of FieldValue) In insertTableRows
+                        SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
+                    Next
+                ElseIf TypeOf insertTableRows.Item(0) Is ArrayList Then
+                    For Each fieldValues As ArrayList In insertTableRows
+                        SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
+                    Next
+                End If
                 Dim OleDbCommandBulder As New Global.System.Data.OleDb.OleDbCommandBuilder(OleDbAdapter)
                 OleDbCommandBulder.SetAllValues = False
                 OleDbCommandBulder.QuotePrefix = "`"
@@ -1807,9 +1816,15 @@ Public Class SQL2
             If Not UniConStr Is Nothing AndAlso UniConStr.State = ConnectionState.Open Then
                 DA.FillSchema(DT, SchemaType.Mapped)
                 DA.Fill(DT)
-                For Each fieldValues As ArrayList In insertTableRows
-                    SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
-                Next
+                If TypeOf insertTableRows.Item(0) Is List(Of FieldValue) Then
+                    For Each fieldValues As List(Of FieldValue) In insertTableRows
+                        SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
+                    Next
+                ElseIf TypeOf insertTableRows.Item(0) Is ArrayList Then
+                    For Each fieldValues As ArrayList In insertTableRows
+                        SetRowValues(DT, dbType, tableName, True, fieldValues, guidField, "")
+                    Next
+                End If
                 Dim CBvc As New UniCommandBuilder(DA)
                 CBvc.SetAllValues = False
                 DA.ContinueUpdateOnError = True

@@ -11,9 +11,9 @@ Partial Public Class XML
         Dim ndDoc As New XmlDocument()
         ndDoc.Load(xmlPath)
         Dim root As XmlNode = ndDoc.DocumentElement()
-        ' Matches the first field element whose id child text is software_folder_path; only its
-        ' first value child is changed.
-        Dim node As XmlNode = root.SelectSingleNode("field[id=""software_folder_path""]")
+        ' Matches the first node for selectNodeXPath, for example field[id="software_folder_path"];
+        ' only its first value child is changed.
+        Dim node As XmlNode = root.SelectSingleNode(selectNodeXPath)
         Dim valueNode As XmlNode
         If Not node Is Nothing Then
             valueNode = node.SelectSingleNode("value")

@@ -76,6 +76,13 @@ Public Class SQL2Tests
     End Sub
 
     <Fact>
+    Public Sub TheFirstConnection_ServesWhenNoneHasTheSessionsIndex()
+        Web.HttpContext.Current.Application.Set(SQL2.appVars_dbConnections,
+            New List(Of SQL2.DB_Connection) From {New SQL2.DB_Connection(1, "test", SQL2.dbTypes.MySQL, TestRequest.MySqlConnection(Db))})
+        Assert.Equal(Table, SQL2.GetDataTable("SHOW TABLES").Rows(0)(0))
+    End Sub
+
+    <Fact>
     Public Sub ServerDown_QueriesFailQuietly()
         TestRequest.Begin(TestRequest.MySqlConnection(Db, 1))
         Assert.False(SQL2.DbIsAccessible())

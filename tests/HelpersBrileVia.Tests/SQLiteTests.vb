@@ -20,5 +20,11 @@ Public Class SQLiteTests
         Dim row As DataRow = SQL2.SELECT_FROM_TABLE("logs").Rows(0)
         Assert.Equal("hello", row("message"))
         Assert.Equal(logDate, CDate(row("logDate")))
+
+        ' several rows at once, given as typed field-value lists
+        Assert.True(SQL2.SaveMultiRow("logs", New ArrayList From {
+            New List(Of SQL2.FieldValue) From {New SQL2.FieldValue("GUID", "m1"), New SQL2.FieldValue("message", "one"), New SQL2.FieldValue("logDate", logDate)},
+            New List(Of SQL2.FieldValue) From {New SQL2.FieldValue("GUID", "m2"), New SQL2.FieldValue("message", "two"), New SQL2.FieldValue("logDate", logDate)}}, "GUID", GetType(String)))
+        Assert.Equal(3, SQL2.SELECT_COUNT_FROM_TABLE("logs"))
     End Sub
 End Class
